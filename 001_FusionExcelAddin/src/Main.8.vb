@@ -1,0 +1,223 @@
+Imports Microsoft.Office.Interop
+Imports System.Runtime.InteropServices.Marshal
+
+Partial Public Module Main
+
+#Region "Restore Source Color"
+    Public Sub RestoreBkgrdColour()
+        Dim ori_txt_box As Excel.TextBox
+        Dim ori_txtbx As Excel.TextBox = Nothing
+        ori_txt_box = Nothing
+
+        ' Row 1 of FusionRefSheet holds the address in A1, the colour index in B1 and the sheet
+        ' name in C1; a negative colour means no saved colour.
+        address = fusBook.Sheets(FusionRefSheet).Range("A1").value
+        color = fusBook.Sheets(FusionRefSheet).Range("B1").value
+        sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value
+
+        ' GetCurSheet is paired with ReleaseSheet in the Finally below.
+        GetCurSheet()
+        Try
+            Select Case openType
+                Case 0 'cell
+                    If address <> "" Then
+                        If color < 0 Then
+                            'clear the colour on the original sheet and the fusion sheet
+                            oriBook.Sheets(sheetName).Range(address).Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                            fusBook.Sheets(sheetName).Range(address).Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                        Else
+                            oriBook.Sheets(sheetName).Range(address).Interior.ColorIndex = color
+                            fusBook.Sheets(sheetName).Range(address).Interior.ColorIndex = color
+                        End If
+                    Else
+                        ShowInStatusBar("No cell is currently open. Cannot Restore Source!")
+                    End If
+                Case 1 'chart
+                    ' A non-empty address names an embedded ChartObject; an empty one means a
+                    ' chart sheet named by sheetName.
+                    If address <> "" Then
+                        If CurSheet.ChartObjects.count > 0 Then
+                            If color < 0 Then
+                                'set the original sheet and fusion sheet to white
+                                oriBook.Sheets(sheetName).ChartObjects(address).Interior.ColorIndex = 2
+                                fusBook.Sheets(sheetName).ChartObjects(address).Interior.ColorIndex = 2
+                            Else
+                                oriBook.Sheets(sheetName).ChartObjects(address).Interior.ColorIndex = color
+                                fusBook.Sheets(sheetName).ChartObjects(address).Interior.ColorIndex = color
+                            End If
+                        Else
+                            ShowInStatusBar("No chart is currently open. Cannot Restore Source!")
+                        End If
+                    Else
+                        If sheetName <> "" Then
+                            If color < 0 Then
+                                'clear the colour on the original sheet and the fusion sheet
+                                oriBook.Charts(sheetName).ChartArea.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                                fusBook.Charts(sheetName).ChartArea.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                            Else
+                                oriBook.Charts(sheetName).ChartArea.Interior.ColorIndex = color
+                                fusBook.Charts(sheetName).ChartArea.Interior.ColorIndex = color
+                            End If
+                        Else
+                            ShowInStatusBar("No chart is currently open. Cannot Restore Source!")
+                        End If
+                    End If
+                Case 2, 3 'textbox
+                    If address <> "" Then
+                        ori_txtbx = oriBook.Sheets(sheetName).Shapes(address).DrawingObject
+                        ori_txt_box = fusBook.Sheets(sheetName).Shapes(address).DrawingObject
+                        Try
+                            If color < 0 Then
+                                ' Val takes the leading number of the version string, so "12.0"
+                                ' gives 12 and uses xlColorIndexAutomatic.
+                                If Val(CurApp.Version) < 12 Then
+                                    ori_txtbx.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                                    ori_txt_box.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                                Else
+                                    ori_txtbx.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexAutomatic
+                                    ori_txt_box.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexAutomatic
+                                End If
+                            Else
+                                ori_txtbx.Interior.ColorIndex = color
+                                ori_txt_box.Interior.ColorIndex = color
+                            End If
+                        Finally
+                            If ori_txtbx IsNot Nothing Then
+                                ReleaseComObject(ori_txtbx)
+                            End If
+                            If ori_txt_box IsNot Nothing Then
+                                ReleaseComObject(ori_txt_box)
+                            End If
+                        End Try
+                    Else
+                        ShowInStatusBar("No Textbox/Comment is currently open. Cannot Restore Source!")
+                    End If
+            End Select
+        Finally
+            ReleaseSheet()
+        End Try
+    End Sub
+#End Region
+
+#Region "Cleanup"
+    ''' <summary>
+    ''' "down" moves to the next cell below the one saved in D1 and F1, and "on" cleans the current
+    ''' cell. Any other value does no cell work but still sets and clears the busy state.
+    ''' </summary>
+    Public Sub CleanupNextCell(ByVal NextCell As String, ByVal cur As Long, ByVal tot As Long)
+        Dim usedLeft As Integer
+        Dim usedTop As Long
+        Dim usedRight As Integer
+        Dim usedBottom As Long
+        Dim dirty As Boolean
+        Dim nextCell1 As Excel.Range = Nothing
+        '
+        SetBusy()
+        SetCell()
+        GetSkipHidden()
+        GetCurSheet()
+        '
+        Try
+            ' The walk stops at usedBottom, so it never goes past the used range of the current
+            ' sheet.
+            FindUsedRange(CurSheet, usedTop, usedBottom, usedLeft, usedRight)
+            '
+            Select Case NextCell
+                Case "down"
+                    address = fusBook.Sheets(FusionRefSheet).Range("D1").value
+                    sheetName = fusBook.Sheets(FusionRefSheet).Range("F1").value
+                    ' The original book is activated and the saved cell selected so ActiveCell
+                    ' starts there; if D1 or F1 is empty, the walk starts from whatever cell is
+                    ' active.
+                    oriBook.Activate()
+                    If address <> "" And sheetName <> "" Then
+                        oriBook.Worksheets(sheetName).Range(address).Select()
+                    End If
+                    GetCurCell()
+                    Try
+                        nextCell1 = CurApp.ActiveCell
+                        dirty = False
+                        ' Each pass moves one row down in the same column until a cell is found
+                        ' that SkipCell does not skip.
+                        While Not dirty
+                            If nextCell1.Row < usedBottom Then
+                                nextCell1 = CurSheet.Cells(nextCell1.Row + 1, nextCell1.Column)
+                                If Not SkipCell(nextCell1, True) Then
+                                    dirty = True
+                                    currentRow = nextCell1.Row
+                                    CurSheet.Activate()
+                                    nextCell1.Select()
+                                Else
+                                    ' Exit Sub here and at the end of the used range still runs
+                                    ' both Finally blocks, so the cell, sheet and busy state are
+                                    ' released without cleaning any cell, and currentRow is left
+                                    ' at -1.
+                                    If nextCell1.Row = usedBottom Then
+                                        currentRow = -1
+                                        Exit Sub
+                                    End If
+                                    ' A skipped cell still adds to cur when it holds a value or an
+                                    ' error, so cur/tot counts it; empty skipped cells add
+                                    ' nothing.
+                                    If IsError(nextCell1.Value) Then
+                                        cur += 1
+                                    ElseIf Not nextCell1.Value Is Nothing Then
+                                        cur += 1
+                                    End If
+                                End If
+                            Else
+                                currentRow = -1
+                                Exit Sub
+                            End If
+                        End While
+                        ' The refs are saved before CleanupCell, which reads the address and sheet
+                        ' back from A1 and C1 of FusionRefSheet.
+                        SaveCellRefs(nextCell1.Address, nextCell1.MergeCells)
+                        CleanupCell(cur, tot)
+                    Finally
+                        ReleaseCell()
+                        ReleaseObject(nextCell1)
+                    End Try
+                Case "on"
+                    GetCurCell()
+                    Try
+                        ' An empty current cell is left alone.
+                        If Not CurCell.Value Is Nothing Then
+                            SaveCellRefs(CurCell.Address, CurCell.MergeCells)
+                            CleanupCell(cur, tot)
+                        End If
+                    Finally
+                        ReleaseCell()
+                    End Try
+            End Select
+        Finally
+            ReleaseSheet()
+            SetReady()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The local color shadows the module-level Integer and holds the original cell's value as
+    ''' text, not a colour index.
+    ''' </summary>
+    Public Sub CleanupCell(ByVal cur As Long, ByVal tot As Long)
+        Dim color As String
+        Dim mark As String
+        Dim temp1, temp2 As Object
+        '
+        address = fusBook.Sheets(FusionRefSheet).Range("A1").value
+        sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value
+        temp1 = oriBook.Sheets(sheetName).Range(address)
+        color = temp1.value
+        temp2 = fusBook.Sheets(sheetName).Range(address)
+        mark = temp2.value
+        mappingStr = GetMappingInfo()
+        '
+        'now open the client sheet and process it in the background
+        FusionServer = GetFusionServerNoCreate()
+        FusionServer.CleanupCell(cur, tot, openType, color, mark, mappingStr, canClean, isCancel)
+        ReplaceRefs()
+    End Sub
+#End Region
+
+End Module
