@@ -35,14 +35,11 @@ Public Module Host
         "fusion stop|start    Fusion not running / running" & vbLf &
         "quit                 unload the add-in and end"
 
-    ''' <summary>Creates the host side for a kind of host.</summary>
+    ''' <summary>Creates the host side for a kind of host: the class &lt;kind&gt;Side.</summary>
     Public Function CreateSide(ByVal kind As String) As IHostSide
-        Select Case kind.ToLowerInvariant()
-            Case "excel" : Return New ExcelSide()
-            Case "word" : Return New WordSide()
-            Case "powerpoint" : Return New PowerPointSide()
-        End Select
-        Throw New ArgumentException("Unknown host: " & kind)
+        Dim t As Type = Type.GetType("OfficeHost." & kind & "Side", False, True)
+        If t Is Nothing Then Throw New ArgumentException("Unknown host: " & kind)
+        Return CType(Activator.CreateInstance(t), IHostSide)
     End Function
 
     ''' <summary>Loads the side's add-in by its ProgId into the side's application, as Office
