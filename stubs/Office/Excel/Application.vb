@@ -1,0 +1,439 @@
+' Stand-in for Microsoft.Office.Interop.Excel: the Excel application, its workbooks and windows,
+' kept in memory. Workbooks are opened from and saved to files in this stand-in's own plain text
+' format (Storage.vb), whatever their extension. The active workbook, sheet, cell, chart and the
+' selection follow what is activated and selected, as in Excel.
+Imports System.IO
+
+Public Class _Application
+    ''' <summary>Raised by Workbook.Close before the book closes; Cancel keeps it open.</summary>
+    Public Event WorkbookBeforeClose(ByVal Wb As Workbook, ByRef Cancel As Boolean)
+
+    Public ReadOnly Property Workbooks As Workbooks
+    Public ReadOnly Property Windows As Windows
+    Public ReadOnly Property WorksheetFunction As WorksheetFunction
+    Public Property ScreenUpdating As Boolean = True
+    Public Property DisplayAlerts As Boolean = True
+    Public Property StatusBar As Object = False
+    Public ReadOnly Property Version As String = "16.0"
+    ''' <summary>What the last Excel copy (Range/TextBox/Chart Copy) put on Excel's clipboard.</summary>
+    Friend Clip As Object
+    Friend Active As Workbook
+
+    Public Sub New()
+        Workbooks = New Workbooks(Me)
+        Windows = New Windows(Me, Nothing)
+        WorksheetFunction = New WorksheetFunction()
+    End Sub
+
+    Public ReadOnly Property ActiveWorkbook As Workbook
+        Get
+            Return Active
+        End Get
+    End Property
+
+    Public ReadOnly Property ActiveSheet As Object
+        Get
+            Return If(Active Is Nothing, Nothing, Active.ActiveSheet)
+        End Get
+    End Property
+
+    Public ReadOnly Property ActiveCell As Range
+        Get
+            Dim s As Worksheet = TryCast(ActiveSheet, Worksheet)
+            If s Is Nothing OrElse TypeOf s Is Chart Then Return Nothing
+            Return s.ActCell
+        End Get
+    End Property
+
+    Public ReadOnly Property ActiveChart As Chart
+        Get
+            Dim s As Worksheet = TryCast(ActiveSheet, Worksheet)
+            If s Is Nothing Then Return Nothing
+            If TypeOf s Is Chart Then Return CType(s, Chart)
+            Return If(s.ActChart Is Nothing, Nothing, s.ActChart.Chart)
+        End Get
+    End Property
+
+    Public ReadOnly Property ActiveWindow As Window
+        Get
+            Return If(Active Is Nothing, Nothing, Active.Win)
+        End Get
+    End Property
+
+    Public ReadOnly Property Selection As Object
+        Get
+            Dim s As Worksheet = TryCast(ActiveSheet, Worksheet)
+            If s Is Nothing Then Return Nothing
+            If TypeOf s Is Chart Then Return CType(s, Chart).ChartArea
+            Return s.Sel
+        End Get
+    End Property
+
+    Public ReadOnly Property FileDialog(ByVal fileDialogType As Microsoft.Office.Core.MsoFileDialogType) As Microsoft.Office.Core.FileDialog
+        Get
+            Return New Microsoft.Office.Core.FileDialog(fileDialogType)
+        End Get
+    End Property
+
+    Public Sub Volatile(Optional ByVal Volatile As Object = Nothing)
+    End Sub
+
+    ''' <summary>Raises WorkbookBeforeClose; True when a handler cancels.</summary>
+    Friend Function BeforeClose(ByVal wb As Workbook) As Boolean
+        Dim cancel As Boolean = False
+        RaiseEvent WorkbookBeforeClose(wb, cancel)
+        Return cancel
+    End Function
+End Class
+
+''' <summary>The application object the host creates.</summary>
+Public Class Application
+    Inherits _Application
+End Class
+
+Public Class WorksheetFunction
+    ''' <summary>Number of non-empty cells in the ranges (or non-empty values).</summary>
+    Public Function CountA(ByVal ParamArray args() As Object) As Double
+        Dim n As Double = 0
+        For Each a As Object In args
+            If TypeOf a Is Range Then
+                n += CType(a, Range).Filled().Count()
+            ElseIf a IsNot Nothing AndAlso Not (TypeOf a Is String AndAlso CStr(a) = "") Then
+                n += 1
+            End If
+        Next
+        Return n
+    End Function
+
+    Private Shared Function Val1(ByVal a As Object) As Object
+        If TypeOf a Is Range Then Return CType(a, Range).Value
+        Return a
+    End Function
+    Public Function IsText(ByVal Arg1 As Object) As Boolean
+        Return TypeOf Val1(Arg1) Is String
+    End Function
+    Public Function IsLogical(ByVal Arg1 As Object) As Boolean
+        Return TypeOf Val1(Arg1) Is Boolean
+    End Function
+    Public Function IsErr(ByVal Arg1 As Object) As Boolean
+        Return TypeOf Val1(Arg1) Is ErrObject OrElse TypeOf Val1(Arg1) Is Exception
+    End Function
+End Class
+
+Public Class Workbooks
+    Implements IEnumerable
+    Private ReadOnly app As _Application
+    Friend ReadOnly List As New List(Of Workbook)
+
+    Friend Sub New(ByVal app As _Application)
+        Me.app = app
+    End Sub
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return List.Count
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal Index As Object) As Workbook
+        Get
+            If TypeOf Index Is String Then
+                Dim b = List.FirstOrDefault(Function(w) String.Equals(w.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                If b Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
+                Return b
+            End If
+            Return List(CInt(Index) - 1)
+        End Get
+    End Property
+
+    ''' <summary>Opens the book saved at that path (or returns it when it is open) and activates it.</summary>
+    Public Function Open(ByVal Filename As String, Optional ByVal UpdateLinks As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing) As Workbook
+        Dim full As String = Path.GetFullPath(Filename)
+        Dim b As Workbook = List.FirstOrDefault(Function(w) String.Equals(w.FullName, full, StringComparison.OrdinalIgnoreCase))
+        If b Is Nothing Then
+            If Not File.Exists(full) Then Throw New FileNotFoundException("'" & Filename & "' could not be found.", full)
+            b = New Workbook(app, full)
+            Storage.Load(b, full)
+            List.Add(b)
+        End If
+        b.Activate()
+        Return b
+    End Function
+
+    ''' <summary>A new book "BookN" with one sheet, never saved; it becomes active.</summary>
+    Public Function Add(Optional ByVal Template As Object = Nothing) As Workbook
+        Dim n As Integer = 1
+        While List.Any(Function(w) w.Name = "Book" & n)
+            n += 1
+        End While
+        Dim b As New Workbook(app, Nothing) With {.BookName = "Book" & n}
+        b.Worksheets.Add()
+        List.Add(b)
+        b.Activate()
+        Return b
+    End Function
+
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return List.ToList().GetEnumerator()
+    End Function
+End Class
+
+Public Class Workbook
+    Friend ReadOnly App As _Application
+    Friend FilePath As String
+    Friend BookName As String
+    Friend ReadOnly Items As New List(Of Worksheet)
+    Friend ActSheet As Worksheet
+    Friend ReadOnly Win As Window
+
+    Friend Sub New(ByVal app As _Application, ByVal path As String)
+        Me.App = app
+        FilePath = path
+        If path IsNot Nothing Then BookName = IO.Path.GetFileName(path)
+        Win = New Window(Me)
+    End Sub
+
+    Public ReadOnly Property Application As _Application
+        Get
+            Return App
+        End Get
+    End Property
+    Public ReadOnly Property Name As String
+        Get
+            Return BookName
+        End Get
+    End Property
+    Public ReadOnly Property FullName As String
+        Get
+            Return If(FilePath, BookName)
+        End Get
+    End Property
+    Public ReadOnly Property Sheets As Sheets
+        Get
+            Return New Sheets(Me, 0)
+        End Get
+    End Property
+    Public ReadOnly Property Worksheets As Sheets
+        Get
+            Return New Sheets(Me, 1)
+        End Get
+    End Property
+    Public ReadOnly Property Charts As Sheets
+        Get
+            Return New Sheets(Me, 2)
+        End Get
+    End Property
+    Public ReadOnly Property Windows As Windows
+        Get
+            Return New Windows(App, Me)
+        End Get
+    End Property
+    Public ReadOnly Property ActiveSheet As Object
+        Get
+            Return ActSheet
+        End Get
+    End Property
+    Public ReadOnly Property ActiveChart As Chart
+        Get
+            Return TryCast(ActSheet, Chart)
+        End Get
+    End Property
+
+    Public ReadOnly Property FileFormat As XlFileFormat
+        Get
+            Select Case IO.Path.GetExtension(FullName).ToLowerInvariant()
+                Case ".xlsx" : Return XlFileFormat.xlOpenXMLWorkbook
+                Case ".xlsm" : Return XlFileFormat.xlOpenXMLWorkbookMacroEnabled
+                Case Else : Return XlFileFormat.xlWorkbookNormal
+            End Select
+        End Get
+    End Property
+
+    Public Sub Activate()
+        App.Active = Me
+    End Sub
+
+    ''' <summary>Writes the book to its file; a never-saved book goes to "Name.xlsx" in the current folder.</summary>
+    Public Sub Save()
+        If FilePath Is Nothing Then
+            FilePath = IO.Path.GetFullPath(BookName & ".xlsx")
+            BookName = IO.Path.GetFileName(FilePath)
+        End If
+        Storage.Save(Me, FilePath)
+    End Sub
+
+    ''' <summary>Writes the book to that file, which becomes its name.</summary>
+    Public Sub SaveAs(Optional ByVal Filename As Object = Nothing, Optional ByVal FileFormat As Object = Nothing,
+                      Optional ByVal Password As Object = Nothing, Optional ByVal WriteResPassword As Object = Nothing,
+                      Optional ByVal ReadOnlyRecommended As Object = Nothing, Optional ByVal CreateBackup As Object = Nothing,
+                      Optional ByVal AccessMode As XlSaveAsAccessMode = XlSaveAsAccessMode.xlNoChange)
+        If Filename Is Nothing Then Save() : Return
+        FilePath = IO.Path.GetFullPath(CStr(Filename))
+        BookName = IO.Path.GetFileName(FilePath)
+        Storage.Save(Me, FilePath)
+    End Sub
+
+    ''' <summary>Writes a copy to that file; the open book keeps its name.</summary>
+    Public Sub SaveCopyAs(ByVal Filename As String)
+        Storage.Save(Me, IO.Path.GetFullPath(Filename))
+    End Sub
+
+    ''' <summary>Closes the book (WorkbookBeforeClose first), saving it when SaveChanges is True.</summary>
+    Public Sub Close(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal Filename As Object = Nothing)
+        If Not App.Workbooks.List.Contains(Me) Then Return
+        If App.BeforeClose(Me) Then Return
+        If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) Then
+            If Filename IsNot Nothing Then SaveAs(Filename) Else Save()
+        End If
+        App.Workbooks.List.Remove(Me)
+        If App.Active Is Me Then App.Active = App.Workbooks.List.LastOrDefault()
+    End Sub
+
+    Public Function ExclusiveAccess() As Boolean
+        Return True
+    End Function
+
+    ''' <summary>The sheet of that name in this book, or Nothing.</summary>
+    Friend Function Find(ByVal name As String) As Worksheet
+        Return Items.FirstOrDefault(Function(s) String.Equals(s.SheetName, name, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>After the active sheet was hidden or deleted: the nearest visible sheet.</summary>
+    Friend Sub ActivateNeighbour(ByVal gone As Worksheet, ByVal index As Integer)
+        If ActSheet IsNot gone Then Return
+        Dim vis = Items.Where(Function(s) s IsNot gone AndAlso s.Visible = XlSheetVisibility.xlSheetVisible).ToList()
+        ActSheet = If(vis.LastOrDefault(Function(s) Items.IndexOf(s) < index), vis.FirstOrDefault())
+    End Sub
+End Class
+
+''' <summary>A book's sheets: all (kind 0), worksheets only (1) or chart sheets only (2).</summary>
+Public Class Sheets
+    Implements IEnumerable
+    Private ReadOnly book As Workbook
+    Private ReadOnly kind As Integer
+
+    Friend Sub New(ByVal book As Workbook, ByVal kind As Integer)
+        Me.book = book
+        Me.kind = kind
+    End Sub
+
+    Private Function All() As List(Of Worksheet)
+        Return book.Items.Where(Function(s) kind = 0 OrElse (kind = 2) = (TypeOf s Is Chart)).ToList()
+    End Function
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return All().Count
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal Index As Object) As Object
+        Get
+            Dim list = All()
+            If TypeOf Index Is String Then
+                Dim s = list.FirstOrDefault(Function(w) String.Equals(w.SheetName, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                If s Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
+                Return s
+            End If
+            Return list(CInt(Index) - 1)
+        End Get
+    End Property
+
+    ''' <summary>A new sheet (a chart sheet in Charts), placed before Before, after After, or before
+    ''' the active sheet; it becomes the active sheet.</summary>
+    Public Function Add(Optional ByVal Before As Object = Nothing, Optional ByVal After As Object = Nothing,
+                        Optional ByVal Count As Object = Nothing, Optional ByVal Type As Object = Nothing) As Object
+        Dim s As Worksheet = If(kind = 2, New Chart(book, Nothing), New Worksheet(book))
+        Dim prefix As String = If(kind = 2, "Chart", "Sheet")
+        Dim n As Integer = 1
+        While book.Find(prefix & n) IsNot Nothing
+            n += 1
+        End While
+        s.SheetName = prefix & n
+        Dim at As Integer
+        If After IsNot Nothing Then
+            at = book.Items.IndexOf(CType(After, Worksheet)) + 1
+        ElseIf Before IsNot Nothing Then
+            at = book.Items.IndexOf(CType(Before, Worksheet))
+        ElseIf book.ActSheet IsNot Nothing Then
+            at = book.Items.IndexOf(book.ActSheet)
+        Else
+            at = book.Items.Count
+        End If
+        book.Items.Insert(at, s)
+        book.ActSheet = s
+        Return s
+    End Function
+
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return All().GetEnumerator()
+    End Function
+End Class
+
+''' <summary>The windows of all open books, or of one book.</summary>
+Public Class Windows
+    Implements IEnumerable
+    Private ReadOnly app As _Application
+    Private ReadOnly book As Workbook
+
+    Friend Sub New(ByVal app As _Application, ByVal book As Workbook)
+        Me.app = app
+        Me.book = book
+    End Sub
+
+    Private Function All() As List(Of Window)
+        If book IsNot Nothing Then Return New List(Of Window) From {book.Win}
+        Return app.Workbooks.List.Select(Function(b) b.Win).ToList()
+    End Function
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return All().Count
+        End Get
+    End Property
+
+    Default Public ReadOnly Property Item(ByVal Index As Object) As Window
+        Get
+            If TypeOf Index Is String Then
+                Dim w = All().FirstOrDefault(Function(x) String.Equals(x.Caption, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                If w Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
+                Return w
+            End If
+            Return All()(CInt(Index) - 1)
+        End Get
+    End Property
+
+    ''' <summary>Arranges the windows that are not minimized: they become normal windows side by side.</summary>
+    Public Function Arrange(Optional ByVal ArrangeStyle As XlArrangeStyle = XlArrangeStyle.xlArrangeStyleVertical,
+                            Optional ByVal ActiveWorkbook As Object = Nothing) As Object
+        For Each w In All()
+            If w.WindowState <> XlWindowState.xlMinimized Then w.WindowState = XlWindowState.xlNormal
+        Next
+        Return Nothing
+    End Function
+
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return All().GetEnumerator()
+    End Function
+End Class
+
+Public Class Window
+    Private ReadOnly book As Workbook
+    Public Property WindowState As XlWindowState = XlWindowState.xlNormal
+    Public Property ScrollRow As Integer = 1
+    Public Property ScrollColumn As Integer = 1
+
+    Friend Sub New(ByVal book As Workbook)
+        Me.book = book
+    End Sub
+
+    Public ReadOnly Property Caption As String
+        Get
+            Return book.Name
+        End Get
+    End Property
+
+    Public Sub Activate()
+        book.Activate()
+    End Sub
+End Class
