@@ -493,8 +493,8 @@ Public Class Comment
         End Set
     End Property
 
-    ''' <summary>Returns the text; with NewText and no Start replaces it; with Start inserts NewText
-    ''' there (or overwrites from there when Overwrite is True).</summary>
+    ''' <summary>Returns the text; with NewText and no Start replaces it; with Start writes NewText
+    ''' over the text from there on (inserts it there when Overwrite is False).</summary>
     Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing, Optional ByVal Overwrite As Object = Nothing) As String
         Dim box = Shape_.Box
         If NewText IsNot Nothing Then
@@ -502,7 +502,7 @@ Public Class Comment
                 box.SetText(CStr(NewText))
             Else
                 Dim at As Integer = Math.Min(Math.Max(CInt(Start) - 1, 0), box.TextValue.Length)
-                Dim rest As String = If(Overwrite IsNot Nothing AndAlso CBool(Overwrite), "", box.TextValue.Substring(at))
+                Dim rest As String = If(Overwrite Is Nothing OrElse CBool(Overwrite), "", box.TextValue.Substring(at))
                 box.TextValue = box.TextValue.Substring(0, at) & CStr(NewText) & rest
             End If
         End If
