@@ -717,8 +717,8 @@ Public Class AddinModule
              StrComp(wb.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     ' Both references are released and then cleared. Later checks of fusBook and
                     ' oriBook then see no pair instead of a released COM object.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oriBook)
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(fusBook)
+                    ReleaseObject(oriBook)
+                    ReleaseObject(fusBook)
 
                     oriBook = Nothing
                     fusBook = Nothing
@@ -729,7 +729,7 @@ Public Class AddinModule
         Finally
             ' The active workbook reference is released even when the comparison throws.
             If wb IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(wb)
+                ReleaseObject(wb)
             End If
         End Try
     End Sub

@@ -164,7 +164,7 @@ Public Module Import
             If Not isSentenceNothing(current_sheet_name) Then oriBook.Sheets(current_sheet_name).Select()
             'close the book if opened fusion only
             If readOnly_ Then oriBook.Close(False)
-            Marshal.ReleaseComObject(oriBook)
+            ReleaseObject(oriBook)
         End Try
         Return success
     End Function

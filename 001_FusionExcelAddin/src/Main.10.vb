@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 ''' Reference sheet layout: A1 holds the address or object name, B1 the colour, C1 the source sheet
 ''' name, C2 openType, A4 the expression segments, and G1/H1 the merge corners.
 ''' </summary>
-Public Module Main
+Partial Public Module Main
 
 #Region "Public Variables"
 
@@ -35,11 +35,11 @@ Public Module Main
             Return "Blank"
         End If
 
-        If CurApp.IsText(curVal) Then
+        If CurApp.WorksheetFunction.IsText(curVal) Then
             Return "Text"
-        ElseIf CurApp.IsLogical(curVal) Then
+        ElseIf CurApp.WorksheetFunction.IsLogical(curVal) Then
             Return "Logical"
-        ElseIf CurApp.IsErr(curVal) Then
+        ElseIf CurApp.WorksheetFunction.IsErr(curVal) Then
             Return "Error"
         ElseIf IsDate(curVal) Then
             Return "Date"
@@ -63,7 +63,7 @@ Public Module Main
         Catch
             refSheet.Delete()
         Finally
-            Marshal.ReleaseComObject(refSheet)
+            ReleaseObject(refSheet)
         End Try
     End Sub
 

@@ -4,19 +4,10 @@ Imports Microsoft.Office.Core
 Imports System.Windows.Forms
 
 
-Module Main
-    Public address As String
-    Public sheetName As String
-    Public fusBook As Excel.Workbook
+Partial Module Main
 
-    Public openType As Integer '1 = chart; 0 = range; 2 = word text box; 3 = central commenting
 
-    'name of the mapping sheet and suffixes of the mapping shapes
-    Public Const FusionRefSheet As String = "FusionRefSheet"
 
-    Public Const CommentMapping As String = "_CommentMapping"
-    Public Const TBoxMapping As String = "_TBoxMapping"
-    Public Const ChartMapping As String = "_ChartMapping"
 
     ''' <summary>
     ''' Returns the linked text for the location recorded on the reference sheet. Any other openType

@@ -3,7 +3,6 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Partial Public Module Main
 
-    Public Const msgErrorPasting As String = "There was a problem pasting the translation into the target workbook." & vbCrLf & "Would you like to retry or cancel the process?"
 
     ''' <summary>
     ''' Pastes the translation in resString into the target workbook, at the cell or merged

@@ -3,11 +3,6 @@ Imports GarvanorCOMAddIn = Microsoft.Office.Interop.Excel
 
 Partial Public Module Main
     ' Global Excel sheet, used while the file for which the update is being synchronised is not already open in Fusion
-    Public Const msgAnalyseCellOpen As String = "A cell is currently open for translation." & vbCrLf & "Please close the cell before launching the Analyse function."
-    Public Const msgPreTranCellOpen As String = "A cell is currently open for translation." & vbCrLf & "Please close the cell before launching the Pretranslate function."
-    Public Const msgCleanupCellOpen As String = "A cell is currently open for translation." & vbCrLf & "Please close the cell before launching the Cleanup function."
-    Public Const msgPreTranOverwrite As String = "A translated document already exists for the file. If you proceed, the translated document will be overwritten." & vbCrLf & vbCrLf & "Are you sure you want to proceed with the Pretranslation?"
-    Public Const msgProcessFusionFile As String = "The file you are trying to process appears to be a non-cleaned translation file." & vbCrLf & vbCrLf & "Please select another file."
     ''' <summary>
     ''' Moves the current references to the next cells in row 1. A1:C1 go to D1:F1 and G1:H1 go to
     ''' I1:J1, then the sources are cleared. The copies must come before the clears, or the targets
@@ -118,7 +113,7 @@ Partial Public Module Main
                     Finally
                         ' Released in Finally, so the early Exit Sub does not keep the COM
                         ' reference.
-                        Runtime.InteropServices.Marshal.ReleaseComObject(FusionRange)
+                        ReleaseObject(FusionRange)
                     End Try
                     ' Activating the original makes the active workbook read below the original,
                     ' so the analysis runs on its path.
@@ -159,7 +154,7 @@ Partial Public Module Main
                             Exit Sub
                         End If
                     Finally
-                        Runtime.InteropServices.Marshal.ReleaseComObject(FusionRange)
+                        ReleaseObject(FusionRange)
                     End Try
                     ' In the paired case a translated document already exists, so confirmation is
                     ' always asked.
@@ -206,7 +201,7 @@ Partial Public Module Main
                             Exit Sub
                         End If
                     Finally
-                        Runtime.InteropServices.Marshal.ReleaseComObject(FusionRange)
+                        ReleaseObject(FusionRange)
                     End Try
                     oriBook.Activate()
                 End If

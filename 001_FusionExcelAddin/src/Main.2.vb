@@ -7,9 +7,6 @@ Imports FusionExcelAddin.Forms
 
 Partial Public Module Main
 
-    Public Const msgCellIsFormula As String = "Current cell contains a formula, not text. Please select another cell to translate."
-    Public Const msgCellNothingToTranslate As String = "The current cell doesn't contain any valid text to translate." & vbCrLf & "Please select another cell to translate."
-    Public Const msgChartNotValid As String = "There are no valid segments in the chart." & vbCrLf & "Please select another chart to translate."
 
     ''' <summary>
     ''' Opens one cell in the translation tool. During pre-translation, a formula cell or a cell

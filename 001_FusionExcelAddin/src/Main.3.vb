@@ -210,11 +210,11 @@ Partial Public Module Main
 
             ' Released here so the early exit for unhandled shapes also frees them.
             If Not (tBox Is Nothing) Then
-                Marshal.ReleaseComObject(tBox)
+                ReleaseObject(tBox)
             End If
 
             If Not (tBoxC Is Nothing) Then
-                Marshal.ReleaseComObject(tBoxC)
+                ReleaseObject(tBoxC)
             End If
 
             Util.ReleaseSheet()

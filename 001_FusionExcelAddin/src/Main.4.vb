@@ -10,8 +10,6 @@ Partial Public Module Main
     'Whether we are opening a TextBox or a regular cell
 
 #Region "DLL Declarations"
-    Declare Function GetActiveWindow Lib "user32" () As IntPtr
-    Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
 
 #End Region

@@ -493,10 +493,10 @@ Partial Public Module Main
             'enable controls for interactivity
             SetReady()
             If Not (tBox Is Nothing) Then
-                Marshal.ReleaseComObject(tBox)
+                ReleaseObject(tBox)
             End If
             If Not (cmt Is Nothing) Then
-                Marshal.ReleaseComObject(cmt)
+                ReleaseObject(cmt)
             End If
             ' This runs on every exit from the Try, including early exits and errors. The mapping
             ' is recorded and the editor closed whether or not the formatting was applied.

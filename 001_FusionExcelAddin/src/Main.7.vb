@@ -6,6 +6,23 @@ Partial Public Module Main
 	'++
 	' Restore Source
 	'++
+	Public Sub RestoreSource()
+		If Not IsDocumentReady() Then Exit Sub
+		If (Not Util.isSet()) Then
+			If (Not SetDocs(False)) Then
+				Return
+			End If
+		End If
+
+		' A1 names the open cell or object; an open chart sheet leaves A1 empty and is named in C1.
+		If (CStr(fusBook.Sheets(FusionRefSheet).Range("A1").Value) = "") And (CStr(fusBook.Sheets(FusionRefSheet).Range("C1").Value) = "") Then
+			MsgBox("No cell is currently open. Cannot Restore Source!", MsgBoxStyle.Exclamation, titleFusionExclamation)
+			Exit Sub
+		End If
+
+		DoRestoreSource()
+	End Sub
+
 	Public Sub DoRestoreSource()
 
 		Dim tbxF As TextBox = Nothing
@@ -256,8 +273,8 @@ Partial Public Module Main
 							End With
 
 						Finally
-							Marshal.ReleaseComObject(OrigChart)
-							Marshal.ReleaseComObject(FusionChart)
+							ReleaseObject(OrigChart)
+							ReleaseObject(FusionChart)
 						End Try
 
 					Case (2)
@@ -287,8 +304,8 @@ Partial Public Module Main
 							' into the target box.
 							tbxF.Text = tbxO.Text
 						Finally
-							Marshal.ReleaseComObject(tbxO)
-							Marshal.ReleaseComObject(tbxF)
+							ReleaseObject(tbxO)
+							ReleaseObject(tbxF)
 						End Try
 
 					Case (3)
@@ -325,15 +342,15 @@ Partial Public Module Main
 				Util.ShowInStatusBar("No cell is currently open. Cannot Restore Source!")
 			End If
 		Finally
-			If tbxO IsNot Nothing Then Marshal.ReleaseComObject(tbxO)
-			If tbxF IsNot Nothing Then Marshal.ReleaseComObject(tbxF)
-			If comO IsNot Nothing Then Marshal.ReleaseComObject(comO)
-			If comF IsNot Nothing Then Marshal.ReleaseComObject(comF)
-			If OrigChart IsNot Nothing Then Marshal.ReleaseComObject(OrigChart)
-			If FusionChart IsNot Nothing Then Marshal.ReleaseComObject(FusionChart)
-			If workSheetO IsNot Nothing Then Marshal.ReleaseComObject(workSheetO)
-			If workSheetF IsNot Nothing Then Marshal.ReleaseComObject(workSheetF)
-			If chartSheetF IsNot Nothing Then Marshal.ReleaseComObject(chartSheetF)
+			If tbxO IsNot Nothing Then ReleaseObject(tbxO)
+			If tbxF IsNot Nothing Then ReleaseObject(tbxF)
+			If comO IsNot Nothing Then ReleaseObject(comO)
+			If comF IsNot Nothing Then ReleaseObject(comF)
+			If OrigChart IsNot Nothing Then ReleaseObject(OrigChart)
+			If FusionChart IsNot Nothing Then ReleaseObject(FusionChart)
+			If workSheetO IsNot Nothing Then ReleaseObject(workSheetO)
+			If workSheetF IsNot Nothing Then ReleaseObject(workSheetF)
+			If chartSheetF IsNot Nothing Then ReleaseObject(chartSheetF)
 		End Try
 
 		fusBook.Activate()

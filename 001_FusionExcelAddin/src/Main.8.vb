@@ -83,10 +83,10 @@ Partial Public Module Main
                             End If
                         Finally
                             If ori_txtbx IsNot Nothing Then
-                                ReleaseComObject(ori_txtbx)
+                                ReleaseObject(ori_txtbx)
                             End If
                             If ori_txt_box IsNot Nothing Then
-                                ReleaseComObject(ori_txt_box)
+                                ReleaseObject(ori_txt_box)
                             End If
                         End Try
                     Else

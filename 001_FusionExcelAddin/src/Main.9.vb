@@ -66,7 +66,7 @@ Partial Module Main
             oriBook.Activate()
             SetReady()
             ReleaseSheet()
-            Marshal.ReleaseComObject(curChart)
+            ReleaseObject(curChart)
         End Try
     End Sub
 
@@ -106,7 +106,7 @@ Partial Module Main
                 End If
             Finally
                 ' Releases whichever text box curTBox holds last.
-                Marshal.ReleaseComObject(curTBox)
+                ReleaseObject(curTBox)
             End Try
         Finally
             ReleaseSel()

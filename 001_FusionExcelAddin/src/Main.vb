@@ -18,9 +18,13 @@ Partial Public Module Main
     '************************************************
     ' Global Private Functions
     '************************************************
-    Public Declare Function GetActiveWindow Lib "user32" () As IntPtr
+    Public Function GetActiveWindow() As IntPtr
+        Return If(System.Windows.Forms.Form.ActiveForm Is Nothing, IntPtr.Zero, System.Windows.Forms.Form.ActiveForm.Handle)
+    End Function
 
-    Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
+    Sub Sleep(ByVal dwMilliseconds As Integer)
+        System.Threading.Thread.Sleep(dwMilliseconds)
+    End Sub
 
 
 #End Region 'Global Functions
@@ -394,7 +398,7 @@ Err2:
         Catch
             MsgBox(msgErrorRefSheetExists)
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(tbook)
+            ReleaseObject(tbook)
         End Try
 
     End Sub
@@ -537,7 +541,7 @@ Err2:
                 DoOpenCell(CurCell.Address(ReferenceStyle:=Excel.XlReferenceStyle.xlA1), 0, 0)
 
             Finally
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(sheet)
+                ReleaseObject(sheet)
                 ReleaseCell()
             End Try
         Finally
@@ -556,6 +560,96 @@ Err2:
     '               cur - Optionnal argument to determine where the sub is called 
     '               from (progress bar in pretranslate and cleanup)
     '************************************************
+
+    Public Sub OpenNextCell(ByVal NextCell As String, ByVal cur As Integer, ByVal tot As Integer)
+        Dim usedLeft As Integer
+        Dim usedTop As Long
+        Dim usedRight As Integer
+        Dim usedBottom As Long
+        Dim rowStep As Integer = 0
+        Dim colStep As Integer = 0
+        Dim msgNoCell As String = ""
+        Dim oriSheet As Excel.Worksheet
+        Dim nextCell1 As Excel.Range = Nothing
+
+        If isSet() = False Then
+            If SetDocs(False) = False Then
+                Exit Sub
+            End If
+        End If
+
+        ' Until a cell is opened, the batch callers see an empty cell and the end of the column.
+        isPTCellEmpty = True
+        currentRow = -1
+
+        ' A cell Fusion has just closed is still marked open in A1. Closing it moves its refs to
+        ' D1/F1, where the walk starts.
+        If fusBook.Sheets(FusionRefSheet).Range("A1").value <> "" Then
+            DoCloseCell()
+        End If
+
+        Select Case NextCell
+            Case "up" : rowStep = -1 : msgNoCell = msgNoUpCell
+            Case "down" : rowStep = 1 : msgNoCell = msgNoDownCell
+            Case "left" : colStep = -1 : msgNoCell = msgNoLeftCell
+            Case "right" : colStep = 1 : msgNoCell = msgNoRightCell
+            Case "on"
+            Case Else
+                ' No direction: the cell is only closed.
+                Exit Sub
+        End Select
+
+        SetBusy()
+        SetCell()
+        GetSkipHidden()
+        Try
+            address = fusBook.Sheets(FusionRefSheet).Range("D1").value
+            sheetName = fusBook.Sheets(FusionRefSheet).Range("F1").value
+            ' "on" opens the active cell; the walk also starts there when no previous cell is
+            ' recorded.
+            If NextCell = "on" Or address = "" Or sheetName = "" Then
+                GetCurSheet()
+                GetCurCell()
+                sheetName = CurSheet.Name
+                address = CurCell.Address
+                ReleaseCell()
+                ReleaseSheet()
+            End If
+            ' Validity is judged on the original book, as OpenCell does.
+            oriSheet = oriBook.Worksheets(sheetName)
+            nextCell1 = oriSheet.Range(address)
+            If NextCell <> "on" Then
+                FindUsedRange(oriSheet, usedTop, usedBottom, usedLeft, usedRight)
+                ' Each pass moves one cell in the direction until a cell is found that SkipCell
+                ' does not skip; the used range's edge ends the walk with nothing opened.
+                Do
+                    If nextCell1.Row + rowStep < usedTop Or nextCell1.Row + rowStep > usedBottom Or _
+                        nextCell1.Column + colStep < usedLeft Or nextCell1.Column + colStep > usedRight Then
+                        If Not PreTranslateRunning And Not AnalyseRunning Then
+                            MsgBox(msgNoCell, MsgBoxStyle.Exclamation, titleFusionExclamation)
+                        End If
+                        Exit Sub
+                    End If
+                    nextCell1 = oriSheet.Cells(nextCell1.Row + rowStep, nextCell1.Column + colStep)
+                Loop While SkipCell(nextCell1, True)
+            End If
+            currentRow = nextCell1.Row
+            isPTCellEmpty = False
+
+            ' Both books select the cell and the target stays active, as after OpenCell, so the
+            ' translation is pasted into the target.
+            oriBook.Activate()
+            oriSheet.Activate()
+            nextCell1.Select()
+            fusBook.Activate()
+            fusBook.Worksheets(sheetName).Activate()
+            fusBook.Worksheets(sheetName).Range(nextCell1.Address).Select()
+            DoOpenCell(nextCell1.Address, cur, tot)
+        Finally
+            ReleaseObject(nextCell1)
+            SetReady()
+        End Try
+    End Sub
 
     Public Sub OpenNextCellProcess(ByVal NextCell As String, ByVal cur As Integer, _
                     ByVal tot As Integer)

@@ -8,10 +8,10 @@ Public Module Server
 
     Public Function GetFusionServerNoCreate() As Object
         On Error Resume Next
-        ' Errors are suppressed. A failed lookup shows up only as Nothing or error 429 (ActiveX
-        ' component can't create object), so callers must test the result.
+        ' Errors are suppressed. A failed lookup of the running server leaves an error number
+        ' (429 or another) and falls back to a new instance, so callers must test the result.
         FusionServer = GetObject(vbNullString, FusionServerName)
-        If FusionServer Is Nothing Or Err.Number = 429 Then
+        If FusionServer Is Nothing Or Err.Number <> 0 Then
             Err.Clear()
             FusionServer = GetObject("", FusionServerName)
         End If

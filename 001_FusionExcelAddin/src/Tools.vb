@@ -183,9 +183,9 @@ Public Module Tools
                                 Loop
 
                             Finally
-                                Marshal.ReleaseComObject(objCurCell)
+                                ReleaseObject(objCurCell)
                                 If Not objOriCell Is Nothing Then
-                                    Marshal.ReleaseComObject(objOriCell)
+                                    ReleaseObject(objOriCell)
                                 End If
                             End Try
                         Next col
@@ -333,7 +333,7 @@ Public Module Tools
                     Try
                         fusBookfromOri.Close(True)
                     Finally
-                        If Not fusBookfromOri Is Nothing Then Marshal.ReleaseComObject(fusBookfromOri)
+                        If Not fusBookfromOri Is Nothing Then ReleaseObject(fusBookfromOri)
                     End Try
                 Else
                     ' Save changed char counts, new img count etc
@@ -477,7 +477,7 @@ Public Module Tools
                                 Loop
 
                             Finally
-                                Marshal.ReleaseComObject(objCurCell)
+                                ReleaseObject(objCurCell)
                             End Try
                         Next col
 
@@ -712,7 +712,7 @@ Public Module Tools
                                 Loop
 
                             Finally
-                                Marshal.ReleaseComObject(objCurCell)
+                                ReleaseObject(objCurCell)
                             End Try
                         Next col
 
@@ -846,7 +846,7 @@ Public Module Tools
                     fusBookfromOri.Close(False)
                 End If
             Finally
-                If Not fusBookfromOri Is Nothing Then Marshal.ReleaseComObject(fusBookfromOri)
+                If Not fusBookfromOri Is Nothing Then ReleaseObject(fusBookfromOri)
             End Try
 
         Finally

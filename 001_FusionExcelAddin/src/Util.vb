@@ -72,7 +72,7 @@ Public Module Util
         WindowCtr -= 1
         If WindowCtr = 0 Then
             If Not CurWindow Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurWindow)
+                ReleaseObject(CurWindow)
                 CurWindow = Nothing
             End If
         End If
@@ -91,7 +91,7 @@ Public Module Util
         SheetCtr -= 1
         If SheetCtr = 0 Then
             If Not CurSheet Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurSheet)
+                ReleaseObject(CurSheet)
                 CurSheet = Nothing
             End If
         End If
@@ -110,7 +110,7 @@ Public Module Util
         CellCtr -= 1
         If CellCtr = 0 Then
             If Not CurCell Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurCell)
+                ReleaseObject(CurCell)
                 CurCell = Nothing
             End If
         End If
@@ -129,7 +129,7 @@ Public Module Util
         BookCtr -= 1
         If BookCtr = 0 Then
             If Not CurBook Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurBook)
+                ReleaseObject(CurBook)
                 CurBook = Nothing
             End If
         End If
@@ -148,7 +148,7 @@ Public Module Util
         SelCtr -= 1
         If SelCtr = 0 Then
             If Not CurSelection Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurSelection)
+                ReleaseObject(CurSelection)
                 CurSelection = Nothing
             End If
         End If
@@ -167,7 +167,7 @@ Public Module Util
         ChartCtr -= 1
         If ChartCtr = 0 Then
             If Not CurChart Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurChart)
+                ReleaseObject(CurChart)
                 CurChart = Nothing
             End If
         End If
@@ -179,7 +179,7 @@ Public Module Util
     ''' </summary>
     Public Sub ReleaseObject(ByVal aObj As Object)
         If Not aObj Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(aObj)
+            If System.Runtime.InteropServices.Marshal.IsComObject(aObj) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(aObj)
             aObj = Nothing
         End If
     End Sub
@@ -771,8 +771,8 @@ L0:
             LastRow = rRange.Row
         Catch ex As Exception
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rRange)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rCells)
+            ReleaseObject(rRange)
+            ReleaseObject(rCells)
         End Try
     End Sub
     ''' <summary>
