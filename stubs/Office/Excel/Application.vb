@@ -193,11 +193,6 @@ Public Class Workbook
         Win = New Window(Me)
     End Sub
 
-    Public ReadOnly Property Application As _Application
-        Get
-            Return App
-        End Get
-    End Property
     Public ReadOnly Property Name As String
         Get
             Return BookName
@@ -231,11 +226,6 @@ Public Class Workbook
     Public ReadOnly Property ActiveSheet As Object
         Get
             Return ActSheet
-        End Get
-    End Property
-    Public ReadOnly Property ActiveChart As Chart
-        Get
-            Return TryCast(ActSheet, Chart)
         End Get
     End Property
 
@@ -432,8 +422,4 @@ Public Class Window
             Return book.Name
         End Get
     End Property
-
-    Public Sub Activate()
-        book.Activate()
-    End Sub
 End Class

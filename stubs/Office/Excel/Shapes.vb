@@ -405,11 +405,6 @@ Public Class ShapeRange
     Friend Sub New(ByVal shape As Shape)
         Me.shape = shape
     End Sub
-    Public ReadOnly Property Count As Integer
-        Get
-            Return 1
-        End Get
-    End Property
     Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
         Get
             Return shape
@@ -418,11 +413,6 @@ Public Class ShapeRange
     Public ReadOnly Property Type As MsoShapeType
         Get
             Return shape.Kind
-        End Get
-    End Property
-    Public ReadOnly Property Name As String
-        Get
-            Return shape.Name
         End Get
     End Property
     Public ReadOnly Property Fill As FillFormat
@@ -484,15 +474,6 @@ Public Class Comment
         End Get
     End Property
 
-    Public Property Visible As Boolean
-        Get
-            Return Not Shape_.Hidden
-        End Get
-        Set(ByVal value As Boolean)
-            Shape_.Hidden = Not value
-        End Set
-    End Property
-
     ''' <summary>Returns the text; with NewText and no Start replaces it; with Start writes NewText
     ''' over the text from there on (inserts it there when Overwrite is False).</summary>
     Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing, Optional ByVal Overwrite As Object = Nothing) As String
@@ -508,10 +489,6 @@ Public Class Comment
         End If
         Return box.TextValue
     End Function
-
-    Public Sub Delete()
-        Shape_.Delete()
-    End Sub
 End Class
 
 Public Class Comments
@@ -523,16 +500,6 @@ Public Class Comments
     Private Function All() As List(Of Comment)
         Return sheet.Cells_.OrderBy(Function(p) p.Key).Select(Function(p) p.Value.Comment).Where(Function(c) c IsNot Nothing).ToList()
     End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return All().Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Comment
-        Get
-            Return All()(Index - 1)
-        End Get
-    End Property
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return All().GetEnumerator()
     End Function
@@ -556,11 +523,6 @@ Public Class ChartObject
             Shape.Name = value
         End Set
     End Property
-    Public ReadOnly Property Parent As Object
-        Get
-            Return Shape.Sheet
-        End Get
-    End Property
     Public ReadOnly Property TopLeftCell As Range
         Get
             Return Shape.TopLeftCell
@@ -582,13 +544,6 @@ Public Class ChartObject
         Shape.Sheet.Activate()
         Shape.Sheet.ActChart = Me
         Shape.Sheet.Sel = Chart.ChartArea
-        Return True
-    End Function
-    Public Function [Select](Optional ByVal Replace As Object = Nothing) As Object
-        Return Activate()
-    End Function
-    Public Function Delete() As Object
-        Shape.Delete()
         Return True
     End Function
 End Class
@@ -655,7 +610,7 @@ Public Class Chart
     End Property
 
     ''' <summary>The ChartObject of an embedded chart, the workbook of a chart sheet.</summary>
-    Public Overrides ReadOnly Property Parent As Object
+    Public ReadOnly Property Parent As Object
         Get
             If Obj IsNot Nothing Then Return Obj
             Return Book
@@ -725,11 +680,6 @@ Public Class ChartArea
     Friend Sub New(ByVal chart As Chart)
         Me.chart = chart
     End Sub
-    Public ReadOnly Property Parent As Object
-        Get
-            Return chart
-        End Get
-    End Property
     Public ReadOnly Property Interior As Interior
         Get
             Return New Interior(Function() chart.AreaColor, Sub(v) chart.AreaColor = CInt(v))
@@ -737,10 +687,6 @@ Public Class ChartArea
     End Property
     Public Function Copy() As Object
         Return chart.CopyPicture()
-    End Function
-    Public Function [Select]() As Object
-        chart.Activate()
-        Return True
     End Function
 End Class
 

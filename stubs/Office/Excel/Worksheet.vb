@@ -79,12 +79,6 @@ Public Class Worksheet
         End Set
     End Property
 
-    Public Overridable ReadOnly Property Parent As Object
-        Get
-            Return Book
-        End Get
-    End Property
-
     Public ReadOnly Property Index As Integer
         Get
             Return Book.Items.IndexOf(Me) + 1
@@ -229,7 +223,6 @@ Friend Enum RangeMode
 End Enum
 
 Public Class Range
-    Implements IEnumerable
     Friend Const MaxRow As Integer = 1048576
     Friend Const MaxCol As Integer = 16384
     Friend ReadOnly Sheet As Worksheet
@@ -312,17 +305,6 @@ Public Class Range
         Next
     End Sub
 
-    Public ReadOnly Property Worksheet As Worksheet
-        Get
-            Return Sheet
-        End Get
-    End Property
-    Public ReadOnly Property Parent As Object
-        Get
-            Return Sheet
-        End Get
-    End Property
-
     ''' <summary>The top-left cell's value (Nothing when empty); setting it fills every cell of the
     ''' range. A text starting with "=" becomes a formula unless the number format is text (@).</summary>
     Public Property Value(Optional ByVal RangeValueDataType As Object = Nothing) As Object
@@ -340,17 +322,6 @@ Public Class Range
                     c.Value = If(TypeOf v Is String AndAlso CStr(v) = "", Nothing, v)
                 End If
             Next
-        End Set
-    End Property
-
-    Public Property Formula As Object
-        Get
-            Dim c = Top()
-            If c Is Nothing Then Return ""
-            Return If(c.Formula, Text)
-        End Get
-        Set(ByVal v As Object)
-            Value = v
         End Set
     End Property
 
@@ -665,14 +636,6 @@ Public Class Range
 
     Public Function Activate() As Object
         Return [Select]()
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Dim list As New List(Of Range)
-        For i As Integer = 1 To Count
-            list.Add(CType(Item(i), Range))
-        Next
-        Return list.GetEnumerator()
     End Function
 End Class
 
