@@ -123,9 +123,10 @@ Public Class ExcelSide
         Return True
     End Function
 
-    ''' <summary>Each open book: its sheets with their visibility, the cells with a value or a
-    ''' colour, the text boxes, comments and charts with their texts.</summary>
+    ''' <summary>The status bar text; each open book: its sheets with their visibility, the cells
+    ''' with a value or a colour, the text boxes, comments and charts with their texts.</summary>
     Private Sub Print()
+        If TypeOf App.StatusBar Is String Then Console.WriteLine("status bar: " & CStr(App.StatusBar))
         For Each b As Workbook In App.Workbooks
             Console.WriteLine("book " & b.Name & If(b Is App.ActiveWorkbook, " (active)", "") & " [" & b.Windows(1).WindowState.ToString() & "] " & b.FullName)
             For Each o As Object In b.Sheets
