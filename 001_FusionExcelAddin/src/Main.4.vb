@@ -141,7 +141,7 @@ OpenRetry:
         End If
 
         'Now we have the workbooks, do the processing
-        If Not IsDocumentReady() Then
+        If IsBusy() Then
             'open in progress, exit
             Exit Sub
         End If
@@ -185,7 +185,7 @@ OpenRetry:
         End If
 
         'Now we have the workbooks, do the processing
-        If Not IsDocumentReady() Then
+        If IsBusy() Then
             'open in progress, exit
             Exit Sub
         End If

@@ -32,6 +32,7 @@ Partial Public Module Main
             chartName = fusBook.Sheets(FusionRefSheet).Range("A1").value()
 
             fusBook.Sheets(sheetName).Activate()
+            Util.CurSheet = fusBook.ActiveSheet
             ' A sheet with embedded charts is searched by chart name. Otherwise sheetName is taken
             ' to be a chart sheet.
             If Util.CurSheet.ChartObjects.count > 0 Then
@@ -137,7 +138,7 @@ Partial Public Module Main
         If (Not Util.isSet()) Then
             If Not SetDocs(False) Then Exit Sub
         End If
-        If (Not DocumentManagement.IsDocumentReady) Then Exit Sub
+        If IsBusy() Then Exit Sub
         SetBusy()
         fusBook.Activate()
 

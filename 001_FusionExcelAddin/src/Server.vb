@@ -8,6 +8,8 @@ Public Module Server
 
     Public Function GetFusionServerNoCreate() As Object
         On Error Resume Next
+        ' A failed lookup must not leave the server found last time.
+        FusionServer = Nothing
         ' Errors are suppressed. A failed lookup of the running server leaves an error number
         ' (429 or another) and falls back to a new instance, so callers must test the result.
         FusionServer = GetObject(vbNullString, FusionServerName)

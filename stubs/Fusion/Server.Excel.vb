@@ -33,7 +33,7 @@ Partial Public Class Server
         Reset()
         OpenKind = -1 : OpenSource = "" : OpenTarget = "" : OpenMapping = "" : OpenBook = ""
         SkipHidden = False : SideBySide = True : Lcid = 1033 : CleanSuffix = "_clean"
-        BatchFile = "" : BatchSaveAs = ""
+        BatchFile = "" : BatchSaveAs = "" : PretranslateMin = 70
     End Sub
 
     ' ---- called by the add-in ----
@@ -66,18 +66,25 @@ Partial Public Class Server
         Record("ProcessCell", source, openType, ctl)
         isCancel = False
         If ctl <> 2 Then Return
-        Dim score As Integer
-        Dim found As String = Lookup(source, score)
-        mapping = If(score = 100, MappingOf(source), "")
-        If found = "" Then found = If(openType = 1, String.Join(vbLf, ChartLines(source)), source)
+        Dim found As String
+        If openType = 1 Then
+            found = String.Join(vbLf, ChartLines(source).Select(Function(l) Pretranslation(l)))
+        Else
+            found = Pretranslation(source)
+        End If
+        mapping = MappingOf(If(openType = 1, ChartLines(source).FirstOrDefault(Function(l) l <> ""), source))
         translation = If(openType >= 2, TBoxHead & Replace(found, vbLf, "<br>") & TBoxTail, found)
     End Sub
 
-    ''' <summary>Cleanup step: Fusion learns the final pair.</summary>
+    ''' <summary>Cleanup step: Fusion learns the final pairs (a chart's texts one by one).</summary>
     Public Sub CleanupCell(ByVal cur As Object, ByVal tot As Object, ByVal openType As Integer, ByVal source As String,
                            ByVal target As String, ByVal mapping As String, ByRef canClean As Boolean, ByRef isCancel As Boolean)
         Record("CleanupCell", source, target, mapping, openType)
-        If Not String.IsNullOrEmpty(target) Then Store(source, target)
+        Dim sources As String() = If(openType = 1, ChartLines(source), {source})
+        Dim targets As String() = If(openType = 1, ChartLines(target), {target})
+        For i As Integer = 0 To Math.Min(sources.Length, targets.Length) - 1
+            If Not String.IsNullOrEmpty(targets(i)) AndAlso targets(i) <> sources(i) Then Store(sources(i), targets(i))
+        Next
         canClean = True
         isCancel = False
     End Sub
@@ -168,8 +175,15 @@ Partial Public Class Server
                 End If
             Next
             result = String.Join(vbLf, lines)
+            ' Fusion keeps each text of the chart as its own unit.
+            Dim sources As String() = ChartLines(source)
+            For i As Integer = 0 To sources.Length - 1
+                Store(sources(i), lines(i))
+            Next
+            source = sources.FirstOrDefault(Function(l) l <> "")
+        Else
+            Store(source, result)
         End If
-        Store(source, result)
         Dim mapping As String = MappingOf(source)
         OpenKind = -1
         Select Case kind
@@ -202,6 +216,17 @@ Partial Public Class Server
 
     ' ---- helpers ----
 
+    ''' <summary>Lowest match score a pretranslation takes from the memory.</summary>
+    Public Shared PretranslateMin As Integer = 70
+
+    ''' <summary>The memory's translation of a text for pretranslation; without a good enough
+    ''' match, the text itself.</summary>
+    Private Shared Function Pretranslation(ByVal source As String) As String
+        Dim score As Integer
+        Dim found As String = Lookup(source, score)
+        Return If(score >= PretranslateMin, found, source)
+    End Function
+
     ''' <summary>The mapping Fusion keeps for a stored source: its unit number in the memory.</summary>
     Public Shared Function MappingOf(ByVal source As String) As String
         Dim i As Integer = Memory.Keys.ToList().IndexOf(If(source, ""))
@@ -219,7 +244,7 @@ Partial Public Class Server
     Private Shared Sub StartBatch(ByVal fileName As String)
         BatchFile = fileName
         BatchSaveAs = IO.Path.Combine(IO.Path.GetDirectoryName(fileName),
-                                      IO.Path.GetFileNameWithoutExtension(fileName) & CleanSuffix & IO.Path.GetExtension(fileName))
+                                      IO.Path.GetFileNameWithoutExtension(fileName).Replace("_(Fusion)", "") & CleanSuffix & IO.Path.GetExtension(fileName))
     End Sub
 
 End Class
