@@ -1378,7 +1378,7 @@ LStr:
             If TypeOf CurSheet Is Worksheet Then
                 refSheet = TypeName(CurSelection)
                 If refSheet = "Range" Then
-                    address = CurCell.Address()
+                    address = CurSelection.Address()
                     sheetName = CurSheet.Name
                     openType = 0
                 ElseIf refSheet = "ChartObject" Or refSheet = "ChartArea" Or _
@@ -1392,8 +1392,8 @@ LStr:
                     sheetName = CurSheet.Name
                     openType = 1
                 ElseIf refSheet = "TextBox" Then
-                    address = CurCell.Address()
-                    sheetName = CurSelection.name
+                    address = CurSelection.name
+                    sheetName = CurSheet.Name
                     If CurSelection.ShapeRange(1).Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
                         openType = 2
                     ElseIf CurSelection.ShapeRange.Type = Microsoft.Office.Core.MsoShapeType.msoComment Then
