@@ -1,0 +1,224 @@
+' One test per Excel job (X1-X20 in shared/JOBS.md), through the add-in as the host loads it.
+Imports Microsoft.Office.Interop.Excel
+
+Public Class JobTests
+
+    Private Const Cells As String = "set A1 Hello world|set A2 Good morning|set B1 Second column"
+
+    Private Shared Sub StartPair(ByVal ParamArray more() As String)
+        XL.Start(True, Cells.Split("|"c).Concat(more).ToArray())
+    End Sub
+
+    <Fact> Public Sub X01_OpenWorkbookForTranslation()
+        StartPair()
+        Dim copy As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_(Fusion).xlsx")
+        Assert.True(IO.File.Exists(copy))
+        Dim fb As Workbook = Wb("book_(Fusion).xlsx")
+        Assert.Equal(XlSheetVisibility.xlSheetVeryHidden, CType(fb.Sheets("FusionRefSheet"), Worksheet).Visible)
+        Assert.Equal(XlSheetVisibility.xlSheetVeryHidden, CType(fb.Sheets("FusionRefSheet1"), Worksheet).Visible)
+        Assert.Equal("Hello world", Text(Fus(), "A1"))
+        Assert.Contains("FusionRefSheet1", IO.File.ReadAllText(copy))
+    End Sub
+
+    <Fact> Public Sub X02_OpenSelectedCell()
+        StartPair()
+        Run("select A1")
+        Assert.True(Addin.PressShortcut("Alt+Home"))
+        Assert.Equal({"OpenCell(Hello world|Hello world||book.xlsx|0)"}, Calls("OpenCell"))
+        Assert.Equal(40, CInt(Ori().Range("A1").Interior.ColorIndex))
+        Assert.Equal(40, CInt(Fus().Range("A1").Interior.ColorIndex))
+        Assert.Equal("$A$1", Ref("A1"))
+    End Sub
+
+    <Fact> Public Sub X03_OpenSelectedChart()
+        StartPair("add chart D5 Sales|North|South")
+        Run("select chart Chart 1")
+        Assert.True(Addin.Click("Open Selection"))
+        Dim lines As String = """Sales""" & vbLf & String.Concat(Enumerable.Repeat("""""" & vbLf, 6)) & """North""" & vbLf & """South""" & vbLf
+        Assert.Equal({"OpenCell(" & lines & "|" & lines & "||book.xlsx|1)"}, Calls("OpenCell"))
+        Assert.Equal("Chart 1", Ref("A1"))
+    End Sub
+
+    <Fact> Public Sub X04_OpenSelectedTextBoxAndComment()
+        StartPair("add textbox D1 Text box words", "add comment B3 A comment here")
+        Run("select shape TextBox 1")
+        Assert.True(Addin.Click("Open Selection"))
+        Fusion.Server.Translate("Boîte")
+        Run("select shape Comment 2")
+        Assert.True(Addin.Click("Open Selection"))
+        Assert.Equal({"OpenCell(Text box words|Text box words||book.xlsx|2)", "OpenCell(A comment here|A comment here||book.xlsx|3)"}, Calls("OpenCell"))
+    End Sub
+
+    <Fact> Public Sub X05_CloseCellWithTranslationOpensNext()
+        StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Translate("Bonjour le monde", "down")
+        Assert.Equal("Bonjour le monde", Text(Fus(), "A1"))
+        Assert.Equal("Hello world", Text(Ori(), "A1"))
+        Assert.Equal("TU1", Text(CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet), "A1"))
+        Assert.Equal("OpenCell(Good morning|Good morning||book.xlsx|0)", Calls("OpenCell").Last())
+        Assert.Equal("$A$2", Ref("A1"))
+        Assert.Equal(-4142, CInt(Fus().Range("A1").Interior.ColorIndex))
+    End Sub
+
+    <Fact> Public Sub X06_CloseChartWithTranslation()
+        StartPair("add chart D5 Sales|North|South")
+        Run("select chart Chart 1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Translate("Ventes" & vbLf & "Nord" & vbLf & "Sud")
+        Dim ch As Chart = Chart(Fus())
+        Assert.Equal("Ventes", ch.ChartTitle.Text)
+        Assert.Equal({"Nord", "Sud"}, CType(ch.SeriesCollection(), SeriesCollection).Cast(Of Series)().Select(Function(s) s.Name))
+        Assert.Equal("Sales", Chart(Ori()).ChartTitle.Text)
+        Assert.Equal("", Ref("A1"))
+    End Sub
+
+    <Fact> Public Sub X07_CloseTextBoxWithHtml()
+        StartPair("add textbox D1 Text box words")
+        Run("select shape TextBox 1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Translate("<B>Boîte</B> de" & vbLf & "texte")
+        Dim box As TextBox = Shape(Fus(), "TextBox 1")
+        Assert.Equal("Boîte de" & vbLf & "texte", box.Text)
+        Assert.Equal("Bold", box.Characters(1, 5).Font.FontStyle)
+        Assert.Equal("Regular", box.Characters(7, 2).Font.FontStyle)
+        Assert.Equal("TU1", CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet).Shapes.Item("TextBox 1_TBoxMapping").TextFrame.Characters().Text)
+    End Sub
+
+    <Fact> Public Sub X08_CloseManually()
+        StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Assert.True(Addin.PressShortcut("Alt+End"))
+        Assert.Single(Calls("CloseCell"))
+        Assert.Equal("", Ref("A1"))
+        Assert.Equal("$A$1", Ref("D1"))
+        Assert.Equal(-4142, CInt(Ori().Range("A1").Interior.ColorIndex))
+        Assert.Single(Calls("OpenCell"))
+    End Sub
+
+    <Fact> Public Sub X09_OpenNextCellFromFusion()
+        StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.NextCell("right")
+        Assert.Equal("OpenCell(Second column|Second column||book.xlsx|0)", Calls("OpenCell").Last())
+        Assert.Equal("$B$1", Ref("A1"))
+        Assert.Equal(-4142, CInt(Fus().Range("A1").Interior.ColorIndex))
+    End Sub
+
+    <Fact> Public Sub X10_RestoreSource()
+        StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Fus().Range("A1").Value = "Changed"
+        Assert.True(Addin.PressShortcut("Alt+Delete"))
+        Assert.Equal("Hello world", Text(Fus(), "A1"))
+        Assert.Equal("", Ref("A1"))
+    End Sub
+
+    <Fact> Public Sub X11_Analyse()
+        XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words"}).ToArray())
+        Assert.True(Addin.Click("Analyse"))
+        Assert.Equal({"AnalyseXL(" & Book & ")"}, Calls("AnalyseXL"))
+        Assert.Equal({"ProcessCell(Hello world|0|1)", "ProcessCell(Good morning|0|1)", "ProcessCell(Second column|0|1)", "ProcessCell(Text box words|2|1)"}, Calls("ProcessCell"))
+        Assert.Equal({"ProcessComplete(1|True|0|)"}, Calls("ProcessComplete"))
+        Assert.Equal(1, Wb("book.xlsx").Sheets.Count)
+    End Sub
+
+    <Fact> Public Sub X12_Pretranslate()
+        XL.Start(False, Cells.Split("|"c).Concat({"add chart D5 Sales|North|South"}).ToArray())
+        Fusion.Server.Store("Hello world", "Bonjour le monde")
+        Fusion.Server.Store("Sales", "Ventes")
+        Assert.True(Addin.Click("Pretranslate"))
+        Assert.Equal("Bonjour le monde", Text(Fus(), "A1"))
+        Assert.Equal("Good morning", Text(Fus(), "A2"))
+        Assert.Equal("Ventes", Chart(Fus()).ChartTitle.Text)
+        Assert.Equal("Hello world", Text(Ori(), "A1"))
+        Assert.Contains("Bonjour le monde", IO.File.ReadAllText(IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_(Fusion).xlsx")))
+        Assert.Equal({"ProcessComplete(2|True|0|)"}, Calls("ProcessComplete"))
+    End Sub
+
+    <Fact> Public Sub X13_Cleanup()
+        StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Translate("Bonjour le monde", "")
+        Fusion.Server.Memory.Clear()
+        Run("activate book.xlsx")
+        Assert.True(Addin.Click("Cleanup"))
+        Dim clean As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_clean.xlsx")
+        Assert.True(IO.File.Exists(clean))
+        Assert.DoesNotContain("FusionRefSheet", IO.File.ReadAllText(clean))
+        Assert.Contains("Bonjour le monde", IO.File.ReadAllText(clean))
+        Assert.Equal("Bonjour le monde", Fusion.Server.Memory("Hello world"))
+        Assert.Contains("CleanupCell(Hello world|Bonjour le monde|TU1|0)", Calls("CleanupCell"))
+        Assert.Equal({"ProcessComplete(3|True|0|)"}, Calls("ProcessComplete"))
+    End Sub
+
+    <Fact> Public Sub X14_DisplayBookPair()
+        StartPair()
+        Wb("book.xlsx").Windows(1).WindowState = XlWindowState.xlMinimized
+        Wb("book_(Fusion).xlsx").Windows(1).WindowState = XlWindowState.xlMinimized
+        Assert.True(Addin.PressShortcut("Alt+Y"))
+        Assert.Equal(XlWindowState.xlNormal, Wb("book.xlsx").Windows(1).WindowState)
+        Assert.Equal(XlWindowState.xlNormal, Wb("book_(Fusion).xlsx").Windows(1).WindowState)
+        Assert.Same(Wb("book_(Fusion).xlsx"), Side.App.ActiveWorkbook)
+    End Sub
+
+    <Fact> Public Sub X15_WordCount()
+        XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words", "add comment B3 A comment here", "add chart D5 Sales|North|South"}).ToArray())
+        Assert.True(Addin.Click("Word Count"))
+        Assert.Equal({"CountWords(book.xlsx|1)"}, Calls("CountWords"))
+        Dim counts As List(Of String) = Calls("SetCountWord")
+        Assert.Equal("SetCountWord(Words in cells|6|1)", counts(0))
+        Assert.Equal("SetCountWord(Words in charts|3|1)", counts(2))
+        Assert.Equal("SetCountWord(Words in textboxes|3|1)", counts(4))
+        Assert.Equal("SetCountWord(Words in comments|3|1)", counts(6))
+        Assert.Equal("SetCountWord(Total Words|16|1)", counts(10))
+    End Sub
+
+    <Fact> Public Sub X16_ClearMappingInfo()
+        StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Translate("Bonjour", "")
+        Dim companion As Worksheet = CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet)
+        Assert.Equal("TU1", Text(companion, "A1"))
+        Run("select A1")
+        Assert.True(Addin.Click("Clear Mapping Info"))
+        Assert.Equal("", Text(companion, "A1"))
+        Assert.Equal("Bonjour", Text(Fus(), "A1"))
+    End Sub
+
+    <Fact> Public Sub X17_Companion()
+        StartPair()
+        Assert.True(Addin.PressShortcut("Alt+Shift+O"))
+        Assert.Equal({"Companion()"}, Calls("Companion"))
+    End Sub
+
+    <Fact> Public Sub X18_ProfileOptions()
+        XL.Start(False)
+        Assert.True(Addin.Click("Profile Options"))
+        Assert.Equal({"Preferences(1)"}, Calls("Preferences"))
+    End Sub
+
+    <Fact> Public Sub X19_SaveAsText()
+        XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words"}).ToArray())
+        Dim txt As String = IO.Path.ChangeExtension(Book, ".txt")
+        Assert.True(Fusion.Server.SaveAsText(Book, txt, False))
+        Assert.Equal({&HFF, &HFE}, IO.File.ReadAllBytes(txt).Take(2).Select(Function(b) CInt(b)))
+        Assert.Equal({"Hello world", "Second column", "Good morning", "Text box words"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
+    End Sub
+
+    <Fact> Public Sub X20_ClosingABookDropsThePair()
+        StartPair()
+        Run("close book.xlsx")
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Assert.Empty(Calls("OpenCell"))
+        Assert.Contains(Kit.Shown, Function(s) s.StartsWith("The target workbook has been closed."))
+    End Sub
+
+End Class
