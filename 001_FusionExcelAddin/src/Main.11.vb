@@ -6,9 +6,6 @@ Imports System.Windows.Forms
 
 Partial Module Main
 
-
-
-
     ''' <summary>
     ''' Returns the linked text for the location recorded on the reference sheet. Any other openType
     ''' returns "".
