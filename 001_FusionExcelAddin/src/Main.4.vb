@@ -10,8 +10,6 @@ Partial Public Module Main
     'Whether we are opening a TextBox or a regular cell
 
 #Region "DLL Declarations"
-    Declare Function GetActiveWindow Lib "user32" () As IntPtr
-    Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
 
 #End Region
@@ -143,7 +141,7 @@ OpenRetry:
         End If
 
         'Now we have the workbooks, do the processing
-        If Not IsDocumentReady() Then
+        If IsBusy() Then
             'open in progress, exit
             Exit Sub
         End If
@@ -187,7 +185,7 @@ OpenRetry:
         End If
 
         'Now we have the workbooks, do the processing
-        If Not IsDocumentReady() Then
+        If IsBusy() Then
             'open in progress, exit
             Exit Sub
         End If

@@ -72,7 +72,7 @@ Public Module Util
         WindowCtr -= 1
         If WindowCtr = 0 Then
             If Not CurWindow Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurWindow)
+                ReleaseObject(CurWindow)
                 CurWindow = Nothing
             End If
         End If
@@ -91,7 +91,7 @@ Public Module Util
         SheetCtr -= 1
         If SheetCtr = 0 Then
             If Not CurSheet Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurSheet)
+                ReleaseObject(CurSheet)
                 CurSheet = Nothing
             End If
         End If
@@ -110,7 +110,7 @@ Public Module Util
         CellCtr -= 1
         If CellCtr = 0 Then
             If Not CurCell Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurCell)
+                ReleaseObject(CurCell)
                 CurCell = Nothing
             End If
         End If
@@ -129,7 +129,7 @@ Public Module Util
         BookCtr -= 1
         If BookCtr = 0 Then
             If Not CurBook Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurBook)
+                ReleaseObject(CurBook)
                 CurBook = Nothing
             End If
         End If
@@ -148,7 +148,7 @@ Public Module Util
         SelCtr -= 1
         If SelCtr = 0 Then
             If Not CurSelection Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurSelection)
+                ReleaseObject(CurSelection)
                 CurSelection = Nothing
             End If
         End If
@@ -167,7 +167,7 @@ Public Module Util
         ChartCtr -= 1
         If ChartCtr = 0 Then
             If Not CurChart Is Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurChart)
+                ReleaseObject(CurChart)
                 CurChart = Nothing
             End If
         End If
@@ -179,7 +179,7 @@ Public Module Util
     ''' </summary>
     Public Sub ReleaseObject(ByVal aObj As Object)
         If Not aObj Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(aObj)
+            If System.Runtime.InteropServices.Marshal.IsComObject(aObj) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(aObj)
             aObj = Nothing
         End If
     End Sub
@@ -771,8 +771,8 @@ L0:
             LastRow = rRange.Row
         Catch ex As Exception
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rRange)
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(rCells)
+            ReleaseObject(rRange)
+            ReleaseObject(rCells)
         End Try
     End Sub
     ''' <summary>
@@ -1378,7 +1378,7 @@ LStr:
             If TypeOf CurSheet Is Worksheet Then
                 refSheet = TypeName(CurSelection)
                 If refSheet = "Range" Then
-                    address = CurCell.Address()
+                    address = CurSelection.Address()
                     sheetName = CurSheet.Name
                     openType = 0
                 ElseIf refSheet = "ChartObject" Or refSheet = "ChartArea" Or _
@@ -1392,8 +1392,8 @@ LStr:
                     sheetName = CurSheet.Name
                     openType = 1
                 ElseIf refSheet = "TextBox" Then
-                    address = CurCell.Address()
-                    sheetName = CurSelection.name
+                    address = CurSelection.name
+                    sheetName = CurSheet.Name
                     If CurSelection.ShapeRange(1).Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
                         openType = 2
                     ElseIf CurSelection.ShapeRange.Type = Microsoft.Office.Core.MsoShapeType.msoComment Then
