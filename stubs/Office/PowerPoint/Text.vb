@@ -90,7 +90,7 @@ Friend Class TextBody
             ElseIf e <= a Then
             ElseIf s >= a + dl Then
                 r.St = s + n - dl
-            ElseIf s < a AndAlso e > a + dl Then
+            ElseIf s <= a AndAlso e >= a + dl Then
                 r.Ln += n - dl
             ElseIf s < a Then
                 r.Ln = a - s
