@@ -85,6 +85,7 @@ Public Class PowerPointSide
             Case "save"
                 app.ActivePresentation.Save()
             Case "close"
+                app.Presentations(arg).Windows(1).Activate()
                 app.Presentations(arg).Close()
             Case "print"
                 For Each p In app.Presentations

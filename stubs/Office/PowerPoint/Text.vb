@@ -243,10 +243,12 @@ Public Class TextRange
         Return Pick(4, Start, Length)
     End Function
 
-    ''' <summary>The first match after character After of the range, or Nothing.</summary>
+    ''' <summary>The first match after character After of the range. As from version 12, a search
+    ''' that finds nothing gives an empty range (at the start), which the add-in tests for.</summary>
     Public Function Find(ByVal FindWhat As String, Optional ByVal After As Integer = 0, Optional ByVal MatchCase As MsoTriState = MsoTriState.msoFalse, Optional ByVal WholeWords As MsoTriState = MsoTriState.msoFalse) As TextRange
         Dim t As String = Text
-        If String.IsNullOrEmpty(FindWhat) Then Return Nothing
+        Dim none As New TextRange(Frame, St, 0)
+        If String.IsNullOrEmpty(FindWhat) Then Return none
         Dim from As Integer = Math.Max(0, After)
         Dim cmp As StringComparison = If(CBool(MatchCase), StringComparison.Ordinal, StringComparison.OrdinalIgnoreCase)
         While from <= t.Length - FindWhat.Length
@@ -258,13 +260,14 @@ Public Class TextRange
             End If
             from = p + 1
         End While
-        Return Nothing
+        Return none
     End Function
 
     ''' <summary>Replaces the first match after character After; returns the new text, or Nothing.</summary>
     Public Function Replace(ByVal FindWhat As String, ByVal ReplaceWhat As String, Optional ByVal After As Integer = 0, Optional ByVal MatchCase As MsoTriState = MsoTriState.msoFalse, Optional ByVal WholeWords As MsoTriState = MsoTriState.msoFalse) As TextRange
         Dim found As TextRange = Find(FindWhat, After, MatchCase, WholeWords)
-        If found IsNot Nothing Then found.Text = ReplaceWhat
+        If found.Length = 0 Then Return Nothing
+        found.Text = ReplaceWhat
         Return found
     End Function
 
