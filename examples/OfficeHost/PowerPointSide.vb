@@ -24,8 +24,8 @@ Public Class PowerPointSide
                    "addslide | slide <n> [notes]   add a slide / show slide n (its notes page)" & vbLf &
                    "addbox <text> | notes <text>   a text box on this slide / this slide's notes" & vbLf &
                    "addtable <rows> <cols> <a|b|…>  a table; a cell text < or ^ merges it left or up" & vbLf &
-                   "group <shape> <shape> …          group shapes of this slide" & vbLf &
-                   "select <shape> [start length]  a shape (name or number; notes; group/item; table/row,col) or text in it" & vbLf &
+                   "group <n> <n> …      group shapes (numbers or names) of this slide" & vbLf &
+                   "select <shape> [start length]  a shape (name or number, notes, group/item, table/row,col) or text in it" & vbLf &
                    "type <text>          replace the selected text" & vbLf &
                    "translate <text>     the translator closes Fusion's open segment with <text>" & vbLf &
                    "activate|close <name>, save, print"
@@ -71,7 +71,7 @@ Public Class PowerPointSide
                 Next
                 Console.WriteLine(s.Name)
             Case "group"
-                Console.WriteLine(CurrentSlide().Shapes.Range(arg.Split(" "c)).Group().Name)
+                Console.WriteLine(CurrentSlide().Shapes.Range(arg.Split(" "c).Select(Function(k) If(IsNumeric(k), CObj(CInt(k)), k)).ToArray()).Group().Name)
             Case "select"
                 SelectShape(arg)
             Case "type"
@@ -112,7 +112,6 @@ Public Class PowerPointSide
         Dim s As Microsoft.Office.Interop.PowerPoint.Shape
         Dim cell As Microsoft.Office.Interop.PowerPoint.Cell = Nothing
         If path(0) = "notes" Then
-            w.ViewType = Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNotesPage
             s = CurrentSlide().NotesPage(1).Shapes.Placeholders(2)
         Else
             s = CurrentSlide().Shapes(key)

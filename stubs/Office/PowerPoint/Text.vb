@@ -56,6 +56,7 @@ Friend Class TextBody
     Private Shared ReadOnly Plain As New CharFormat
 
     Public Sub Track(ByVal r As TextRange)
+        If live.Count >= 4096 AndAlso live.Count Mod 4096 = 0 Then live.RemoveAll(Function(w) Not w.IsAlive)
         live.Add(New WeakReference(r))
     End Sub
 
