@@ -53,9 +53,11 @@ Public Class AddinModule
     End Sub
 
     Private Sub mbDisableSC_Click(ByVal sender As Object) Handles mbDisableSC.Click
+        HandleShortcuts = False
     End Sub
 
     Private Sub mbActivateSC_Click(ByVal sender As Object) Handles mbActivateSC.Click
+        HandleShortcuts = True
     End Sub
 
     Private Sub mbCleanup_Click(ByVal sender As Object) Handles mbCleanup.Click
@@ -268,9 +270,11 @@ Public Class AddinModule
     End Sub
 
     Private Sub rbActivateSC_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles rbActivateSC.OnClick
+        HandleShortcuts = True
     End Sub
 
     Private Sub rbDisableSC_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles rbDisableSC.OnClick
+        HandleShortcuts = False
     End Sub
 
     Private Sub rbRestoreShape_OnClick(ByVal sender As Object, ByVal control As AddinExpress.MSO.IRibbonControl, ByVal pressed As Boolean) Handles rbRestoreShape.OnClick
@@ -370,17 +374,17 @@ Public Class AddinModule
                         isSet = False
                         ' Releasing the wrapper and then setting the field to Nothing keeps later
                         ' code from calling through a released COM object.
-                        Runtime.InteropServices.Marshal.ReleaseComObject(sourcePP)
+                        ReleaseObject(sourcePP)
                         sourcePP = Nothing
                     ElseIf (StrComp(activePP.FullName, targetPP.FullName, CompareMethod.Text) = 0) Then
                         isSet = False
-                        Runtime.InteropServices.Marshal.ReleaseComObject(targetPP)
+                        ReleaseObject(targetPP)
                         targetPP = Nothing
                     End If
                 Finally
                     ' activePP is a new reference taken in this handler. Releasing it in Finally
                     ' frees it even when reading FullName throws.
-                    Runtime.InteropServices.Marshal.ReleaseComObject(activePP)
+                    ReleaseObject(activePP)
                 End Try
             End If
         End If

@@ -44,7 +44,7 @@ Module Import
             End If
         Finally
             ' The collection wrapper is released even if Open throws.
-            Marshal.ReleaseComObject(presentationList)
+            ReleaseObject(presentationList)
         End Try
 
         ' The target file is overwritten and written as UTF-16 (Encoding.Unicode). The writer is
@@ -194,7 +194,7 @@ Module Import
             runningSlideText.Close()
             ' The wrapper is released on both the success and failure paths, after any Close
             ' above.
-            Marshal.ReleaseComObject(sourcePP)
+            ReleaseObject(sourcePP)
         End Try
         ' False means an exception happened during the export; True means every slide was
         ' processed.

@@ -31,7 +31,9 @@ Module Main
     ''' <summary>
     ''' The returned handle is passed with each server request below.
     ''' </summary>
-    Public Declare Function GetActiveWindow Lib "user32" () As Integer
+    Public Function GetActiveWindow() As Integer
+        Return If(System.Windows.Forms.Form.ActiveForm Is Nothing, 0, System.Windows.Forms.Form.ActiveForm.Handle.ToInt32())
+    End Function
     Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     Public Const FusionSuffix As String = "_(FusionTranslation)"
@@ -293,7 +295,7 @@ Module Main
         Finally
             ' This runs even after the Exit Sub calls above, so the collection is released on
             ' every path.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oPresentations)
+            ReleaseObject(oPresentations)
         End Try
 
         Call GetSourceLanguage()
@@ -324,7 +326,7 @@ Module Main
         Try
             targetPP = oPresentations.Open(pairName, MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(oPresentations)
+            ReleaseObject(oPresentations)
         End Try
         ' A fresh copy starts with no table cell recorded.
         targetPP.Tags.Add(tagCurRow, -1)
@@ -1302,8 +1304,8 @@ exitGetShapeIndex:
             Call ReleaseSelection()
             Call ReleaseWindow()
 
-            If Not (curShapeRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(curShapeRng)
-            If Not (curSlideRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(curSlideRng)
+            If Not (curShapeRng Is Nothing) Then ReleaseObject(curShapeRng)
+            If Not (curSlideRng Is Nothing) Then ReleaseObject(curSlideRng)
         End Try
     End Sub
 
@@ -1372,7 +1374,7 @@ exitGetShapeIndex:
         Catch
             Exit Sub
         Finally
-            If Not (curTable Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(curTable)
+            If Not (curTable Is Nothing) Then ReleaseObject(curTable)
             Call ReleaseSelection()
             Call ReleaseWindow()
         End Try
@@ -1452,8 +1454,8 @@ trythis:
 
             shapeFound = False
         Finally
-            If Not (cellRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(cellRng)
-            If Not (oldCellRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oldCellRng)
+            If Not (cellRng Is Nothing) Then ReleaseObject(cellRng)
+            If Not (oldCellRng Is Nothing) Then ReleaseObject(oldCellRng)
         End Try
 
 ' The GoTo leaves the Try block, so the Finally block runs before the value is returned.
@@ -1539,8 +1541,8 @@ trythis:
             iCol = 0
             shapeFound = False
         Finally
-            If Not (cellRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(cellRng)
-            If Not (oldCellRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oldCellRng)
+            If Not (cellRng Is Nothing) Then ReleaseObject(cellRng)
+            If Not (oldCellRng Is Nothing) Then ReleaseObject(oldCellRng)
         End Try
 
 returnGetPrevValidTableShape:
@@ -1742,8 +1744,8 @@ returnGetPrevValidTableShape:
                 Call ReleaseWindow()
             End Try
         Finally
-            If Not (sourceTextRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(sourceTextRng)
-            If Not (targetTextRng Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(targetTextRng)
+            If Not (sourceTextRng Is Nothing) Then ReleaseObject(sourceTextRng)
+            If Not (targetTextRng Is Nothing) Then ReleaseObject(targetTextRng)
         End Try
     End Sub
 
@@ -1931,7 +1933,7 @@ returnGetPrevValidTableShape:
 
         ' This must run while the Cur tags still describe the open segment. ReplaceRefs clears
         ' them at the end.
-        Call UpdateSourceIndexes(curSenIdx, nbrSent, nbrSentences, senScore)
+        Call UpdateSourceIndexes(curSenIdx, nbrSent, nbrSentences, senScore, False)
 
         targetPP.Windows(1).View.GotoSlide(curSlideTargetRng.SlideIndex)
         curShapeTargetRng.Select(MsoTriState.msoTrue)
@@ -3454,7 +3456,7 @@ LoopOutside1:
 
             FusionServer.AnalysePP(activeDoc.FullName, GetActiveWindow())
         Finally
-            If Not (activeDoc Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(activeDoc)
+            If Not (activeDoc Is Nothing) Then ReleaseObject(activeDoc)
         End Try
     End Sub
 
@@ -3509,7 +3511,7 @@ LoopOutside1:
             FusionServer.PreTranslatePP(activeDoc.FullName, GetActiveWindow())
         Finally
             tempBool = Not (activeDoc Is Nothing)
-            If tempBool Then System.Runtime.InteropServices.Marshal.ReleaseComObject(activeDoc)
+            If tempBool Then ReleaseObject(activeDoc)
         End Try
     End Sub
 
@@ -3546,7 +3548,7 @@ LoopOutside1:
             FusionServer.CleanupPP(activeDoc, GetActiveWindow())
         Finally
             tempBool = Not (activeDoc Is Nothing)
-            If tempBool Then System.Runtime.InteropServices.Marshal.ReleaseComObject(activeDoc)
+            If tempBool Then ReleaseObject(activeDoc)
         End Try
     End Sub
 
@@ -3613,7 +3615,7 @@ LoopOutside1:
                     End If
                 End If
             Finally
-                If Not (selection Is Nothing) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(selection)
+                If Not (selection Is Nothing) Then ReleaseObject(selection)
             End Try
         Finally
             Call SetReady()

@@ -1405,13 +1405,13 @@ err1:
             prevRng = GetSentence(GetTargetShapeByID(slIdx, shIdx).TextFrame.TextRange, prevTgtGrStart - 1)
             If Not prevRng Is Nothing Then
                 prevRng.Characters(2, 0).Select()
-                Marshal.ReleaseComObject(prevRng)
+                ReleaseObject(prevRng)
             End If
         Else
             prevRng = GetTargetShapeByID(slIdx, shIdx).TextFrame.TextRange
             If Not prevRng Is Nothing Then
                 prevRng.Characters(1, 0).Select()
-                Marshal.ReleaseComObject(prevRng)
+                ReleaseObject(prevRng)
             End If
         End If
     End Sub

@@ -50,7 +50,7 @@ Module Server
         End If
 
         ' tell the user to start fusion.
-        If Silent = False Then MsgBox("Fusion is not runnning!" & vbCrLf & "Launch Fusion from your start menu or the desktop shortcut.", MsgBoxStyle.Exclamation, caption:="Fusion Information Message")
+        If Silent = False Then MsgBox("Fusion is not runnning!" & vbCrLf & "Launch Fusion from your start menu or the desktop shortcut.", MsgBoxStyle.Exclamation, Title:="Fusion Information Message")
 
 gtExitFunction:
         Return IsRunning

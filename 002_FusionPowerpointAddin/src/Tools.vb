@@ -270,7 +270,7 @@ Module Tools
                 Finally
                     If Not PresentationLocal Is Nothing Then
                         ' The reference taken from Presentations is released even if Close fails.
-                        Runtime.InteropServices.Marshal.ReleaseComObject(PresentationLocal)
+                        ReleaseObject(PresentationLocal)
                     End If
                 End Try
             End If

@@ -70,7 +70,7 @@ Module Utils
         WindowCtr -= 1
         If WindowCtr = 0 Then
             If CurWindow IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurWindow)
+                ReleaseObject(CurWindow)
                 CurWindow = Nothing
             End If
         End If
@@ -96,7 +96,7 @@ Module Utils
         SelCtr -= 1
         If SelCtr = 0 Then
             If CurSel IsNot Nothing Then
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(CurSel)
+                ReleaseObject(CurSel)
                 CurSel = Nothing
             End If
         End If
@@ -104,7 +104,7 @@ Module Utils
 
     Sub ReleaseObject(ByRef myObj As Object)
         If myObj IsNot Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(myObj)
+            If System.Runtime.InteropServices.Marshal.IsComObject(myObj) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(myObj)
             myObj = Nothing
         End If
     End Sub
@@ -175,11 +175,11 @@ Module Utils
                     End If
                 Catch
                 Finally
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(myPres)
+                    ReleaseObject(myPres)
                 End Try
             Next
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(myPress)
+            ReleaseObject(myPress)
         End Try
     End Function
 
@@ -257,7 +257,7 @@ Module Utils
                     isSet = False
             End Select
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(PressList)
+            ReleaseObject(PressList)
         End Try
         SetDocs = res
     End Function
@@ -997,7 +997,7 @@ Finished:
                     Next
                 End With
             Finally
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(curSlide)
+                ReleaseObject(curSlide)
             End Try
         Finally
             ReleaseSelection()
