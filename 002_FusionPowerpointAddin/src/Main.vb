@@ -2402,6 +2402,7 @@ exitSubBecauseOfEmptySentence:
         End If
 
         isNotes = sourcePP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNotesPage
+        isTable = False
         curSlideIdx = sourcePP.Windows(1).Selection.SlideRange(1).SlideIndex
 
         curShapeID = sourcePP.Windows(1).Selection.ShapeRange(1).Tags(tagShapeID)
@@ -2473,7 +2474,7 @@ LoopOutside1:
                     srcShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Paste()
 
                     selShapeName = tmpShapeRng.GroupItems(subShapeIdx).Tags(tagShapeID)
-                    Call SetDefaultShapeMapping(curSlideIdx, curShapeID, selShapeName, rowIdx, colIdx)
+                    Call SetDefaultShapeMapping(curSlideIdx, selShapeName, selShapeName, rowIdx, colIdx)
                 End If
             Next subShapeIdx
 
@@ -2484,16 +2485,19 @@ LoopOutside1:
                     srcShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Paste()
 
                     If Val(curApp.Version) >= 12 Then
-                        ' From version 12 the mapping name is the cell tag, "_r", the presentation
-                        ' tag named after the row number, "_c", and the tag named after the column
-                        ' number.
+                        ' From version 12 the mapping name is the table's tag, "_r", the row number,
+                        ' "_c" and the column number, as TranslateShape writes it; the cell is
+                        ' found through the current row and column tags.
                         ReDim ourShapeLst(4)
-                        ourShapeLst(0) = tmpShapeRng.Table.Cell(rowCount, colCount).Shape.Tags(tagShapeID)
+                        ourShapeLst(0) = curShapeID
                         ourShapeLst(1) = "_r"
-                        ourShapeLst(2) = targetPP.Tags(CStr(rowCount))
+                        ourShapeLst(2) = CStr(rowCount)
                         ourShapeLst(3) = "_c"
-                        ourShapeLst(4) = targetPP.Tags(CStr(colCount))
+                        ourShapeLst(4) = CStr(colCount)
                         selShapeName = String.Concat(ourShapeLst)
+                        targetPP.Tags.Add(tagCurRow, rowCount)
+                        targetPP.Tags.Add(tagCurCol, colCount)
+                        isTable = True
                     Else
                         selShapeName = tmpShapeRng.Table.Cell(rowCount, colCount).Shape.Tags(tagShapeID)
                     End If

@@ -882,8 +882,9 @@ AnalyseDone:
                                 End If
                             Next
                         End If
-                        ' The slide tag is deleted only when it holds the empty map "{}".
-                        If StrComp(slide.Tags("{FusionTagSlideMappingInfo}"), "{}", CompareMethod.Text) = 0 Then
+                        ' The slide tag is deleted only when every entry was cleaned out of the
+                        ' working copy, which leaves the empty map "{}".
+                        If StrComp(tagStr, "{}", CompareMethod.Text) = 0 Then
                             slide.Tags.Delete("{FusionTagSlideMappingInfo}")
                         Else
                             allMapsRemoved = False
@@ -893,6 +894,7 @@ AnalyseDone:
                 ' Presentation tags are removed only after every slide was visited. A cancel jumps
                 ' past this step and leaves them in place.
                 RemovePresentationTags(targetPP)
+                RemoveShapeIdentifiers(targetPP)
 CleanupDone:
                 sourcePP.Windows(1).View.GotoSlide(1)
 

@@ -359,6 +359,8 @@ L0:
             .Delete("{FusionTagCurrentTGroupStart}")
             .Delete("{FusionTagPreviousTGroupStart}")
             .Delete("{FusionTagCurrentIsNotes}")
+            .Delete("{FusionTagCurrentRow}")
+            .Delete("{FusionTagCurrentColumn}")
 
             .Delete("{FusionTagPreviousSlide}")
             .Delete("{FusionTagPreviousShape}")
