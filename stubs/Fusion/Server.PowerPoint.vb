@@ -205,4 +205,9 @@ Partial Public Class Server
         Client.Ext_ReplaceFromCompanion(source, target, isExpression, score)
     End Sub
 
+    ''' <summary>Fusion asks the add-in for a plain-text export of a presentation.</summary>
+    Public Shared Function SaveAsText(ByVal sourceFile As String, ByVal targetFile As String) As Boolean
+        Return Client.Ext_SaveAsText(sourceFile, targetFile)
+    End Function
+
 End Class
