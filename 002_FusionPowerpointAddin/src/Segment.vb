@@ -480,7 +480,7 @@ exitPos:
     ''' outside notes, and must not follow a listed abbreviation or an ordinal number. The
     ''' next-character exceptions must not apply, and ExtendsDelimiter must not return -1.
     ''' </summary>
-    Public Function IsEndOfSentence(ByVal textRng As PowerPoint.TextRange, ByVal zDelPos As Integer, ByVal extChars As Integer) As Boolean
+    Public Function IsEndOfSentence(ByVal textRng As PowerPoint.TextRange, ByVal zDelPos As Integer, ByRef extChars As Integer) As Boolean
         Dim delIdx As Integer
         Dim j As Integer, zDelEnd As Integer, delLen As Integer, chckPos As Integer
         Dim delRng As PowerPoint.TextRange, spRng As PowerPoint.TextRange, testNbr As Integer, nextWord As String
@@ -569,7 +569,7 @@ exitPos:
 
         j = 0
         On Error GoTo errHandler
-        Do While 2 + j <= delRng.Length And (InStr(1, extChars, delRng.Characters(1 + j, 1).Text, CompareMethod.Text) <> 0)
+        Do While 2 + j <= delRng.Length And (InStr(1, extChars, delRng.Characters(2 + j, 1).Text, CompareMethod.Text) <> 0)
             j = j + 1
         Loop
 exitPos:
