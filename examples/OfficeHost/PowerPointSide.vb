@@ -28,6 +28,8 @@ Public Class PowerPointSide
                    "select <shape> [start length]  a shape (name or number, notes, group/item, table/row,col) or text in it" & vbLf &
                    "type <text>          replace the selected text" & vbLf &
                    "translate <text>     the translator closes Fusion's open segment with <text>" & vbLf &
+                   "companion <source> => <target> [expression] [score]   the translator picks in the Companion" & vbLf &
+                   "export <presentation> <text file>   Fusion asks for the presentation's text" & vbLf &
                    "activate|close <name>, save, print"
         End Get
     End Property
@@ -80,6 +82,17 @@ Public Class PowerPointSide
                 r.Characters(r.Length + 1, 0).Select()
             Case "translate"
                 Fusion.Server.CloseOpenSegmentPP(arg)
+            Case "companion"
+                Dim pair = arg.Split({"=>"}, 2, StringSplitOptions.None)
+                Dim words = pair(1).Trim().Split(" "c).ToList()
+                Dim score As Integer = 100
+                If words.Count > 1 AndAlso IsNumeric(words.Last()) Then score = CInt(words.Last()) : words.RemoveAt(words.Count - 1)
+                Dim expression As Boolean = words.Count > 1 AndAlso words.Last() = "expression"
+                If expression Then words.RemoveAt(words.Count - 1)
+                Fusion.Server.ReplaceFromCompanion(pair(0).Trim(), String.Join(" ", words), expression, score)
+            Case "export"
+                Dim files = arg.Split(" "c)
+                Console.WriteLine(Fusion.Server.SaveAsText(files(0), files(1)))
             Case "activate"
                 app.Presentations(arg).Windows(1).Activate()
             Case "save"
