@@ -168,6 +168,7 @@ Module Tools
                 ' tagStrSlide.
                 If Not skipNotes And (HasNotes(slide)) Then
                     isNotes = True
+                    isTable = False
                     Dim nsh = slide.NotesPage(1)
                     For nshprange = 1 To nsh.Shapes.Count
                         If nsh.Shapes(nshprange).HasTextFrame Then

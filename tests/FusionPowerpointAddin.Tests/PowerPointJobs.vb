@@ -334,6 +334,17 @@ Public Class PowerPointJobs
         Assert.Contains("CloseSegment(Speaker notes here.|Notes de l'orateur.|deck.pptx|False)", Fusion.Server.Received)
     End Sub
 
+    <Fact> Public Sub Notes_PretranslatedAfterATable_ReopenWithTheirSource()
+        Host("notes", "Table notes.")
+        Host("save")
+        Fusion.Server.Store("Table notes.", "Notes du tableau.")
+        Click("Pretranslate")
+        Host("slide", "2")
+        Host("select", "notes 1 0")
+        Key("Alt+Home")
+        Assert.Equal("{0>Table notes.<}100{>Notes du tableau.<0}", Pres().Slides(2).NotesPage(1).Shapes.Placeholders(2).TextFrame.TextRange.Text)
+    End Sub
+
     <Fact> Public Sub Notes_SkippedWhenFusionSaysSo()
         Fusion.Server.SkipNotes = True
         OpenPair()
