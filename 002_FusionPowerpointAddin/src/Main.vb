@@ -3458,7 +3458,7 @@ LoopOutside1:
 
             FusionServer = GetFusionServerNoCreate()
 
-            FusionServer.AnalysePP(activeDoc.FullName, GetActiveWindow())
+            FusionServer.AnalysePP(curApp.ActivePresentation.FullName, GetActiveWindow())
         Finally
             If Not (activeDoc Is Nothing) Then ReleaseObject(activeDoc)
         End Try

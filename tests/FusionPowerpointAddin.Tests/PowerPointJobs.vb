@@ -193,10 +193,15 @@ Public Class PowerPointJobs
         Assert.Equal({"Preferences(2)"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub P17_Analyse_SendsEveryTextOnce()
-        Fusion.Server.Store("Hello world.", "Bonjour le monde.")
+    <Fact> Public Sub P17_Analyse_SendsEverySourceTextOnce()
+        OpenPair()
+        Key("Alt+Home")
+        Fusion.Server.CloseOpenSegmentPP("Salut.")
+        Key("Alt+End")
+        Fusion.Server.Received.Clear()
         Click("Analyse")
         Assert.Equal("AnalysePP(" & deck & ")", Fusion.Server.Received.First())
+        Assert.Contains("ProcessSegment(1|1|6|Hello world.|)", Fusion.Server.Received)
         Assert.Equal(7, Fusion.Server.Received.Where(Function(c) c.StartsWith("ProcessSegment(1|")).Count())
         Assert.Equal("ProcessComplete(1|True|0|)", Fusion.Server.Received.Last())
         Assert.Equal(17, Fusion.Server.AnalysedWords)
