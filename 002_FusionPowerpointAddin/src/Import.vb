@@ -24,6 +24,8 @@ Module Import
         Dim curCell As Cell
         Dim prevCell As Cell
         Dim presentationList As Presentations
+        ' Its own reference, so an export leaves the pair being translated as it is.
+        Dim sourcePP As Presentation
 
         'find out if the option skip notes is turned on
         skipNotes = False

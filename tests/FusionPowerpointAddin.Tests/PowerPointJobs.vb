@@ -271,11 +271,16 @@ Public Class PowerPointJobs
         Assert.StartsWith("Fusion found and fixed", Kit.Shown.Last())
     End Sub
 
-    <Fact> Public Sub P24_SaveAsText_WritesEveryTextAsUtf16()
+    <Fact> Public Sub P24_SaveAsText_WritesEveryTextAsUtf16_DuringATranslation()
+        OpenPair()
+        Key("Alt+Home")
+        Fusion.Server.CloseOpenSegmentPP("Salut.")
         Dim txt As String = IO.Path.Combine(dir, "deck.txt")
         Assert.True(Fusion.Server.SaveAsText(deck, txt))
         Assert.Equal({"Hello world. This is a test.", "Speaker notes here.", "One cell.", "Two cell.", "Three cell.", "Four cell."},
                      IO.File.ReadAllLines(txt, Text.Encoding.Unicode).Where(Function(l) l <> ""))
+        Key("Alt+End")
+        Assert.Equal("Salut. This is a test.", Box())
     End Sub
 
     <Fact> Public Sub P25_DisableAndActivateShortcuts()
