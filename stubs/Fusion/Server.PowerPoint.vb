@@ -61,7 +61,7 @@ Partial Public Class Server
                                       ByRef targetLang As Integer)
         Dim s = Segmentation
         abbrev = String.Join(vbCr, s.Abbreviations)
-        list = String.Join(vbLf, s.Delimiters.Select(Function(d) "#" & d & "1" & If(d = "."c, "1010", "0000") & "00" & s.ExtendChars & ";"))
+        list = String.Join(vbLf, s.Delimiters.Select(Function(d) "#" & d & "1" & If(d = "."c, "1010", "0000") & "0" & s.ExtendChars & ";"))
         ordinal = s.OrdinalNumbers
         exceptRange = s.ExceptRange
         startRange = s.StartRange
