@@ -168,6 +168,7 @@ Module Tools
                 ' tagStrSlide.
                 If Not skipNotes And (HasNotes(slide)) Then
                     isNotes = True
+                    isTable = False
                     Dim nsh = slide.NotesPage(1)
                     For nshprange = 1 To nsh.Shapes.Count
                         If nsh.Shapes(nshprange).HasTextFrame Then
@@ -270,7 +271,7 @@ Module Tools
                 Finally
                     If Not PresentationLocal Is Nothing Then
                         ' The reference taken from Presentations is released even if Close fails.
-                        Runtime.InteropServices.Marshal.ReleaseComObject(PresentationLocal)
+                        ReleaseObject(PresentationLocal)
                     End If
                 End Try
             End If
@@ -882,8 +883,9 @@ AnalyseDone:
                                 End If
                             Next
                         End If
-                        ' The slide tag is deleted only when it holds the empty map "{}".
-                        If StrComp(slide.Tags("{FusionTagSlideMappingInfo}"), "{}", CompareMethod.Text) = 0 Then
+                        ' The slide tag is deleted only when every entry was cleaned out of the
+                        ' working copy, which leaves the empty map "{}".
+                        If StrComp(tagStr, "{}", CompareMethod.Text) = 0 Then
                             slide.Tags.Delete("{FusionTagSlideMappingInfo}")
                         Else
                             allMapsRemoved = False
@@ -893,6 +895,7 @@ AnalyseDone:
                 ' Presentation tags are removed only after every slide was visited. A cancel jumps
                 ' past this step and leaves them in place.
                 RemovePresentationTags(targetPP)
+                RemoveShapeIdentifiers(targetPP)
 CleanupDone:
                 sourcePP.Windows(1).View.GotoSlide(1)
 
