@@ -1,0 +1,304 @@
+' Fusion stand-in, the members the Word add-in (FusionWordAddin) calls, late-bound, and the
+' translator's side for Word. State is Shared like the rest of the server; ResetWord clears it.
+'
+' Batch protocol (Analyse / PreTranslate / CleanUp), as the PowerPoint and Excel siblings use it:
+'   Analyse(doc, hwnd), PreTranslate(doc, hwnd), CleanUp(doc, hwnd) record their options (the file,
+'   the save-as name from SaveAsName, or "<name>_(Fusion)<ext>" beside it) and call back
+'   Ext_FusionAnalyse / Ext_FusionTranslate / Ext_FusionCleanup. The add-in reads them with
+'   GetAnalyseOptions / GetTranslateOptions / GetCleanUpOptions, then for each segment calls
+'   ProcessSegment(process, current, total, source, ByRef translation, ByRef score, LCID,
+'                  ByRef cancel, ByRef canClean)
+'     process 1 (analyse): the source is counted (Analysed, AnalysedWords);
+'     process 2 (translate): translation and score come back from the memory (score 0, "" when none);
+'     process 3 (cleanup): translation carries the target; the pair is stored, canClean = True;
+'   and ends with ProcessComplete(process, success, errorCode, message) (Completed).
+Partial Public Class Server
+
+    ''' <summary>The source of the segment open in Word, or Nothing.</summary>
+    Public Shared OpenSource As String
+    ''' <summary>Matches for the open segment, best first (target, score), and the one shown.</summary>
+    Public Shared ReadOnly Results As New List(Of KeyValuePair(Of String, Integer))
+    Public Shared ResultIndex As Integer
+    ''' <summary>Settings: colours (-1 none), booleans, strings, as Fusion's profile holds them.</summary>
+    Public Shared ReadOnly Colors As New Dictionary(Of String, Integer)
+    Public Shared ReadOnly BoolOptions As New Dictionary(Of String, Boolean)
+    Public Shared ReadOnly StOptions As New Dictionary(Of String, String)
+    ''' <summary>Segmentation: delimiter entries (see GetSegmentationOptions) and abbreviations.</summary>
+    Public Shared Delimiters As String() = {}
+    Public Shared Abbreviations As String() = {}
+    ''' <summary>Save-as file of the next pretranslate / cleanup; Nothing: "&lt;name&gt;_(Fusion)&lt;ext&gt;".</summary>
+    Public Shared SaveAsName As String
+    ''' <summary>Cleanup options.</summary>
+    Public Shared UseColors As Boolean, KeepSource As Boolean, SourceBreak As Boolean, TargetBreak As Boolean
+    ''' <summary>The options of the batch running, and what it produced.</summary>
+    Public Shared BatchFile As String, BatchSaveAs As String
+    Public Shared ReadOnly Analysed As New List(Of String)
+    Public Shared AnalysedWords As Integer
+    Public Shared ReadOnly Completed As New List(Of String)
+    ''' <summary>Word counts by label from the last CountWords.</summary>
+    Public Shared ReadOnly WordCounts As New Dictionary(Of String, Integer)
+
+    Shared Sub New()
+        ResetWord()
+    End Sub
+
+    Public Shared Sub ResetWord()
+        OpenSource = Nothing
+        Results.Clear()
+        ResultIndex = 0
+        Colors.Clear()
+        For Each name In {"ttSourceSegment", "ttTargetSegmentNoMatch", "ttTargetSegment100Match", "ttTargetSegmentFuzzyMatch", "ttTargetSegmentExpMatch"}
+            Colors(name) = -1
+        Next
+        Colors("boxSourceSegment") = &HE0FFFF
+        Colors("boxTargetSegmentNoMatch") = &HE0E0FF
+        Colors("boxTargetSegment100Match") = &HE0FFE0
+        Colors("boxTargetSegmentFuzzyMatch") = &HC0F0FF
+        BoolOptions.Clear()
+        BoolOptions("ProtectTags") = False
+        StOptions.Clear()
+        StOptions("TagStyleType") = ""
+        ' " ", the delimiter, 6 flags (space, abbreviation, except upper/lower/symbol/number),
+        ' the extend chars, ";".
+        Delimiters = {" .110100)""';", " !100000)""';", " ?100000)""';"}
+        Abbreviations = {"e.g.", "i.e.", "etc.", "Mr.", "Mrs.", "Dr.", "No."}
+        SaveAsName = Nothing
+        UseColors = False : KeepSource = False : SourceBreak = False : TargetBreak = False
+        BatchFile = Nothing : BatchSaveAs = Nothing
+        Analysed.Clear()
+        AnalysedWords = 0
+        Completed.Clear()
+        WordCounts.Clear()
+    End Sub
+
+    ' ---- segment ----
+
+    ''' <summary>Opens a segment: ranks the memory's matches; score and FullCount from them.</summary>
+    Public Sub OpenSegment(ByVal source As String, ByRef translatorCompany As String, ByRef score As Integer, ByRef fullCount As Integer, ByVal getTranslation As Boolean, ByVal hwnd As Integer)
+        Record("OpenSegment", source, getTranslation)
+        OpenSource = source
+        Results.Clear()
+        ResultIndex = 0
+        For Each pair In Memory
+            Dim s As Integer = If(pair.Key = source, 100, Math.Min(99, Similarity(source, pair.Key)))
+            If s >= FuzzyThreshold Then Results.Add(New KeyValuePair(Of String, Integer)(pair.Value, s))
+        Next
+        Results.Sort(Function(a, b) b.Value.CompareTo(a.Value))
+        score = If(Results.Count > 0, Results(0).Value, 0)
+        fullCount = Results.Count
+    End Sub
+
+    ''' <summary>Stores the pair (isNew: added as a new translation).</summary>
+    Public Sub CloseSegment(ByVal source As String, ByVal target As String, ByVal docName As String, ByVal isNew As Boolean)
+        Record("CloseSegment", source, target, docName, isNew)
+        Store(source, target)
+        If Not isNew Then OpenSource = Nothing
+    End Sub
+
+    Private Shared Sub Answer(ByVal index As Integer, ByRef text As String, ByRef score As Integer)
+        If OpenSource Is Nothing OrElse index < 0 OrElse index >= Results.Count Then
+            score = -1
+            Return
+        End If
+        ResultIndex = index
+        text = Results(index).Key
+        score = Results(index).Value
+    End Sub
+
+    Public Sub GetResult(ByRef text As String, ByRef score As Integer)
+        Record("GetResult")
+        Answer(ResultIndex, text, score)
+    End Sub
+
+    Public Sub GetNextResult(ByRef text As String, ByRef score As Integer)
+        Record("GetNextResult")
+        Answer(ResultIndex + 1, text, score)
+    End Sub
+
+    Public Sub GetPreviousResult(ByRef text As String, ByRef score As Integer)
+        Record("GetPreviousResult")
+        Answer(ResultIndex - 1, text, score)
+    End Sub
+
+    Public Sub SelectResult(ByVal n As Integer)
+        Record("SelectResult", n)
+        If n >= 1 AndAlso n <= Results.Count Then ResultIndex = n - 1
+    End Sub
+
+    Public Sub GetResultOnBusy()
+        Record("GetResultOnBusy")
+    End Sub
+
+    ' ---- settings ----
+
+    Public Function GetColorOption(ByVal name As String) As Integer
+        Dim c As Integer = -1
+        Colors.TryGetValue(name, c)
+        Return c
+    End Function
+
+    Public Function GetBoolOption(ByVal name As String) As Boolean
+        Dim b As Boolean
+        BoolOptions.TryGetValue(name, b)
+        Return b
+    End Function
+
+    Public Function GetStOption(ByVal name As String) As String
+        Dim s As String = ""
+        StOptions.TryGetValue(name, s)
+        Return s
+    End Function
+
+    ''' <summary>Abbreviations CR-separated; delimiter entries LF-separated (format in ResetWord);
+    ''' no ordinal or number rules; the target language is the source one.</summary>
+    Public Sub GetSegmentationOptions(ByVal lcid As Integer, ByRef abbrevs As String, ByRef delims As String, ByRef ordinalNumbers As Boolean, ByRef exceptRange As Boolean, ByRef startRange As Integer, ByRef endRange As Integer, ByRef ignoreDots As Boolean, ByRef withoutLetters As Boolean, ByRef numbersOnly As Boolean, ByRef targetLang As Integer)
+        abbrevs = String.Join(vbCr, Abbreviations)
+        delims = String.Join(vbLf, Delimiters)
+        ordinalNumbers = False : exceptRange = False : startRange = 0 : endRange = 0
+        ignoreDots = False : withoutLetters = False : numbersOnly = False
+        targetLang = lcid
+    End Sub
+
+    ''' <summary>A segment is worth translating when it holds a letter.</summary>
+    Public Function IsSegmentValid(ByVal text As String) As Boolean
+        Return text IsNot Nothing AndAlso text.Any(Function(c) Char.IsLetter(c))
+    End Function
+
+    Public Function ShortCutKeysDialog() As Boolean
+        Record("ShortCutKeysDialog")
+        Return False
+    End Function
+
+    ' ---- windows ----
+
+    Public Sub SearchInCompanion(ByVal text As String)
+        Record("SearchInCompanion", text)
+    End Sub
+
+    Public Sub Companion()
+        Record("Companion")
+    End Sub
+
+    Public Sub Activate()
+        Record("Activate")
+    End Sub
+
+    Public Sub Preferences(ByVal page As Integer)
+        Record("Preferences", page)
+    End Sub
+
+    Public Sub Extract(ByVal fullName As String)
+        Record("Extract", fullName)
+    End Sub
+
+    ' ---- word count ----
+
+    Public Sub CountWords(ByVal docName As String, ByVal host As Integer)
+        Record("CountWords", docName, host)
+        WordCounts.Clear()
+    End Sub
+
+    Public Sub SetCountWord(ByVal label As String, ByVal count As Integer, ByVal host As Integer)
+        Record("SetCountWord", label, count, host)
+        WordCounts(label) = count
+    End Sub
+
+    ' ---- batches ----
+
+    Private Shared Sub StartBatch(ByVal doc As Object, ByVal withSaveAs As Boolean)
+        BatchFile = CStr(doc.FullName)
+        BatchSaveAs = Nothing
+        If withSaveAs Then
+            BatchSaveAs = If(SaveAsName, IO.Path.Combine(IO.Path.GetDirectoryName(BatchFile),
+                IO.Path.GetFileNameWithoutExtension(BatchFile) & "_(Fusion)" & IO.Path.GetExtension(BatchFile)))
+        End If
+        Analysed.Clear()
+        AnalysedWords = 0
+    End Sub
+
+    Public Sub Analyse(ByVal doc As Object, ByVal hwnd As Integer)
+        Record("Analyse", doc.Name)
+        StartBatch(doc, False)
+        Client.Ext_FusionAnalyse()
+    End Sub
+
+    Public Sub PreTranslate(ByVal doc As Object, ByVal hwnd As Integer)
+        Record("PreTranslate", doc.Name)
+        StartBatch(doc, True)
+        Client.Ext_FusionTranslate()
+    End Sub
+
+    ''' <summary>Pretranslates the document in place (no save-as); success False while a batch runs.</summary>
+    Public Sub QuickPreTranslate(ByVal doc As Object, ByRef success As Boolean)
+        Record("QuickPreTranslate", doc.Name)
+        If BatchFile IsNot Nothing Then
+            success = False
+            Return
+        End If
+        StartBatch(doc, False)
+        success = True
+        Client.Ext_FusionTranslate()
+    End Sub
+
+    Public Sub CleanUp(ByVal doc As Object, ByVal hwnd As Integer)
+        Record("CleanUp", doc.Name)
+        StartBatch(doc, True)
+        Client.Ext_FusionCleanup()
+    End Sub
+
+    Public Sub GetAnalyseOptions(ByRef fileName As String, ByRef lcid As Integer)
+        fileName = BatchFile : lcid = 1033
+    End Sub
+
+    Public Sub GetTranslateOptions(ByRef fileName As String, ByRef saveAsFileName As String, ByRef lcid As Integer)
+        fileName = BatchFile : saveAsFileName = If(BatchSaveAs, "") : lcid = 1033
+    End Sub
+
+    Public Sub GetCleanUpOptions(ByRef fileName As String, ByRef saveAsFileName As String, ByRef lcid As Integer, ByRef aUseColors As Boolean, ByRef aKeepSource As Boolean, ByRef aSourceBreak As Boolean, ByRef aTargetBreak As Boolean)
+        fileName = BatchFile : saveAsFileName = If(BatchSaveAs, "") : lcid = 1033
+        aUseColors = UseColors : aKeepSource = KeepSource : aSourceBreak = SourceBreak : aTargetBreak = TargetBreak
+    End Sub
+
+    Public Sub ProcessSegment(ByVal process As Integer, ByVal current As Integer, ByVal total As Integer, ByVal source As String, ByRef translation As String, ByRef score As Integer, ByVal lcid As Integer, ByRef cancel As Boolean, ByRef canClean As Boolean)
+        Record("ProcessSegment", process, source, translation)
+        cancel = False
+        Select Case process
+            Case 1
+                Analysed.Add(source)
+                AnalysedWords += Words(source)
+            Case 2
+                translation = Lookup(source, score)
+            Case 3
+                Store(source, translation)
+                canClean = True
+        End Select
+    End Sub
+
+    Public Sub ProcessComplete(ByVal process As Integer, ByVal success As Boolean, ByVal errorCode As Integer, ByVal message As String)
+        Record("ProcessComplete", process, success, errorCode, message)
+        Completed.Add(process & If(success, " done", " failed: " & message))
+        BatchFile = Nothing
+    End Sub
+
+    ' ---- the translator's side ----
+
+    ''' <summary>The translator enters the translation of the open segment in Fusion: the pair is
+    ''' stored, it becomes the result, and Fusion tells the add-in (Ext_GetTranslation).</summary>
+    Public Shared Sub Translate(ByVal target As String)
+        If OpenSource Is Nothing Then Throw New InvalidOperationException("No segment is open in Fusion.")
+        Store(OpenSource, target)
+        Results.Insert(0, New KeyValuePair(Of String, Integer)(target, 100))
+        ResultIndex = 0
+        Client.Ext_GetTranslation()
+    End Sub
+
+    ''' <summary>The translator picks a result in the Companion: it becomes the result and Fusion
+    ''' asks the add-in to replace the target with it (Ext_ReplaceFromCompanion).</summary>
+    Public Shared Sub PickCompanion(ByVal target As String, ByVal score As Integer)
+        If OpenSource Is Nothing Then Throw New InvalidOperationException("No segment is open in Fusion.")
+        Results.Insert(0, New KeyValuePair(Of String, Integer)(target, score))
+        ResultIndex = 0
+        Client.Ext_ReplaceFromCompanion()
+    End Sub
+
+End Class
