@@ -74,7 +74,7 @@ Public Module Util
         WindowCtr -= 1
         If WindowCtr = 0 Then
             If Not CurWindow Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(CurWindow)
+                ReleaseObject(CurWindow)
                 CurWindow = Nothing
             End If
         End If
@@ -105,12 +105,12 @@ Public Module Util
         SelectionCtr -= 1
         If SelectionCtr = 0 Then
             If Not SelectionRange Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(SelectionRange)
+                ReleaseObject(SelectionRange)
                 SelectionRange = Nothing
             End If
 
             If Not CurSelection Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(CurSelection)
+                ReleaseObject(CurSelection)
                 CurSelection = Nothing
             End If
         End If
@@ -137,12 +137,12 @@ Public Module Util
         DocumentCtr -= 1
         If DocumentCtr = 0 Then
             If Not DocumentRange Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(DocumentRange)
+                ReleaseObject(DocumentRange)
                 DocumentRange = Nothing
             End If
 
             If Not CurDocument Is Nothing Then
-                Runtime.InteropServices.Marshal.ReleaseComObject(CurDocument)
+                ReleaseObject(CurDocument)
                 CurDocument = Nothing
             End If
         End If
@@ -150,7 +150,7 @@ Public Module Util
 
     Public Sub ReleaseSegmentRange()
         If Not Main.SegmentRange Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(Main.SegmentRange)
+            ReleaseObject(Main.SegmentRange)
             Main.SegmentRange = Nothing
         End If
     End Sub
@@ -160,7 +160,7 @@ Public Module Util
     ''' </summary>
     Public Sub ReleaseObject(ByRef myObj As Object)
         If myObj Is Nothing Then Exit Sub
-        System.Runtime.InteropServices.Marshal.ReleaseComObject(myObj)
+        If System.Runtime.InteropServices.Marshal.IsComObject(myObj) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(myObj)
         myObj = Nothing
     End Sub
 
@@ -1095,7 +1095,7 @@ ErrorHandler:
                             CheckAndSkipTableOfContent = True
                         End If
                     Finally
-                        Runtime.InteropServices.Marshal.ReleaseComObject(aToc)
+                        ReleaseObject(aToc)
                     End Try
                 Next
             End If
@@ -1132,7 +1132,7 @@ ErrorHandler:
                             CheckToCTitle = True
                         End If
                     Finally
-                        Runtime.InteropServices.Marshal.ReleaseComObject(aToc)
+                        ReleaseObject(aToc)
                     End Try
                 Next
             End If
