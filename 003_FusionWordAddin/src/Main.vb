@@ -76,17 +76,26 @@ Partial Public Module Main
     Public Const ptAnalyse As Integer = 1
     Public Const ptTranslate As Integer = 2
     Public Const ptCleanup As Integer = 3
-    Public Declare Function GetActiveWindow Lib "user32" () As IntPtr
+    Public Function GetActiveWindow() As IntPtr
+        Return If(Form.ActiveForm Is Nothing, IntPtr.Zero, Form.ActiveForm.Handle)
+    End Function
 
     Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
 
     ' The GetClassName function takes a handle to a window and
     ' returns the window class name.
-    Public Declare Auto Function GetClassName Lib "User32.dll" Alias "GetClassName" (ByVal hwnd As IntPtr, <System.Runtime.InteropServices.Out()> ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
+    Public Function GetClassName(ByVal hwnd As IntPtr, <System.Runtime.InteropServices.Out()> ByVal lpClassName As System.Text.StringBuilder, ByVal nMaxCount As Integer) As Integer
+        Dim c As Control = Control.FromHandle(hwnd)
+        If c Is Nothing Then Return 0
+        lpClassName.Append(Left(c.GetType().Name, nMaxCount - 1))
+        Return lpClassName.Length
+    End Function
 
     ' The GetFocus function returns a handle to the control having
     ' the focus.
-    Public Declare Auto Function GetFocus Lib "user32" () As IntPtr
+    Public Function GetFocus() As IntPtr
+        Return If(Form.ActiveForm Is Nothing OrElse Form.ActiveForm.ActiveControl Is Nothing, IntPtr.Zero, Form.ActiveForm.ActiveControl.Handle)
+    End Function
 
     Public Sub BoxParagraph(ByRef aRange As Word.Range, ByVal aColor As Integer, ByVal aFullCount As Integer)
         Dim LineStyle As Integer = Word.WdLineStyle.wdLineStyleSingle
@@ -1526,6 +1535,478 @@ ErrorHandler:
         Finally
             Util.ReleaseDocument()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Brackets every segment edit: False switches off screen updating and the Word settings that
+    ''' get in the way (hidden text shown, revisions off, smart cut and paste off) and makes sure the
+    ''' tag styles exist; True puts them back. Calls nest; only the outermost pair acts.
+    ''' </summary>
+    Public Sub PrepareSegment(ByVal Restore As Boolean)
+        If Not Restore Then
+            PrepareCounter += 1
+            If PrepareCounter > 1 Then Exit Sub
+            CurApp.ScreenUpdating = False
+            Util.SaveShowHiddenText()
+            Util.SaveTrackChanges()
+            Util.SaveCopyPasteOptions()
+            Util.GetCurDocument()
+            Try
+                Styles.AddTagStyles(CurDocument)
+            Finally
+                Util.ReleaseDocument()
+            End Try
+        Else
+            If PrepareCounter = 0 Then Exit Sub
+            PrepareCounter -= 1
+            If PrepareCounter > 0 Then Exit Sub
+            Util.RestoreCopyPasteOptions()
+            Util.RestoreTrackChanges()
+            Util.RestoreShowHiddenText()
+            CurApp.ScreenUpdating = True
+        End If
+    End Sub
+
+    Public Sub DeleteBookmarks()
+        Util.GetCurDocument()
+        Try
+            For Each bName As String In New String() {"otTU", "otSource", "otTarget"}
+                If CurDocument.Bookmarks.Exists(bName) Then CurDocument.Bookmarks.Item(bName).Delete()
+            Next
+        Finally
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>The range of one of the open segment's bookmarks (GetCurDocument held).</summary>
+    Public Function BookmarkRange(ByVal bName As String) As Word.Range
+        Return CurDocument.Bookmarks.Item(bName).Range.Duplicate
+    End Function
+
+    ''' <summary>The target of the open segment, without its closing paragraph mark.</summary>
+    Public Function TargetTextRange() As Word.Range
+        Dim r As Word.Range = BookmarkRange("otTarget")
+        If r.End > r.Start AndAlso r.Characters.Last.Text = vbCr Then r.End = r.End - 1
+        Return r
+    End Function
+
+    Public Sub JumpToTarget()
+        Util.GetCurDocument()
+        Try
+            Dim r As Word.Range = TargetTextRange()
+            r.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+            r.Select()
+        Finally
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Wildcard search of Pattern in InRange; the match (replaced by Replace when that is not
+    ''' empty). Raises when nothing matches, which callers such as FindTags rely on.
+    ''' </summary>
+    Public Function FindRange(ByVal Pattern As String, ByVal Replace As String, ByVal InRange As Word.Range) As Word.Range
+        Dim r As Word.Range = InRange.Duplicate
+        Util.ClearRangeFind(r)
+        With r.Find
+            .Text = Pattern
+            .MatchWildcards = True
+            .Execute()
+        End With
+        If Not r.Find.Found Then Err.Raise(5941, "FindRange", Pattern & " not found")
+        If Replace <> "" Then
+            Dim rStart As Integer = r.Start
+            r.Text = Replace
+            r.SetRange(rStart, rStart + Len(Replace))
+        End If
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' Opens the segment at SegmentRange: a plain sentence is put in tags first, with an empty
+    ''' target; then the box, the bookmarks, and with GetTranslation Fusion's translation when the
+    ''' target is empty. The caret ends in the target.
+    ''' </summary>
+    Public Sub DoOpenSegment(ByVal GetTranslation As Boolean)
+        Dim FirstPara As Boolean
+        Dim tagScore As Integer
+        Dim tuRange As Word.Range
+        Dim segStart As Integer = SegmentRange.Start
+        Dim segEnd As Integer = SegmentRange.End
+
+        Util.GetCurDocument()
+        Try
+            tuRange = SegmentRange.Duplicate
+            FirstPara = Util.RangeIsFirstParagraph(SegmentRange)
+            If Not SegmentInTags Then
+                tuRange.SetRange(segEnd, segEnd)
+                tuRange.Text = "<}0{><0}"
+                tuRange.SetRange(segStart, segStart)
+                tuRange.Text = "{0>"
+                tuRange.SetRange(segStart, segEnd + 11)
+                tagScore = 0
+            Else
+                tagScore = Val(Mid(FindRange(Segment.MiddleTag, "", tuRange).Text, 3))
+            End If
+            Segment.ChangeStyleRange(tuRange, Styles.TagStyle, Styles.TagStyle)
+
+            OpenBox(tuRange, FirstPara)
+            Score = tagScore
+            ArrangeBookmarks(CurDocument.Bookmarks.Item("otTU"), CurDocument.Bookmarks.Item("otSource"), CurDocument.Bookmarks.Item("otTarget"))
+
+            If GetTranslation AndAlso Trim(Segment.RangeToFusion(TargetTextRange())) = "" Then DoGetResult()
+            If Score < 0 Then Score = tagScore
+            SegmentRange = BookmarkRange("otSource")
+            JumpToTarget()
+        Finally
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Takes the open segment out of its box: bookmarks back to the source, borders and shading
+    ''' off, the tag paragraphs joined again, bookmarks otTU/otSource/otTarget deleted. With
+    ''' KeepTarget the segment stays as a closed one, {0>source<}NN{>target<0} with the source
+    ''' hidden and the tags in the tag style (or the for-review style); otherwise the tags and the
+    ''' target go and the source stays as plain text. Returns what is left, or Nothing when a tag
+    ''' is damaged (reported).
+    ''' </summary>
+    Public Function RemoveSegmentTags(ByVal KeepTarget As Boolean) As Word.Range
+        Dim tuRange As Word.Range = BookmarkRange("otTU")
+        Dim openRange As Word.Range = Nothing, middleRange As Word.Range = Nothing, closeRange As Word.Range = Nothing
+        Dim r As Word.Range
+        Dim i As Integer
+
+        ParseOpenMiddleClose(tuRange, openRange, middleRange, closeRange, False)
+        If openRange Is Nothing Then
+            MsgBox(MissingOpenTag, MsgBoxStyle.Critical, titleFusionExclamation)
+            Return Nothing
+        ElseIf middleRange Is Nothing Then
+            MsgBox(MissingMiddleTag, MsgBoxStyle.Critical, titleFusionExclamation)
+            Return Nothing
+        ElseIf closeRange Is Nothing Then
+            MsgBox(MissingCloseTag, MsgBoxStyle.Critical, titleFusionExclamation)
+            Return Nothing
+        End If
+
+        RestoreBookmarks(CurDocument.Bookmarks.Item("otTU"), CurDocument.Bookmarks.Item("otSource"), CurDocument.Bookmarks.Item("otTarget"))
+        r = BookmarkRange("otSource")
+        r.End = closeRange.Start
+        For Each aBorder As Integer In New Integer() {Word.WdBorderType.wdBorderLeft, Word.WdBorderType.wdBorderRight, Word.WdBorderType.wdBorderTop, Word.WdBorderType.wdBorderBottom}
+            r.ParagraphFormat.Borders(aBorder).LineStyle = Word.WdLineStyle.wdLineStyleNone
+        Next
+        r.ParagraphFormat.Shading.BackgroundPatternColor = Word.WdColor.wdColorAutomatic
+        DeleteBookmarks()
+
+        Dim tuStart As Integer = openRange.Start
+        If Not KeepTarget Then
+            Dim sourceLength As Integer = middleRange.Start - openRange.End
+            r = middleRange.Duplicate
+            r.End = closeRange.End
+            r.Delete()
+            r = openRange.Duplicate
+            r.Delete()
+            r.SetRange(tuStart, tuStart + sourceLength)
+            Return r
+        End If
+
+        ' The paragraph marks OpenBox put around the tags go, from the last one back.
+        For Each tagRange As Word.Range In New Word.Range() {closeRange, middleRange, openRange}
+            For i = tagRange.Characters.Count To 1 Step -1
+                If tagRange.Characters(i).Text = vbCr Then tagRange.Characters(i).Delete()
+            Next
+        Next
+        r = openRange.Duplicate
+        r.End = closeRange.End
+        Dim middle As Word.Range = FindRange(Segment.MiddleTag, "", r)
+        middle.SetRange(middle.Start + 2, middle.End - 2)
+        middle.Text = CStr(Max(Score, 0))
+        r = FindRange(Segment.CloseTag, "", r)
+        r.Start = tuStart
+        Dim sourceRange As Word.Range = r.Duplicate
+        sourceRange.SetRange(tuStart + 3, FindRange(Segment.MiddleTag, "", r).Start)
+        sourceRange.Font.Hidden = True
+        If markForReview Then
+            Segment.ChangeStyleRange(r, Styles.TagStyle, Styles.TagStyleForReview)
+        Else
+            Segment.ChangeStyleRange(r, Styles.TagStyleForReview, Styles.TagStyle)
+        End If
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' Closes the open segment: with SaveTranslation its pair goes to Fusion's memory; a segment
+    ''' with a translation stays as {0>source<}NN{>target<0}, one without goes back to its source.
+    ''' The caret ends at its start (CollapseStart) or end.
+    ''' </summary>
+    Public Sub DoCloseSegmentAndCollapse(ByVal CollapseStart As Boolean, ByVal SaveTranslation As Boolean)
+        Dim sourceText As String, targetText As String
+        Dim r As Word.Range
+        Util.GetCurDocument()
+        Try
+            sourceText = Segment.RangeToFusion(BookmarkRange("otSource"))
+            targetText = Segment.RangeToFusion(TargetTextRange())
+            If SaveTranslation And Trim(targetText) <> "" Then
+                Server.FusionServer = Server.GetFusionServerNoCreate()
+                Server.FusionServer.CloseSegment(sourceText, targetText, CurDocument.Name, False)
+            End If
+            r = RemoveSegmentTags(Trim(targetText) <> "")
+            If r Is Nothing Then Exit Sub
+            If CollapseStart Then
+                r.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+            Else
+                r.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+            End If
+            r.Select()
+        Finally
+            markForReview = False
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Writes Fusion's translation into the target of the open segment, puts the source's
+    ''' objects, fields and footnotes back in place of their placeholders, and shades the box for
+    ''' the score.
+    ''' </summary>
+    Public Sub DoSetTarget(ByVal Text As String, ByVal Score As Integer)
+        Dim sourceRange As Word.Range, targetRange As Word.Range
+        Dim boxColor As Integer
+        Util.GetCurDocument()
+        Try
+            sourceRange = BookmarkRange("otSource")
+            sourceRange.End = sourceRange.End - 1
+            targetRange = TargetTextRange()
+            Dim tStart As Integer = targetRange.Start
+            targetRange.Text = Text
+            targetRange.SetRange(tStart, tStart + Len(Text))
+            Dim bRange As Word.Range = targetRange.Duplicate
+            bRange.End = bRange.End + 1
+            CurDocument.Bookmarks.Add("otTarget", bRange)
+            Segment.FusionToRange(sourceRange, targetRange, False)
+            Main.Score = Score
+            If Score = 100 Then
+                boxColor = Server.FusionServer.GetColorOption("boxTargetSegment100Match")
+            ElseIf Score > 0 Then
+                boxColor = Server.FusionServer.GetColorOption("boxTargetSegmentFuzzyMatch")
+            Else
+                boxColor = Server.FusionServer.GetColorOption("boxTargetSegmentNoMatch")
+            End If
+            BoxParagraph(BookmarkRange("otTarget"), boxColor, FullCount)
+        Finally
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>The open segment goes back to its source text: tags and target removed.</summary>
+    Public Sub DoRestoreSource()
+        If Not SegmentAlreadyOpen() Then
+            CurApp.StatusBar = "No segment currently opened!"
+            Exit Sub
+        End If
+        Util.GetCurDocument()
+        Try
+            Dim r As Word.Range = RemoveSegmentTags(False)
+            If r Is Nothing Then Exit Sub
+            r.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+            r.Select()
+        Finally
+            markForReview = False
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>The source of the open segment replaces its target (a copy, with its formatting).</summary>
+    Public Sub DoCopySource()
+        If Not SegmentAlreadyOpen() Then
+            CurApp.StatusBar = "No segment currently opened!"
+            Exit Sub
+        End If
+        Util.GetCurDocument()
+        Try
+            Dim sourceRange As Word.Range = BookmarkRange("otSource")
+            sourceRange.End = sourceRange.End - 1
+            Dim targetRange As Word.Range = TargetTextRange()
+            Dim tStart As Integer = targetRange.Start
+            sourceRange.Copy()
+            targetRange.Paste()
+            Dim bRange As Word.Range = targetRange.Duplicate
+            bRange.SetRange(tStart, tStart + sourceRange.End - sourceRange.Start + 1)
+            CurDocument.Bookmarks.Add("otTarget", bRange)
+            bRange.SetRange(bRange.End - 1, bRange.End - 1)
+            bRange.Select()
+        Finally
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Stores the open segment's pair in Fusion's memory as a new translation (Fusion propagates
+    ''' it through the document), and reopens it there; the segment stays open.
+    ''' </summary>
+    Public Sub DoAddAsNewTranslation()
+        Dim sourceText As String, targetText As String
+        Dim TranslatorCompany As String = ""
+        If Not SegmentAlreadyOpen() Then
+            CurApp.StatusBar = "No segment currently opened!"
+            Exit Sub
+        End If
+        Util.GetCurDocument()
+        Try
+            sourceText = Segment.RangeToFusion(BookmarkRange("otSource"))
+            targetText = Segment.RangeToFusion(TargetTextRange())
+            If Trim(targetText) = "" Then
+                CurApp.StatusBar = "The target is empty: nothing to add!"
+                Exit Sub
+            End If
+            CurApp.StatusBar = msgPropagatingTranslation
+            Server.FusionServer = Server.GetFusionServerNoCreate()
+            Server.FusionServer.CloseSegment(sourceText, targetText, CurDocument.Name, True)
+            Score = 100
+            Server.FusionServer.OpenSegment(sourceText, TranslatorCompany, Score, FullCount, False, GetActiveWindow.ToInt32)
+            CurApp.StatusBar = ""
+        Catch
+            Util.HandleError("")
+        Finally
+            Util.ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>Fusion's result picked in the Companion replaces the target.</summary>
+    Public Sub ReplaceFromCompanion()
+        Dim Result As String = ""
+        Dim resultScore As Integer = -1
+        Try
+            If Not SegmentAlreadyOpen() Then
+                CurApp.StatusBar = "No segment currently opened!"
+                Exit Sub
+            End If
+            Server.FusionServer = Server.GetFusionServerNoCreate()
+            Server.FusionServer.GetResult(Result, resultScore)
+            If resultScore <> -1 Then DoSetTarget(Result, resultScore)
+        Catch
+            Util.HandleError("")
+        End Try
+    End Sub
+
+    ''' <summary>After Segment.Expand or Reduce left SegmentRange resized, opens it again.</summary>
+    Public Sub DoOpenSegmentOnExpandReduce()
+        SegmentInTags = False
+        DoOpenSegment(True)
+    End Sub
+
+    Public Sub DoCopyField()
+        CopyFromSource(0)
+    End Sub
+
+    Public Sub DoCopyHyperlink()
+        CopyFromSource(1)
+    End Sub
+
+    Public Sub DoCopyImage()
+        CopyFromSource(2)
+    End Sub
+
+    ''' <summary>
+    ''' Copies the next field (Kind 0), hyperlink (1) or inline object (2) of the source to the
+    ''' caret in the target: the first one the target does not hold yet.
+    ''' </summary>
+    Private Sub CopyFromSource(ByVal Kind As Integer)
+        Dim itemName As String = New String() {"field", "hyperlink", "object"}(Kind)
+        Try
+            If Not SegmentAlreadyOpen() Then
+                CurApp.StatusBar = "No segment currently opened!"
+                Exit Sub
+            End If
+            Util.GetCurDocument()
+            Util.GetCurSelection()
+            Try
+                Dim sourceRange As Word.Range = BookmarkRange("otSource")
+                Dim targetRange As Word.Range = TargetTextRange()
+                Dim caret As Word.Range = SelectionRange.Duplicate
+                If Not caret.InRange(targetRange) Then
+                    caret = targetRange.Duplicate
+                    caret.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                End If
+                Dim sourceItems As List(Of Word.Range) = SourceItemRanges(sourceRange, Kind)
+                Dim n As Integer = SourceItemRanges(targetRange, Kind).Count
+                If n >= sourceItems.Count Then
+                    CurApp.StatusBar = "No more " & itemName & "s to copy in the source segment!"
+                    Exit Sub
+                End If
+                sourceItems(n).Copy()
+                caret.Paste()
+                caret.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                caret.Select()
+            Finally
+                Util.ReleaseSelection()
+                Util.ReleaseDocument()
+            End Try
+        Catch
+            Util.HandleError("")
+        End Try
+    End Sub
+
+    Private Function SourceItemRanges(ByVal aRange As Word.Range, ByVal Kind As Integer) As List(Of Word.Range)
+        Dim items As New List(Of Word.Range)
+        Dim i As Integer
+        If Kind = 2 Then
+            For i = 1 To aRange.InlineShapes.Count
+                items.Add(aRange.InlineShapes(i).Range)
+            Next
+        Else
+            For i = 1 To aRange.Fields.Count
+                Dim aField As Word.Field = aRange.Fields(i)
+                If (InStr(1, aField.Code.Text, "HYPERLINK", vbTextCompare) > 0) = (Kind = 1) Then
+                    Dim fRange As Word.Range = aField.Code.Duplicate
+                    fRange.SetRange(aField.Code.Start - 1, aField.Result.End + 1)
+                    items.Add(fRange)
+                End If
+            Next
+        End If
+        Return items
+    End Function
+
+    ''' <summary>
+    ''' Opens the next segment after the caret whose tags are in the for-review style; tells when
+    ''' there is none, or when its tags are damaged.
+    ''' </summary>
+    Public Sub OpenNextForReview()
+        Dim r As Word.Range
+        If Not Util.IsDocumentReady() Then Exit Sub
+        If SegmentAlreadyOpen() Then
+            MsgBox(msgCloseOpenSegment, MsgBoxStyle.Exclamation, titleFusionExclamation)
+            Exit Sub
+        End If
+        Util.GetCurDocument()
+        Util.GetCurSelection()
+        Try
+            Styles.GetTagStyles()
+            r = SelectionRange.Duplicate
+            r.End = DocumentRange.End
+            Do
+                Try
+                    r = FindRange(Segment.OpenTag, "", r)
+                Catch
+                    MsgBox(msgNoSegmentForReview, MsgBoxStyle.Information, titleFusionInformation)
+                    Exit Sub
+                End Try
+                If StrComp(r.Style.NameLocal, Styles.TagStyleForReview, vbTextCompare) = 0 Then Exit Do
+                r.SetRange(r.End, DocumentRange.End)
+            Loop
+            Dim groupRange As Word.Range = r.Duplicate
+            groupRange.End = DocumentRange.End
+            If Not Segment.FindTags(groupRange) OrElse StrComp(FindRange(Segment.CloseTag, "", groupRange).Style.NameLocal, Styles.TagStyleForReview, vbTextCompare) <> 0 Then
+                MsgBox(msgReviewTagsDamaged, MsgBoxStyle.Critical, titleFusionExclamation)
+                Exit Sub
+            End If
+            r.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+            r.Select()
+        Finally
+            Util.ReleaseSelection()
+            Util.ReleaseDocument()
+        End Try
+        OpenSegmentNoGet()
     End Sub
 
     Public Sub Test()

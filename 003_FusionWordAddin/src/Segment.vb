@@ -774,10 +774,10 @@ EndOfEndPosFiguring:
             Loop While Not tagRange Is Nothing And resultRange.Start < InRange.End
         Finally
             If Not resultRange Is Nothing Then
-                Marshal.ReleaseComObject(resultRange)
+                Util.ReleaseObject(resultRange)
             End If
             If Not tagRange Is Nothing Then
-                Marshal.ReleaseComObject(tagRange)
+                Util.ReleaseObject(tagRange)
             End If
         End Try
 
@@ -840,7 +840,7 @@ EndOfEndPosFiguring:
         Catch
             ObjectAlreadyTagged = False
         Finally
-            Marshal.ReleaseComObject(tmpRange)
+            Util.ReleaseObject(tmpRange)
         End Try
     End Function
 
@@ -849,7 +849,7 @@ EndOfEndPosFiguring:
         Try
             ChangeStyleRange(tmpRange, Styles.TagStyle, Styles.TagStyle)
         Finally
-            Marshal.ReleaseComObject(tmpRange)
+            Util.ReleaseObject(tmpRange)
         End Try
     End Sub
 
@@ -986,6 +986,158 @@ ErrorCopyingField:
         ApplyStyleToTagStyles(aSourceRange)
         ApplyStyleToTagStyles(aTargetRange)
     End Sub
+
+    ''' <summary>
+    ''' Gives ToStyle to the tags in aRange ({n&gt;, &lt;}n{&gt;, &lt;n}) that are in FromStyle or in no
+    ''' tag style at all; tags in another tag style (guarded, for review) keep theirs.
+    ''' </summary>
+    Public Sub ChangeStyleRange(ByVal aRange As Word.Range, ByVal FromStyle As String, ByVal ToStyle As String)
+        Dim r As Word.Range
+        Dim aStyle As String
+        If ToStyle = "" Then Exit Sub
+        For Each aPattern As String In New String() {"\{[0-9]{1,3}\>", "\<\}[0-9]{1,3}\{\>", "\<[0-9]{1,3}\}"}
+            r = aRange.Duplicate
+            Do While r.Start < aRange.End
+                ClearRangeFind(r)
+                r.Find.Text = aPattern
+                r.Find.MatchWildcards = True
+                r.Find.Execute()
+                If Not r.Find.Found Then Exit Do
+                aStyle = If(r.Style Is Nothing, "", r.Style.NameLocal)
+                If StrComp(aStyle, ToStyle, vbTextCompare) <> 0 And (StrComp(aStyle, FromStyle, vbTextCompare) = 0 Or _
+                    Not (StrComp(aStyle, Styles.TagStyle, vbTextCompare) = 0 Or StrComp(aStyle, Styles.TagStyleGuarded, vbTextCompare) = 0 Or StrComp(aStyle, Styles.TagStyleForReview, vbTextCompare) = 0)) Then
+                    r.Style = ToStyle
+                End If
+                r.SetRange(r.End, aRange.End)
+            Loop
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Counterpart of RestoreFootNoteTags: the nth footnote placeholder (Chr(2)) in the target
+    ''' receives the nth footnote reference of the source, cut from there; both places are tagged
+    ''' {n&gt;…&lt;n} so that RestoreFootNoteTags can put the reference back. Hide hides the tags.
+    ''' </summary>
+    Public Sub ArrangeFootNoteTagsInRange(ByRef aSourceRange As Word.Range, ByRef aTargetRange As Word.Range, ByVal Hide As Boolean)
+        Dim placeRange As Word.Range = Nothing
+        Dim refRange As Word.Range
+        Dim n As Integer = 0
+        Do While n < aSourceRange.Footnotes.Count
+            If Not FindSpecial(Chr(2), aTargetRange, placeRange) Then Exit Do
+            If placeRange.Footnotes.Count > 0 Then Continue Do
+            n = n + 1
+            refRange = aSourceRange.Footnotes.Item(n).Reference.Duplicate
+            If ObjectAlreadyTagged(refRange) Then Continue Do
+            refRange.Cut()
+            refRange.Text = "{" & n & "><" & n & "}"
+            If Hide Then refRange.Font.Hidden = True
+            placeRange.Paste()
+            Dim tagRange As Word.Range = placeRange.Duplicate
+            tagRange.Collapse(wdCollapseEnd)
+            tagRange.Text = "<" & n & "}"
+            If Hide Then tagRange.Font.Hidden = True
+            tagRange = placeRange.Duplicate
+            tagRange.Collapse(wdCollapseStart)
+            tagRange.Text = "{" & n & ">"
+            If Hide Then tagRange.Font.Hidden = True
+            placeRange.SetRange(placeRange.Start, placeRange.End + Len("<" & n & "}"))
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Grows the open segment by the next sentence of its paragraph: the segment is taken back to
+    ''' its source and SegmentRange covers both sentences. With no next sentence the segment opens
+    ''' again as it was and the result is False.
+    ''' </summary>
+    Public Function Expand() As Boolean
+        Dim r As Word.Range
+        Dim inTags As Boolean
+        If Not SegmentAlreadyOpen() Then
+            CurApp.StatusBar = "No segment currently opened!"
+            Return False
+        End If
+        GetCurDocument()
+        Try
+            r = Main.RemoveSegmentTags(False)
+            If r Is Nothing Then Return False
+            SegmentRange = r.Duplicate
+            r.Collapse(wdCollapseEnd)
+            If Parse(r, inTags, True, True) AndAlso Not inTags AndAlso r.Start >= SegmentRange.End AndAlso _
+                r.Paragraphs.First.Range.Start = SegmentRange.Paragraphs.First.Range.Start Then
+                SegmentRange.End = r.End
+                SegmentInTags = False
+                Return True
+            End If
+            SegmentInTags = False
+            Main.DoOpenSegment(True)
+            Return False
+        Finally
+            ReleaseDocument()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Shrinks the open segment by its last sentence, as Expand does. A segment of one sentence
+    ''' opens again as it was and the result is False.
+    ''' </summary>
+    Public Function Reduce() As Boolean
+        Dim r As Word.Range
+        Dim inTags As Boolean
+        Dim lastEnd As Integer = -1
+        If Not SegmentAlreadyOpen() Then
+            CurApp.StatusBar = "No segment currently opened!"
+            Return False
+        End If
+        GetCurDocument()
+        Try
+            r = Main.RemoveSegmentTags(False)
+            If r Is Nothing Then Return False
+            SegmentRange = r.Duplicate
+            r.Collapse(wdCollapseStart)
+            Do While Parse(r, inTags, True, True) AndAlso r.End < SegmentRange.End
+                lastEnd = r.End
+                r.Collapse(wdCollapseEnd)
+            Loop
+            SegmentInTags = False
+            If lastEnd > SegmentRange.Start Then
+                SegmentRange.End = lastEnd
+                Return True
+            End If
+            Main.DoOpenSegment(True)
+            Return False
+        Finally
+            ReleaseDocument()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Copies object ObjectNo of the source, with its tags {n&gt;…&lt;n}, to the caret in the target
+    ''' (its end when the caret is elsewhere). False when the source has no such object.
+    ''' </summary>
+    Public Function DoMoveObject(ByVal ObjectNo As Integer) As Boolean
+        Dim objRange As Word.Range
+        Dim caret As Word.Range
+        GetCurDocument()
+        GetCurSelection()
+        Try
+            Dim targetRange As Word.Range = Main.TargetTextRange()
+            objRange = FindObjectTagRange(Main.BookmarkRange("otSource"), ObjectNo)
+            If objRange Is Nothing Then Return False
+            caret = SelectionRange.Duplicate
+            If Not caret.InRange(targetRange) Then
+                caret = targetRange.Duplicate
+                caret.Collapse(wdCollapseEnd)
+            End If
+            objRange.Copy()
+            caret.Paste()
+            caret.Collapse(wdCollapseEnd)
+            caret.Select()
+            Return True
+        Finally
+            ReleaseSelection()
+            ReleaseDocument()
+        End Try
+    End Function
 
     Public Function IsUppercase(ByVal aChar As String) As Boolean
         ' These helpers read only the first character and raise on an empty string.
