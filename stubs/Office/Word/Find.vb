@@ -382,11 +382,15 @@ Public Class Font
         End Set
     End Property
 
-    ''' <summary>Removes direct character formatting (the character style stays).</summary>
+    ''' <summary>Resets the character formatting, as Ctrl+Space: direct formatting and the
+    ''' character style go.</summary>
     Public Sub Reset()
         If r Is Nothing Then
             vals.Clear()
         Else
+            For i = r.S To r.E - 1
+                r.St.Fmts(i).Style = ""
+            Next
             For Each n In {"Hidden", "Bold", "Italic", "Underline", "Color"}
                 SetAll(r, n, CharFmt.Unset)
             Next

@@ -669,7 +669,7 @@ Public Class Range
             Dim n As String = If(TypeOf value Is Style, CType(value, Style).NameLocal, CStr(value))
             Dim sty = St.Doc.Styles.Find(n)
             If sty Is Nothing Then Throw WordError(5834, "Item with specified name does not exist.")
-            If sty.Type = WdStyleType.wdStyleTypeParagraph Then n = ""
+            If sty.Type = WdStyleType.wdStyleTypeParagraph OrElse sty.NameLocal = "Default Paragraph Font" Then n = ""
             For i = S To E - 1
                 St.Fmts(i).Style = n
             Next
