@@ -224,4 +224,48 @@ Public Module Protection
         End Try
     End Sub
 
+    ''' <summary>
+    ''' True when the key would touch tag text: the selection, or with an empty selection the
+    ''' character after the caret (Forward) or before it, holds text in a protected tag style.
+    ''' </summary>
+    Public Function IsProtected(ByVal Forward As Boolean) As Boolean
+        Dim aRange As Word.Range
+        GetCurSelection()
+        Try
+            aRange = CurSelection.Range.Duplicate
+            If aRange.Start = aRange.End Then
+                If Forward Then
+                    aRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                Else
+                    aRange.MoveStart(Word.WdUnits.wdCharacter, -1)
+                End If
+                ' At the edge of the story there is nothing to delete.
+                If aRange.Start = aRange.End Then Return False
+            End If
+            Return IsStyleProtectedInRange(aRange)
+        Finally
+            ReleaseSelection()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' True when some text of r is in the style StyleName. A style the document does not have
+    ''' cannot be found (Word raises an error for it).
+    ''' </summary>
+    Public Function FindStyleInRange(ByVal StyleName As String, ByVal r As Word.Range) As Boolean
+        Dim aRange As Word.Range = r.Duplicate
+        Try
+            ClearRangeFind(aRange)
+            With aRange.Find
+                .Text = ""
+                .Style = StyleName
+                .Format = True
+                .Execute()
+            End With
+            Return aRange.Find.Found
+        Catch
+            Return False
+        End Try
+    End Function
+
 End Module

@@ -47,4 +47,22 @@ Public Module Styles
         TagStyleForReview = "fusionSegmentForReview"
     End Function
 
+    ''' <summary>
+    ''' Makes sure the document has the tag styles (character styles, added when missing) and sets
+    ''' TagStyle and ExpTagStyle to the names GetTagStyles chose.
+    ''' </summary>
+    Public Sub AddTagStyles(ByVal aDoc As Word.Document)
+        GetTagStyles()
+        For Each aName As String In New String() {TagStyleName, ExpTagStyleName, TagStyleGuardedName, TagStyleForReviewName}
+            aTagStyle = Nothing
+            Try
+                aTagStyle = aDoc.Styles(aName)
+            Catch
+            End Try
+            If aTagStyle Is Nothing Then aTagStyle = aDoc.Styles.Add(aName, Word.WdStyleType.wdStyleTypeCharacter)
+        Next
+        TagStyle = TagStyleName
+        ExpTagStyle = ExpTagStyleName
+    End Sub
+
 End Module

@@ -1319,6 +1319,130 @@ ErrorHandler:
         DoUnGuardAll()
     End Sub
 
+    ''' <summary>
+    ''' Wraps the selection in guard tags, {0&gt; before it and &lt;0} after it, in the guarded tag
+    ''' style, so the segment search skips it.
+    ''' </summary>
+    Public Sub DoGuardSelection()
+        Dim IsGuarded As Boolean
+        Dim OpenTag As Word.Range = Nothing
+        Dim CloseTag As Word.Range = Nothing
+        Dim aRange As Word.Range
+
+        GetCurSelection()
+        Try
+            CurSelection.ShrinkDiscontiguousSelection()
+            aRange = CurSelection.Range.Duplicate
+            If aRange.Start = aRange.End Then
+                CurApp.StatusBar = msgNothingToGuard
+            ElseIf Not IsRangeGuarded(aRange, IsGuarded, OpenTag, CloseTag) Then
+                MsgBox(msgGuardTagsDamaged, MsgBoxStyle.Critical, titleFusionExclamation)
+            ElseIf IsGuarded Then
+                CurApp.StatusBar = msgAlreadyGuarded
+            Else
+                ' The closing tag goes in first, so the start of the selection stays where it was.
+                Dim StartPos As Integer = aRange.Start
+                InsertGuardTag(aRange, aRange.End, "<0}")
+                InsertGuardTag(aRange, StartPos, "{0>")
+                HasGuardedRanges = True
+            End If
+        Finally
+            ReleaseSelection()
+        End Try
+    End Sub
+
+    Private Sub InsertGuardTag(ByVal aRange As Word.Range, ByVal Pos As Integer, ByVal aTag As String)
+        aRange.SetRange(Pos, Pos)
+        aRange.Text = aTag
+        aRange.SetRange(Pos, Pos + Len(aTag))
+        aRange.Style = Styles.TagStyleGuarded
+    End Sub
+
+    ''' <summary>
+    ''' Deletes every guard tag, in every story of the document; the guarded text stays.
+    ''' </summary>
+    Public Sub DoUnGuardAll()
+        Dim aStory As Word.Range
+        Dim aTag As Word.Range
+
+        GetCurDocument()
+        Try
+            For Each aStory In CurDocument.StoryRanges
+                Do While aStory IsNot Nothing
+                    For Each aPattern As String In New String() {Segment.OpenTag, Segment.CloseTag}
+                        aTag = FindGuardTag(aPattern, aStory, aStory.Start)
+                        Do While aTag IsNot Nothing
+                            aTag.Delete()
+                            aTag = FindGuardTag(aPattern, aStory, aStory.Start)
+                        Loop
+                    Next
+                    aStory = aStory.NextStoryRange
+                Loop
+            Next
+            HasGuardedRanges = False
+        Finally
+            ReleaseDocument()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Walks the guard tags of r's story from its start, pairing each opening tag with the next
+    ''' closing one. Returns False when the tags are damaged: a closing tag with no opening one
+    ''' before it, an opening tag with no closing one, or two opening tags in a row. Otherwise
+    ''' IsGuarded tells whether r overlaps a guarded part (an empty r: lies in it), and OpenTag and
+    ''' CloseTag are that part's tags.
+    ''' </summary>
+    Public Function IsRangeGuarded(ByVal r As Word.Range, ByRef IsGuarded As Boolean, ByRef OpenTag As Word.Range, ByRef CloseTag As Word.Range) As Boolean
+        Dim aOpen As Word.Range, aClose As Word.Range, aNext As Word.Range
+        Dim Pos As Integer = 0
+        Dim Limit As Integer = MaxLong(r.End, r.Start + 1)
+
+        IsGuarded = False
+        OpenTag = Nothing
+        CloseTag = Nothing
+        Do
+            aOpen = FindGuardTag(Segment.OpenTag, r, Pos)
+            aClose = FindGuardTag(Segment.CloseTag, r, Pos)
+            If aOpen Is Nothing OrElse aOpen.Start >= Limit Then
+                ' No guard starts before the end of r: a closing tag before the next opening one
+                ' has lost its opening tag.
+                Return aClose Is Nothing OrElse (aOpen IsNot Nothing AndAlso aClose.Start > aOpen.Start)
+            End If
+            If aClose Is Nothing OrElse aClose.Start < aOpen.End Then Return False
+            aNext = FindGuardTag(Segment.OpenTag, r, aOpen.End)
+            If aNext IsNot Nothing AndAlso aNext.Start < aClose.Start Then Return False
+            If aClose.End > r.Start Then
+                IsGuarded = True
+                OpenTag = aOpen
+                CloseTag = aClose
+                Return True
+            End If
+            Pos = aClose.End
+        Loop
+    End Function
+
+    ''' <summary>
+    ''' The first tag matching Pattern in the guarded tag style, from Pos to the end of aRange's
+    ''' story, or Nothing. A document without the guarded style has no guard tags.
+    ''' </summary>
+    Private Function FindGuardTag(ByVal Pattern As String, ByVal aRange As Word.Range, ByVal Pos As Integer) As Word.Range
+        Dim aTag As Word.Range = aRange.Duplicate
+        Try
+            aTag.SetRange(Pos, aTag.StoryLength)
+            ClearRangeFind(aTag)
+            With aTag.Find
+                .Text = Pattern
+                .MatchWildcards = True
+                .Style = Styles.TagStyleGuarded
+                .Format = True
+                .Execute()
+            End With
+            If aTag.Find.Found Then Return aTag
+        Catch
+        End Try
+        Return Nothing
+    End Function
+
     Public Function RunningXP() As Boolean
         RunningXP = False
         ' Version 10 and every later version count here.
