@@ -101,8 +101,13 @@ Friend Class Story
         Return Text(i)
     End Function
 
+    Private pruneAt As Integer = 64
+
     Public Sub Register(ByVal r As Range)
-        If live.Count > 64 Then live.RemoveAll(Function(w) Not w.IsAlive)
+        If live.Count > pruneAt Then
+            live.RemoveAll(Function(w) Not w.IsAlive)
+            pruneAt = live.Count * 2 + 64
+        End If
         live.Add(New WeakReference(r))
     End Sub
 
@@ -401,7 +406,7 @@ Public Class Range
                     End If
                     If c = "."c OrElse c = "!"c OrElse c = "?"c Then
                         Dim j = i + 1
-                        While j < t.Length AndAlso ".!?""')»”’".IndexOf(t(j)) >= 0
+                        While j < t.Length AndAlso (".!?""')»" & ChrW(&H201D) & ChrW(&H2019)).IndexOf(t(j)) >= 0
                             j += 1
                         End While
                         If j < t.Length AndAlso (t(j) = " "c OrElse t(j) = vbTab OrElse t(j) = ChrW(160)) Then
@@ -456,7 +461,14 @@ Public Class Range
 
     ''' <summary>Moves a position by count units; returns the units actually moved.</summary>
     Private Function MovePos(ByRef p As Integer, ByVal unit As Object, ByVal count As Integer) As Integer
-        Dim b = Bounds(St, If(unit Is Nothing, WdUnits.wdCharacter, CType(CInt(unit), WdUnits)))
+        Dim u = If(unit Is Nothing, WdUnits.wdCharacter, CType(CInt(unit), WdUnits))
+        If u = WdUnits.wdCharacter Then
+            Dim q = Math.Max(0, Math.Min(St.Length, p + count))
+            Dim n = q - p
+            p = q
+            Return n
+        End If
+        Dim b = Bounds(St, u)
         Dim moved = 0
         While moved < Math.Abs(count)
             Dim q = StepTo(b, p, count > 0)
