@@ -363,7 +363,7 @@ Public Class Hyperlinks
         Dim shown = If(TextToDisplay Is Nothing, a.Text, CStr(TextToDisplay))
         Dim p = a.S
         a.Text = ChrW(19) & "HYPERLINK """ & CStr(Address) & """" & ChrW(20) & shown & ChrW(21)
-        Dim h As New Range(a.St, a.S + 1, a.E - shown.Length - 2)
+        Dim h As New Range(a.St, a.E - 1 - shown.Length, a.E - 1)
         h.Style = "Hyperlink"
         Return New Hyperlink(New Fields(New Range(a.St, p, p)).List.First())
     End Function
