@@ -1583,10 +1583,13 @@ ErrorHandler:
         Return CurDocument.Bookmarks.Item(bName).Range.Duplicate
     End Function
 
-    ''' <summary>The target of the open segment, without its closing paragraph mark.</summary>
+    ''' <summary>
+    ''' The target of the open segment, without its paragraph marks: the text between the middle
+    ''' and the close tag, wherever the caret typed it (GetCurDocument held).
+    ''' </summary>
     Public Function TargetTextRange() As Word.Range
-        Dim r As Word.Range = BookmarkRange("otTarget")
-        If r.End > r.Start AndAlso r.Characters.Last.Text = vbCr Then r.End = r.End - 1
+        Dim r As Word.Range = BookmarkRange("otTU")
+        r.SetRange(FindRange(Segment.MiddleTag, "", r).End + 1, FindRange(Segment.CloseTag, "", r).Start - 1)
         Return r
     End Function
 

@@ -17,9 +17,10 @@ Public Module Server
         ' check to see if Fusion is running
         On Error Resume Next
         ' With the path omitted, GetObject only attaches to an instance that is already running.
-        ' When there is none, error 429 is raised and swallowed here.
+        ' When there is none, an error (429, or 5) is raised and swallowed here; FusionServer may
+        ' still hold the object of an earlier call then.
         FusionServer = GetObject(, FusionServerName)
-        If FusionServer Is Nothing Or Err.Number = 429 Then
+        If FusionServer Is Nothing Or Err.Number <> 0 Then
             Err.Clear()
             FusionServer = GetObject("", FusionServerName)
         End If

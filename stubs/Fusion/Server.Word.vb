@@ -61,7 +61,8 @@ Partial Public Class Server
         ' " ", the delimiter, 6 flags (space, abbreviation, except upper/lower/symbol/number),
         ' the extend chars, ";".
         Delimiters = {" .110100)""';", " !100000)""';", " ?100000)""';"}
-        Abbreviations = {"e.g.", "i.e.", "etc.", "Mr.", "Mrs.", "Dr.", "No."}
+        ' Abbreviations as the add-in compares them: the word before the dot.
+        Abbreviations = {"Mr", "Mrs", "Ms", "Dr", "No", "etc", "vs"}
         SaveAsName = Nothing
         UseColors = False : KeepSource = False : SourceBreak = False : TargetBreak = False
         BatchFile = Nothing : BatchSaveAs = Nothing
