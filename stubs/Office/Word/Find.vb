@@ -118,12 +118,16 @@ Public Class Find
 
     Private Function FormatOk(ByVal st As Story, ByVal a As Integer, ByVal b As Integer) As Boolean
         If Style Is Nothing AndAlso Font.Unconditional Then Return True
-        Dim name = If(Style Is Nothing, Nothing, If(TypeOf Style Is Style, CType(Style, Style).NameLocal, CStr(Style)))
+        Dim sty As Style = Nothing
+        If Style IsNot Nothing Then sty = st.Doc.Styles(If(TypeOf Style Is Style, CType(Style, Style).NameLocal, CStr(Style)))
         For i = a To b - 1
-            If name IsNot Nothing Then
+            If sty IsNot Nothing Then
                 Dim s = st.Fmts(i).Style
-                If Not String.Equals(If(s = "", "Default Paragraph Font", s), name, StringComparison.OrdinalIgnoreCase) AndAlso
-                   Not (s = "" AndAlso st.Doc.Styles.Find(name)?.Type = WdStyleType.wdStyleTypeParagraph) Then Return False
+                If sty.Type = WdStyleType.wdStyleTypeParagraph Then
+                    If sty.NameLocal <> "Normal" Then Return False
+                ElseIf Not String.Equals(If(s = "", "Default Paragraph Font", s), sty.NameLocal, StringComparison.OrdinalIgnoreCase) Then
+                    Return False
+                End If
             End If
             If Not Font.Matches(st, i) Then Return False
         Next
