@@ -73,7 +73,7 @@ Public Module FixDocument
       ' Extend to the paragraph or cell end first, since each tag search below anchors on a
       ' paragraph mark (^13).
       MoveSelectionUntil(Util.CurSelection, vbCr & vbCr & vbLf, vbCr & ChrW(7))
-      workRange = SelectionRange.Duplicate
+      workRange = CurSelection.Range.Duplicate
       Try
         If FindWildCard("\{[0-9]{1,3}\>*(^13)") Then
           If Not FindWildCard(fixMiddleTag) Then
@@ -88,7 +88,7 @@ Public Module FixDocument
         If FindWildCard("\<\}[0-9]{1,3}\{\>*(^13)") Then
           If Not FindWildCard(fixCloseTag) Then
             middleToken = FindWildCard("(\<\}[0-9]{1,3}\{\>)(*)(^13)", "\1\3")
-            aCloseRange = SelectionRange.Duplicate
+            aCloseRange = CurSelection.Range.Duplicate
           End If
         End If
         ReleaseSelection()
@@ -97,7 +97,7 @@ Public Module FixDocument
         If FindWildCard("\<[0-9]{1,3}\}*(^13)") Then
           If Not FindWildCard(fixMiddleTag) Then
             closeToken = FindWildCard("(\<[0-9]{1,3}\})(*)(^13)", "\1\3")
-            aTargetRange = SelectionRange.Duplicate
+            aTargetRange = CurSelection.Range.Duplicate
           End If
         End If
         ReleaseSelection()
@@ -109,7 +109,7 @@ Public Module FixDocument
           If FileStartAndEnd Then
             CurSelection.Start = aStartRange.Start
             CurSelection.End = aTargetRange.End
-            aFullRange = SelectionRange.Duplicate
+            aFullRange = CurSelection.Range.Duplicate
             aSourceRange = aStartRange.Duplicate
             aTargetRange1 = aCloseRange.Duplicate
             aSourceRange.Start = aStartRange.End
