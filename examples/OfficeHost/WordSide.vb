@@ -60,7 +60,7 @@ Public Class WordSide
                 If r.Find.Execute(FindText:=arg) Then r.Select() Else Console.WriteLine("not found: " & arg)
             Case "type" : sel.TypeText(arg)
             Case "field" : Field(sel, two(0), If(two.Length > 1, two(1), ""))
-            Case "link" : app.ActiveDocument.Hyperlinks.Add(sel.Range, two(0), TextToDisplay:=If(two.Length > 1, two(1), two(0)))
+            Case "link" : Field(sel, "HYPERLINK """ & two(0) & """", If(two.Length > 1, two(1), two(0)))
             Case "picture" : app.ActiveDocument.InlineShapes.AddPicture(arg, Range:=sel.Range)
             Case "footnote" : app.ActiveDocument.Footnotes.Add(sel.Range, Text:=arg)
             Case "activate" : app.Documents(arg).Activate()

@@ -84,11 +84,6 @@ Public Class Document
         End Get
     End Property
 
-    Public ReadOnly Property Hyperlinks As Hyperlinks
-        Get
-            Return Content.Hyperlinks
-        End Get
-    End Property
 
     Public ReadOnly Property InlineShapes As InlineShapes
         Get
@@ -114,27 +109,9 @@ Public Class Document
         End Get
     End Property
 
-    Public ReadOnly Property Characters As RangeList
-        Get
-            Return Content.Characters
-        End Get
-    End Property
 
-    Public ReadOnly Property Words As RangeList
-        Get
-            Return Content.Words
-        End Get
-    End Property
 
-    Public ReadOnly Property Sentences As RangeList
-        Get
-            Return Content.Sentences
-        End Get
-    End Property
 
-    Public Function ComputeStatistics(ByVal Statistic As WdStatistic) As Integer
-        Return Content.ComputeStatistics(Statistic)
-    End Function
 
     Public Sub UndoClear()
     End Sub
@@ -185,7 +162,7 @@ Public Class Document
         If FileName IsNot Nothing Then FullName = IO.Path.GetFullPath(CStr(FileName))
         Dim o As New List(Of String) From {Header}
         For Each s In Styles.Cast(Of Style)()
-            o.Add("style " & CInt(s.Type) & " " & CInt(s.Font.Value("Hidden")) & " " & s.Font.Value("Color") & " " & s.Font.Value("Bold") & " " & CharFmt.Escape(s.NameLocal))
+            o.Add("style " & CInt(s.Type) & " " & CInt(s.Font.Value("Hidden")) & " " & s.Font.Value("Color") & " " & CharFmt.Escape(s.NameLocal))
         Next
         For Each kv In Stories
             Dim st = kv.Value
@@ -212,9 +189,6 @@ Public Class Document
         Saved = True
     End Sub
 
-    Public Sub SaveAs2(Optional ByVal FileName As Object = Nothing, Optional ByVal FileFormat As Object = Nothing)
-        SaveAs(FileName, FileFormat)
-    End Sub
 
     Friend Sub Load(ByVal path As String)
         Dim lines = File.ReadAllLines(path)
@@ -240,12 +214,11 @@ Public Class Document
                 Case "story"
                     st = GetStory(CType(CInt(w(1)), WdStoryType), True)
                 Case "style"
-                    Dim name = CharFmt.Unescape(String.Join(" ", w.Skip(5)))
+                    Dim name = CharFmt.Unescape(String.Join(" ", w.Skip(4)))
                     Dim s = Styles.Find(name)
                     If s Is Nothing Then s = Styles.Add(name, CInt(w(1)))
                     If CInt(w(2)) <> CharFmt.Unset Then s.Font.Hidden = CInt(w(2))
                     If CInt(w(3)) <> CharFmt.Unset Then s.Font.Color = CInt(w(3))
-                    If CInt(w(4)) <> CharFmt.Unset Then s.Font.Bold = CInt(w(4))
                 Case "fmt"
                     Dim s = Stories(CType(CInt(w(1)), WdStoryType))
                     Dim f = CharFmt.Load(String.Join(" ", w.Skip(4)))
@@ -354,8 +327,6 @@ Public Class View
     Public Property ShowHiddenText As Boolean
     Public Property ShowFieldCodes As Boolean
     Public Property SplitSpecial As WdSpecialPane = WdSpecialPane.wdPaneNone
-    Public Property Type As WdViewType = WdViewType.wdPrintView
-    Public Property ShowRevisionsAndComments As Boolean = True
 End Class
 
 Public Class Pane
@@ -430,22 +401,15 @@ End Class
 Public Class KeyBinding
     Public ReadOnly Property KeyCode As Integer
     Public ReadOnly Property KeyCode2 As Integer
-    Public ReadOnly Property Command As String
-    Private ReadOnly owner As Template
-    Friend Sub New(ByVal aTemplate As Template, ByVal aCommand As String, ByVal aKeyCode As Integer, ByVal aKeyCode2 As Integer)
-        owner = aTemplate : Command = aCommand : KeyCode = aKeyCode : KeyCode2 = aKeyCode2
-    End Sub
     Public ReadOnly Property KeyString As String
         Get
-            Return KeyCode.ToString() & If(KeyCode2 <> WdKey.wdNoKey, "," & KeyCode2, "")
+            Return KeyCode & "," & KeyCode2
         End Get
     End Property
-    Public Sub Clear()
-        owner.Bindings.Remove(Me)
-    End Sub
 End Class
 
-''' <summary>The key bindings of the current customization context (a template).</summary>
+''' <summary>The key bindings of the current customization context (a template): the stand-in's
+''' templates have none of their own.</summary>
 Public Class KeyBindings
     Implements IEnumerable
     Private ReadOnly t As Template
@@ -457,17 +421,6 @@ Public Class KeyBindings
             Return t.Bindings.Count
         End Get
     End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As KeyBinding
-        Get
-            Return t.Bindings(Index - 1)
-        End Get
-    End Property
-    Public Function Add(ByVal KeyCategory As WdKeyCategory, ByVal Command As String, ByVal KeyCode As Integer, Optional ByVal KeyCode2 As Object = Nothing, Optional ByVal CommandParameter As Object = Nothing) As KeyBinding
-        Dim b As New KeyBinding(t, Command, KeyCode, If(KeyCode2 Is Nothing, WdKey.wdNoKey, CInt(KeyCode2)))
-        t.Bindings.RemoveAll(Function(x) x.KeyCode = b.KeyCode AndAlso x.KeyCode2 = b.KeyCode2)
-        t.Bindings.Add(b)
-        Return b
-    End Function
     Public Sub ClearAll()
         t.Bindings.Clear()
     End Sub
@@ -487,10 +440,7 @@ Public Class _Application
     Public Property CustomizationContext As Object
     Public Property ScreenUpdating As Boolean = True
     Public Property StatusBar As String = ""
-    Public Property Visible As Boolean = True
-    Public Property DisplayAlerts As Integer
     Public ReadOnly Property Version As String = "16.0"
-    Public ReadOnly Property Name As String = "Microsoft Word"
     Public ReadOnly Property Language As Microsoft.Office.Core.MsoLanguageID = Microsoft.Office.Core.MsoLanguageID.msoLanguageIDEnglishUS
     Private active As Document
 
@@ -552,11 +502,6 @@ Public Class _Application
         Return New Microsoft.Office.Core.FileDialog(Type)
     End Function
 
-    Public Sub Quit(Optional ByVal SaveChanges As Object = Nothing)
-        For Each d In Documents.List.ToList()
-            d.Close(SaveChanges)
-        Next
-    End Sub
 End Class
 
 Public Class Application

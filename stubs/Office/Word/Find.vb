@@ -12,8 +12,6 @@ Public Class Find
     Public Property MatchCase As Boolean
     Public Property MatchWholeWord As Boolean
     Public Property MatchWildcards As Boolean
-    Public Property MatchSoundsLike As Boolean
-    Public Property MatchAllWordForms As Boolean
     Public Property Style As Object
     Public ReadOnly Property Font As New Font(Nothing)
     Public ReadOnly Property Replacement As New Replacement
@@ -350,32 +348,8 @@ Public Class Font
         End Set
     End Property
 
-    Public Property Bold As Integer
-        Get
-            Return GetFlag("Bold")
-        End Get
-        Set(ByVal value As Integer)
-            SetFlag("Bold", value)
-        End Set
-    End Property
 
-    Public Property Italic As Integer
-        Get
-            Return GetFlag("Italic")
-        End Get
-        Set(ByVal value As Integer)
-            SetFlag("Italic", value)
-        End Set
-    End Property
 
-    Public Property Underline As Integer
-        Get
-            Return GetFlag("Underline")
-        End Get
-        Set(ByVal value As Integer)
-            SetFlag("Underline", value)
-        End Set
-    End Property
 
     Public Property Color As Integer
         Get
@@ -395,7 +369,7 @@ Public Class Font
             For i = r.S To r.E - 1
                 r.St.Fmts(i).Style = ""
             Next
-            For Each n In {"Hidden", "Bold", "Italic", "Underline", "Color"}
+            For Each n In {"Hidden", "Color"}
                 SetAll(r, n, CharFmt.Unset)
             Next
         End If
@@ -421,7 +395,7 @@ Public Class ParagraphFormat
 
     Public ReadOnly Property Shading As Shading
         Get
-            Return New Shading(r, True)
+            Return New Shading(Me)
         End Get
     End Property
 
@@ -440,36 +414,29 @@ Public Class ParagraphFormat
     End Property
 End Class
 
-''' <summary>Shading of the characters or (from ParagraphFormat) of the paragraphs of a range.</summary>
+''' <summary>The shading of the paragraphs of a range.</summary>
 Public Class Shading
-    Private ReadOnly r As Range
-    Private ReadOnly para As Boolean
-    Friend Sub New(ByVal aRange As Range, ByVal aPara As Boolean)
-        r = aRange
-        para = aPara
+    Private ReadOnly pf As ParagraphFormat
+    Friend Sub New(ByVal aFormat As ParagraphFormat)
+        pf = aFormat
     End Sub
-    Private Function Places() As List(Of Integer)
-        Return If(para, New ParagraphFormat(r).Marks(), Enumerable.Range(r.S, r.E - r.S).ToList())
-    End Function
     Public Property Texture As Integer
     Public Property BackgroundPatternColor As Integer
         Get
-            Dim l = Places()
-            If l.Count = 0 Then Return WdColor.wdColorAutomatic
-            Dim v = If(para, r.St.Fmts(l(0)).ParaShading, r.St.Fmts(l(0)).Shading)
+            Dim l = pf.Marks()
+            Dim v = If(l.Count = 0, CharFmt.Unset, pf.Story.Fmts(l(0)).ParaShading)
             Return If(v = CharFmt.Unset, WdColor.wdColorAutomatic, v)
         End Get
         Set(ByVal value As Integer)
             If value = WdColor.wdColorAutomatic Then value = CharFmt.Unset
-            For Each i In Places()
-                If para Then r.St.Fmts(i).ParaShading = value Else r.St.Fmts(i).Shading = value
+            For Each i In pf.Marks()
+                pf.Story.Fmts(i).ParaShading = value
             Next
         End Set
     End Property
 End Class
 
 Public Class Borders
-    Implements IEnumerable
     Private ReadOnly pf As ParagraphFormat
     Friend Sub New(ByVal aFormat As ParagraphFormat)
         pf = aFormat
@@ -484,19 +451,6 @@ Public Class Borders
     Public Property DistanceFromBottom As Integer
     Public Property DistanceFromRight As Integer
     Public Property Shadow As Boolean
-    ''' <summary>False removes the borders of the paragraphs.</summary>
-    Public Property Enable As Integer
-        Get
-            Return If(New Border(pf).LineStyle <> WdLineStyle.wdLineStyleNone, -1, 0)
-        End Get
-        Set(ByVal value As Integer)
-            Dim b As New Border(pf)
-            b.LineStyle = If(value <> 0, WdLineStyle.wdLineStyleSingle, WdLineStyle.wdLineStyleNone)
-        End Set
-    End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return {Item(WdBorderType.wdBorderTop), Item(WdBorderType.wdBorderLeft), Item(WdBorderType.wdBorderBottom), Item(WdBorderType.wdBorderRight)}.GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>A paragraph border: the stand-in keeps one line style and colour for all sides.</summary>

@@ -23,11 +23,6 @@ Public Class Selection
         End Get
     End Property
 
-    Public ReadOnly Property Type As WdSelectionType
-        Get
-            Return If(S = E, WdSelectionType.wdSelectionIP, WdSelectionType.wdSelectionNormal)
-        End Get
-    End Property
 
     Public Overrides Sub [Select]()
     End Sub
@@ -37,9 +32,6 @@ Public Class Selection
         Collapse(WdCollapseDirection.wdCollapseEnd)
     End Sub
 
-    Public Sub TypeParagraph()
-        TypeText(vbCr)
-    End Sub
 
     Public Sub TypeBackspace()
         If S = E Then
@@ -57,18 +49,7 @@ Public Class Selection
     Public Sub ShrinkDiscontiguousSelection()
     End Sub
 
-    Public Function HomeKey(Optional ByVal Unit As Object = WdUnits.wdLine, Optional ByVal Extend As Object = 0) As Integer
-        Return StartOf(Unit, Extend)
-    End Function
 
-    Public Function EndKey(Optional ByVal Unit As Object = WdUnits.wdLine, Optional ByVal Extend As Object = 0) As Integer
-        Dim r = EndOf(Unit, Extend)
-        If E >= St.Length Then
-            E = St.Length - 1
-            If S > E Then S = E
-        End If
-        Return r
-    End Function
 End Class
 
 Public Class Bookmark
@@ -171,19 +152,10 @@ Public Class Style
     Public ReadOnly Property NameLocal As String
     Public ReadOnly Property Type As WdStyleType
     Public ReadOnly Property Font As New Font(Nothing)
-    Public Property BaseStyle As Object = ""
-    Public Property Priority As Integer = 99
-    Public Property Visibility As Boolean
-    Public Property QuickStyle As Boolean
     Friend Sub New(ByVal aName As String, ByVal aType As WdStyleType)
         NameLocal = aName
         Type = aType
     End Sub
-    Public ReadOnly Property InUse As Boolean
-        Get
-            Return True
-        End Get
-    End Property
     Public Overrides Function ToString() As String
         Return NameLocal
     End Function
@@ -260,21 +232,8 @@ Public Class Field
             Return If(Sep >= 0, WdFieldKind.wdFieldKindWarm, WdFieldKind.wdFieldKindCold)
         End Get
     End Property
-    Public ReadOnly Property Type As WdFieldType
-        Get
-            Dim c = Code.Text.Trim().Split(" "c)(0).ToUpperInvariant()
-            Return If(c = "HYPERLINK", WdFieldType.wdFieldHyperlink, If(c = "PAGE", WdFieldType.wdFieldPage, If(c = "REF", WdFieldType.wdFieldRef, WdFieldType.wdFieldEmpty)))
-        End Get
-    End Property
     Public Sub [Select]()
         Call New Range(St, S, E).Select()
-    End Sub
-    Public Sub Delete()
-        St.Replace(S, E, "")
-    End Sub
-    Public Sub Unlink()
-        Dim t = If(Sep >= 0, Result.Text, "")
-        St.Replace(S, E, t)
     End Sub
 End Class
 
@@ -310,89 +269,13 @@ Public Class Fields
     End Function
 End Class
 
-''' <summary>A hyperlink: a HYPERLINK field, its result the text shown.</summary>
-Public Class Hyperlink
-    Private ReadOnly f As Field
-    Friend Sub New(ByVal aField As Field)
-        f = aField
-    End Sub
-    Public ReadOnly Property Address As String
-        Get
-            Dim m = Global.System.Text.RegularExpressions.Regex.Match(f.Code.Text, "HYPERLINK\s+""([^""]*)""")
-            Return m.Groups(1).Value
-        End Get
-    End Property
-    Public ReadOnly Property TextToDisplay As String
-        Get
-            Return f.Result.Text
-        End Get
-    End Property
-    Public ReadOnly Property Range As Range
-        Get
-            Return f.Result
-        End Get
-    End Property
-    Public Sub Delete()
-        f.Unlink()
-    End Sub
-End Class
 
-Public Class Hyperlinks
-    Implements IEnumerable
-    Private ReadOnly r As Range
-    Friend Sub New(ByVal aRange As Range)
-        r = aRange
-    End Sub
-    Private Function List() As List(Of Hyperlink)
-        Return New Fields(r).List.Where(Function(f) f.Type = WdFieldType.wdFieldHyperlink).Select(Function(f) New Hyperlink(f)).ToList()
-    End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List().Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Hyperlink
-        Get
-            Return List()(Index - 1)
-        End Get
-    End Property
-    ''' <summary>Puts a HYPERLINK field over the anchor range, showing its text.</summary>
-    Public Function Add(ByVal Anchor As Object, Optional ByVal Address As Object = Nothing, Optional ByVal SubAddress As Object = Nothing,
-                        Optional ByVal ScreenTip As Object = Nothing, Optional ByVal TextToDisplay As Object = Nothing) As Hyperlink
-        Dim a As Range = CType(Anchor, Range)
-        Dim shown = If(TextToDisplay Is Nothing, a.Text, CStr(TextToDisplay))
-        Dim p = a.S
-        a.Text = ChrW(19) & "HYPERLINK """ & CStr(Address) & """" & ChrW(20) & shown & ChrW(21)
-        Dim h As New Range(a.St, a.E - 1 - shown.Length, a.E - 1)
-        h.Style = "Hyperlink"
-        Return New Hyperlink(New Fields(New Range(a.St, p, p)).List.First())
-    End Function
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List().GetEnumerator()
-    End Function
-End Class
 
 ''' <summary>An inline picture: a Chr(1) character that carries its source name.</summary>
 Public Class InlineShape
     Public ReadOnly Property Range As Range
     Friend Sub New(ByVal r As Range)
         Range = r
-    End Sub
-    Public ReadOnly Property Type As WdInlineShapeType
-        Get
-            Return WdInlineShapeType.wdInlineShapePicture
-        End Get
-    End Property
-    Public ReadOnly Property AlternativeText As String
-        Get
-            Return Range.St.Fmts(Range.S).Shape
-        End Get
-    End Property
-    Public Sub Delete()
-        Range.Delete()
-    End Sub
-    Public Sub [Select]()
-        Range.Select()
     End Sub
 End Class
 
@@ -458,10 +341,6 @@ Public Class Footnote
             Return Doc.Notes.IndexOf(Me) + 1
         End Get
     End Property
-    Public Sub Delete()
-        Dim ref = Reference
-        If ref IsNot Nothing Then ref.Delete()
-    End Sub
 End Class
 
 Public Class Footnotes

@@ -10,11 +10,6 @@ Friend Class CharFmt
     Public Style As String = ""
     Public Hidden As Integer = Unset
     Public Color As Integer = Unset
-    Public Bold As Integer = Unset
-    Public Italic As Integer = Unset
-    Public Underline As Integer = Unset
-    Public Highlight As Integer = 0
-    Public Shading As Integer = Unset
     Public Language As Integer = 1033
     Public Shape As String = ""
     Public Note As Footnote
@@ -265,17 +260,6 @@ Public Class Range
         End Get
     End Property
 
-    Public Property FormattedText As Range
-        Get
-            Return Duplicate
-        End Get
-        Set(ByVal value As Range)
-            Dim t = value.Text, f = value.St.Fmts.GetRange(value.S, value.E - value.S).Select(Function(x) x.Clone()).ToList()
-            Dim a = S
-            St.Replace(S, E, t, f)
-            Place(St, a, a + t.Length)
-        End Set
-    End Property
 
     Public ReadOnly Property TextRetrievalMode As New TextRetrievalMode
 
@@ -297,13 +281,7 @@ Public Class Range
         Return aRange.St Is St AndAlso S >= aRange.S AndAlso E <= aRange.E
     End Function
 
-    Public Function InStory(ByVal aRange As Range) As Boolean
-        Return aRange.St Is St
-    End Function
 
-    Public Function IsEqual(ByVal aRange As Range) As Boolean
-        Return aRange.St Is St AndAlso S = aRange.S AndAlso E = aRange.E
-    End Function
 
 #Region "Editing"
     Public Sub InsertBefore(ByVal aText As String)
@@ -327,9 +305,6 @@ Public Class Range
         InsertAfter(vbCr)
     End Sub
 
-    Public Sub InsertParagraph()
-        Text = vbCr
-    End Sub
 
     Public Overridable Function Delete(Optional ByVal Unit As Object = WdUnits.wdCharacter, Optional ByVal Count As Object = 1) As Integer
         If E > S Then
@@ -517,21 +492,7 @@ Public Class Range
         Return (E - S) - before
     End Function
 
-    Public Function StartOf(Optional ByVal Unit As Object = WdUnits.wdWord, Optional ByVal Extend As Object = 0) As Integer
-        Dim b = Bounds(St, CType(CInt(Unit), WdUnits))
-        Dim ns = b.Where(Function(x) x <= S).Max(), d = ns - S
-        If CInt(Extend) = 0 Then E = ns
-        S = ns
-        Return d
-    End Function
 
-    Public Function EndOf(Optional ByVal Unit As Object = WdUnits.wdWord, Optional ByVal Extend As Object = 0) As Integer
-        Dim b = Bounds(St, CType(CInt(Unit), WdUnits))
-        Dim ne = b.Where(Function(x) x >= E).DefaultIfEmpty(St.Length).Min(), d = ne - E
-        If CInt(Extend) = 0 Then S = ne
-        E = ne
-        Return d
-    End Function
 
     Private Function InSet(ByVal i As Integer, ByVal cset As String) As Boolean
         Return i >= 0 AndAlso i < St.Length AndAlso cset.IndexOf(St.Text(i)) >= 0
@@ -577,33 +538,8 @@ Public Class Range
         Return n * d
     End Function
 
-    Public Function MoveEndUntil(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
-        Dim d = Dir(Count), m = Limit(Count), n = 0, p = E
-        While n < m
-            Dim i = If(d > 0, p, p - 1)
-            If i < 0 OrElse i >= St.Length Then Return 0
-            If InSet(i, Cset) Then Exit While
-            p += d : n += 1
-        End While
-        If n >= m Then Return 0
-        E = p
-        If S > E Then S = E
-        Return n * d
-    End Function
 
-    Public Function MoveWhile(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
-        Collapse(If(Dir(Count) > 0, WdCollapseDirection.wdCollapseStart, WdCollapseDirection.wdCollapseStart))
-        Dim r = MoveEndWhile(Cset, Count)
-        If Dir(Count) > 0 Then S = E Else E = S
-        Return r
-    End Function
 
-    Public Function MoveUntil(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
-        Collapse()
-        Dim r = MoveEndUntil(Cset, Count)
-        If Dir(Count) > 0 Then S = E Else E = S
-        Return r
-    End Function
 
     ''' <summary>The units of this range, whole, as ranges.</summary>
     Friend Function Units(ByVal unit As WdUnits) As List(Of Range)
@@ -624,17 +560,7 @@ Public Class Range
         End Get
     End Property
 
-    Public ReadOnly Property Words As RangeList
-        Get
-            Return New RangeList(Units(WdUnits.wdWord))
-        End Get
-    End Property
 
-    Public ReadOnly Property Sentences As RangeList
-        Get
-            Return New RangeList(Units(WdUnits.wdSentence))
-        End Get
-    End Property
 
     Public ReadOnly Property Paragraphs As Paragraphs
         Get
@@ -688,22 +614,7 @@ Public Class Range
         End Set
     End Property
 
-    Public Property HighlightColorIndex As Integer
-        Get
-            Return If(S < St.Length, St.Fmts(S).Highlight, 0)
-        End Get
-        Set(ByVal value As Integer)
-            For i = S To E - 1
-                St.Fmts(i).Highlight = value
-            Next
-        End Set
-    End Property
 
-    Public ReadOnly Property Shading As Shading
-        Get
-            Return New Shading(Me, False)
-        End Get
-    End Property
 
     Public ReadOnly Property Find As Find
         Get
@@ -724,11 +635,6 @@ Public Class Range
         End Get
     End Property
 
-    Public ReadOnly Property Hyperlinks As Hyperlinks
-        Get
-            Return New Hyperlinks(Me)
-        End Get
-    End Property
 
     Public ReadOnly Property InlineShapes As InlineShapes
         Get
@@ -866,27 +772,6 @@ Public Class Paragraph
     Friend Sub New(ByVal r As Range)
         Range = r
     End Sub
-    Public ReadOnly Property Format As ParagraphFormat
-        Get
-            Return Range.ParagraphFormat
-        End Get
-    End Property
-    Public Property Style As Object
-        Get
-            Return Range.Style
-        End Get
-        Set(ByVal value As Object)
-            Range.Style = value
-        End Set
-    End Property
-    Public ReadOnly Property [Next] As Paragraph
-        Get
-            Dim r = Range.Duplicate
-            r.Collapse(WdCollapseDirection.wdCollapseEnd)
-            If r.S >= r.St.Length Then Return Nothing
-            Return New Paragraph(r.Units(WdUnits.wdParagraph).First())
-        End Get
-    End Property
 End Class
 
 Public Class Paragraphs
