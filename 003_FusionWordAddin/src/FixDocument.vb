@@ -144,6 +144,8 @@ Public Module FixDocument
     Try
       With CurSelection
         Dim result As Integer = 0
+        ' The menu button comes here directly: the tag styles the closing applies must exist.
+        Styles.AddTagStyles(CurDocument)
         Main.DeleteBookmarks()
         For Each aStoryRange As Word.Range In CurDocument.StoryRanges
           Do While aStoryRange IsNot Nothing

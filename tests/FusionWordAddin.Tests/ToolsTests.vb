@@ -1,0 +1,83 @@
+' W19-W26, W29: Fusion's windows, the batch jobs, word count, fix document, shutdown.
+Imports Word = Microsoft.Office.Interop.Word
+
+Public Class ToolsTests
+    Private app As Word.Application
+    Private Const Cat As String = "The cat sat on the mat."
+
+    ''' <summary>Starts Word on P1 and P2, saved as a file in a new folder.</summary>
+    Private Function StartSaved(ByVal ParamArray paragraphs() As String) As AddinExpress.MSO.ADXAddinModule
+        Dim m = StartWord(app, 0, If(paragraphs.Length > 0, paragraphs, {P1, P2}))
+        app.ActiveDocument.SaveAs(IO.Path.Combine(Kit.TempDir(), "doc.doc"))
+        Return m
+    End Function
+
+    <Fact> Public Sub W19_ProfileOptions_OpensPreferences()
+        Assert.True(StartWord(app, 0, P1).Click("Profile Options"))
+        Assert.Contains("Preferences(0)", Fusion.Server.Received)
+    End Sub
+
+    <Fact> Public Sub W20_ShowFusion_ActivatesFusion()
+        Assert.True(StartWord(app, 0, P1).Click("Show Fusion"))
+        Assert.Contains("Activate()", Fusion.Server.Received)
+    End Sub
+
+    <Fact> Public Sub W21_Analyse_SendsEverySegmentLeavesDocument()
+        StartSaved().Click("Analyse")
+        Assert.Equal({Cat, "It was a sunny day.", "Birds sang.", "Mr. Smith came home.", "He was tired."}, Fusion.Server.Analysed)
+        Assert.Equal({"1 done"}, Fusion.Server.Completed)
+        Assert.Equal(P1 & vbCr & P2 & vbCr, Text(app))
+    End Sub
+
+    <Fact> Public Sub W22_Pretranslate_TagsAndSavesUnderSaveAsName()
+        Dim m = StartSaved()
+        Dim original As String = app.ActiveDocument.FullName
+        Fusion.Server.Store(Cat, "Le chat.")
+        m.Click("Pretranslate")
+        Dim saved As String = IO.Path.Combine(IO.Path.GetDirectoryName(original), "doc_(Fusion).doc")
+        Assert.Equal(saved, app.ActiveDocument.FullName)
+        Assert.StartsWith("{0>" & Cat & "<}100{>Le chat.<0} It was a sunny day.", Text(app))
+        Assert.Contains("Le chat.", IO.File.ReadAllText(saved))
+        Assert.DoesNotContain("Le chat.", IO.File.ReadAllText(original))
+        Assert.Equal(-1, app.ActiveDocument.Range(3, 4).Font.Hidden)
+    End Sub
+
+    <Fact> Public Sub W23_QuickPretranslate_TagsInPlace()
+        Dim m = StartSaved()
+        Fusion.Server.Store("He was tired.", "Il était fatigué.")
+        Assert.True(m.PressShortcut("Alt+Q"))
+        Assert.EndsWith("Mr. Smith came home. {0>He was tired.<}100{>Il était fatigué.<0}" & vbCr, Text(app))
+        Assert.False(app.ActiveDocument.Saved)
+        Assert.Equal({"2 done"}, Fusion.Server.Completed)
+    End Sub
+
+    <Fact> Public Sub W24_Cleanup_RemovesTagsKeepsTargetAndSaves()
+        Dim m = StartSaved("{0>" & Cat & "<}100{>Le chat.<0} It was a sunny day.", P2)
+        m.Click("Cleanup")
+        Assert.Equal("Le chat. It was a sunny day." & vbCr & P2 & vbCr, Text(app))
+        Assert.EndsWith("doc_(Fusion).doc", app.ActiveDocument.FullName)
+        Assert.True(app.ActiveDocument.Saved)
+        Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
+    End Sub
+
+    <Fact> Public Sub W25_WordCount_SendsCountPerStory()
+        StartWord(app, 0, P1, P2).Click("Word Count")
+        Assert.Equal(20, Fusion.Server.WordCounts("Main Text"))
+        Assert.Equal(20, Fusion.Server.WordCounts("Total"))
+    End Sub
+
+    <Fact> Public Sub W26_FixDocument_ClosesSegmentLeftOpen()
+        Dim m = StartWord(app, 0, "{0>", Cat, "<}0{>", "Le chat.", "<0}", " It was a sunny day.", P2)
+        Assert.True(m.Click("Fix Document"))
+        Assert.StartsWith("{0>" & Cat & "<}0{>Le chat.<0} It was a sunny day." & vbCr, Text(app))
+        Assert.Empty(Fusion.Server.Memory)
+    End Sub
+
+    <Fact> Public Sub W29_Shutdown_ReleasesSegmentRange()
+        Dim m = StartWord(app, 0, P1)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Assert.NotNull(FusionWordAddin.Main.SegmentRange)
+        m.Unload()
+        Assert.Null(FusionWordAddin.Main.SegmentRange)
+    End Sub
+End Class
