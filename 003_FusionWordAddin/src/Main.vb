@@ -1637,6 +1637,8 @@ ErrorHandler:
         Dim segStart As Integer = SegmentRange.Start
         Dim segEnd As Integer = SegmentRange.End
 
+        ' A segment left open (its tags damaged) stays the open one.
+        If SegmentAlreadyOpen() Then Exit Sub
         Util.GetCurDocument()
         Try
             tuRange = SegmentRange.Duplicate
@@ -1675,22 +1677,11 @@ ErrorHandler:
     ''' is damaged (reported).
     ''' </summary>
     Public Function RemoveSegmentTags(ByVal KeepTarget As Boolean) As Word.Range
-        Dim tuRange As Word.Range = BookmarkRange("otTU")
         Dim openRange As Word.Range = Nothing, middleRange As Word.Range = Nothing, closeRange As Word.Range = Nothing
         Dim r As Word.Range
         Dim i As Integer
 
-        ParseOpenMiddleClose(tuRange, openRange, middleRange, closeRange, False)
-        If openRange Is Nothing Then
-            MsgBox(MissingOpenTag, MsgBoxStyle.Critical, titleFusionExclamation)
-            Return Nothing
-        ElseIf middleRange Is Nothing Then
-            MsgBox(MissingMiddleTag, MsgBoxStyle.Critical, titleFusionExclamation)
-            Return Nothing
-        ElseIf closeRange Is Nothing Then
-            MsgBox(MissingCloseTag, MsgBoxStyle.Critical, titleFusionExclamation)
-            Return Nothing
-        End If
+        If Not ParseSegmentTags(openRange, middleRange, closeRange) Then Return Nothing
 
         RestoreBookmarks(CurDocument.Bookmarks.Item("otTU"), CurDocument.Bookmarks.Item("otSource"), CurDocument.Bookmarks.Item("otTarget"))
         r = BookmarkRange("otSource")
@@ -1721,9 +1712,6 @@ ErrorHandler:
         Next
         r = openRange.Duplicate
         r.End = closeRange.End
-        Dim middle As Word.Range = FindRange(Segment.MiddleTag, "", r)
-        middle.SetRange(middle.Start + 2, middle.End - 2)
-        middle.Text = CStr(Max(Score, 0))
         r = FindRange(Segment.CloseTag, "", r)
         r.Start = tuStart
         Dim sourceRange As Word.Range = r.Duplicate
@@ -1737,6 +1725,21 @@ ErrorHandler:
         Return r
     End Function
 
+    ''' <summary>The open, middle and close tags of the open segment; False when one is damaged (reported).</summary>
+    Public Function ParseSegmentTags(ByRef openRange As Word.Range, ByRef middleRange As Word.Range, ByRef closeRange As Word.Range) As Boolean
+        ParseOpenMiddleClose(BookmarkRange("otTU"), openRange, middleRange, closeRange, False)
+        If openRange Is Nothing Then
+            MsgBox(MissingOpenTag, MsgBoxStyle.Critical, titleFusionExclamation)
+        ElseIf middleRange Is Nothing Then
+            MsgBox(MissingMiddleTag, MsgBoxStyle.Critical, titleFusionExclamation)
+        ElseIf closeRange Is Nothing Then
+            MsgBox(MissingCloseTag, MsgBoxStyle.Critical, titleFusionExclamation)
+        Else
+            Return True
+        End If
+        Return False
+    End Function
+
     ''' <summary>
     ''' Closes the open segment: with SaveTranslation its pair goes to Fusion's memory; a segment
     ''' with a translation stays as {0>source<}NN{>target<0}, one without goes back to its source.
@@ -1744,9 +1747,11 @@ ErrorHandler:
     ''' </summary>
     Public Sub DoCloseSegmentAndCollapse(ByVal CollapseStart As Boolean, ByVal SaveTranslation As Boolean)
         Dim sourceText As String, targetText As String
-        Dim r As Word.Range
+        Dim r As Word.Range = Nothing, middleRange As Word.Range = Nothing, closeRange As Word.Range = Nothing
         Util.GetCurDocument()
         Try
+            If Not ParseSegmentTags(r, middleRange, closeRange) Then Exit Sub
+            Styles.AddTagStyles(CurDocument)
             sourceText = Segment.RangeToFusion(BookmarkRange("otSource"))
             targetText = Segment.RangeToFusion(TargetTextRange())
             If SaveTranslation And Trim(targetText) <> "" Then
@@ -1768,15 +1773,18 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Writes Fusion's translation into the target of the open segment, puts the source's
-    ''' objects, fields and footnotes back in place of their placeholders, and shades the box for
-    ''' the score.
+    ''' Writes Fusion's translation into the target of the open segment and its score into the
+    ''' middle tag, puts the source's objects, fields and footnotes back in place of their
+    ''' placeholders, and shades the box for the score.
     ''' </summary>
     Public Sub DoSetTarget(ByVal Text As String, ByVal Score As Integer)
         Dim sourceRange As Word.Range, targetRange As Word.Range
         Dim boxColor As Integer
         Util.GetCurDocument()
         Try
+            Dim middle As Word.Range = FindRange(Segment.MiddleTag, "", BookmarkRange("otTU"))
+            middle.SetRange(middle.Start + 2, middle.End - 2)
+            middle.Text = CStr(Score)
             sourceRange = BookmarkRange("otSource")
             sourceRange.End = sourceRange.End - 1
             targetRange = TargetTextRange()

@@ -1,10 +1,11 @@
-' W1-W5, W7, W8 and the segment rules: run through the add-in as OfficeHost loads it.
+' W1-W5, W7, W8 and the rules they rest on, through the add-in as OfficeHost loads it.
 Imports Word = Microsoft.Office.Interop.Word
 Imports AddinExpress.MSO
 
 Public Module WordKit
     Public Const P1 As String = "The cat sat on the mat. It was a sunny day. Birds sang."
     Public Const P2 As String = "Mr. Smith came home. He was tired."
+    Public Const Cat As String = "The cat sat on the mat."
 
     ''' <summary>Starts Word with a document of the given paragraphs and the caret at pos.</summary>
     Public Function StartWord(ByRef app As Word.Application, ByVal pos As Integer, ByVal ParamArray paragraphs() As String) As ADXAddinModule
@@ -12,8 +13,7 @@ Public Module WordKit
         Dim m As ADXAddinModule = Kit.Start(side)
         Fusion.Server.ResetWord()
         app = CType(side.Application, Word.Application)
-        Dim d = app.Documents.Add()
-        d.Content.Text = String.Join(vbCr, paragraphs)
+        app.Documents.Add().Content.Text = String.Join(vbCr, paragraphs)
         app.Selection.SetRange(pos, pos)
         Return m
     End Function
@@ -22,8 +22,12 @@ Public Module WordKit
         Return app.ActiveDocument.Content.Text
     End Function
 
-    Public Function Marks(ByVal app As Word.Application) As String
-        Return String.Join(",", app.ActiveDocument.Bookmarks.Cast(Of Word.Bookmark)().Select(Function(b) b.Name))
+    ''' <summary>The open segment as "source|target": the source bookmark, the text between the tags.</summary>
+    Public Function Opened(ByVal app As Word.Application) As String
+        Dim b = app.ActiveDocument.Bookmarks
+        Dim tu As String = b.Item("otTU").Range.Text
+        Dim t As Integer = tu.IndexOf("{>" & vbCr) + 3
+        Return b.Item("otSource").Range.Text.TrimEnd(vbCr(0)) & "|" & tu.Substring(t, tu.LastIndexOf(vbCr & "<0}") - t)
     End Function
 End Module
 
@@ -32,19 +36,97 @@ Public Class SegmentTests
 
     <Fact> Public Sub W1_OpenNoGet_PutsTagsAndBookmarks()
         Dim m = StartWord(app, 0, P1, P2)
-        Fusion.Server.Store("The cat sat on the mat.", "Le chat était sur le tapis.")
+        Fusion.Server.Store(Cat, "Le chat.")
         Assert.True(m.PressShortcut("Ctrl+Alt+Home"))
-        Assert.StartsWith("{0>" & vbCr & "The cat sat on the mat." & vbCr & "<}0{>" & vbCr & vbCr & "<0}" & vbCr, Text(app))
-        Assert.Equal("otSource,otTarget,otTU", Marks(app))
-        Assert.Contains("OpenSegment(The cat sat on the mat.|False)", Fusion.Server.Received)
+        Assert.StartsWith("{0>" & vbCr & Cat & vbCr & "<}0{>" & vbCr & vbCr & "<0}" & vbCr & " It was", Text(app))
+        Assert.Equal(Cat & "|", Opened(app))
+        Assert.True(app.ActiveDocument.Bookmarks.Exists("otTU"))
+        Assert.Contains("OpenSegment(" & Cat & "|False)", Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub W4_CloseAndSave_StoresPair()
+    <Fact> Public Sub W2_OpenAndGet_WritesFusionsTranslation()
+        Dim m = StartWord(app, 0, P1, P2)
+        Fusion.Server.Store(Cat, "Le chat.")
+        Assert.True(m.Click("Open/Get Segment"))
+        Assert.Equal(Cat & "|Le chat.", Opened(app))
+        Assert.Contains("<}100{>", Text(app))
+    End Sub
+
+    <Fact> Public Sub W3_GetTranslation_FromFusionsCallback()
+        Dim m = StartWord(app, 0, P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Fusion.Server.Translate("Le chat était là.")
+        Assert.Equal(Cat & "|Le chat était là.", Opened(app))
+    End Sub
+
+    <Fact> Public Sub W4_CloseAndSave_ClosesAndStoresPair()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Le chat.")
         Assert.True(m.PressShortcut("Alt+End"))
-        Assert.StartsWith("{0>The cat sat on the mat.<}0{>Le chat.<0} It was", Text(app))
-        Assert.Equal("Le chat.", Fusion.Server.Memory("The cat sat on the mat."))
+        Assert.StartsWith("{0>" & Cat & "<}0{>Le chat.<0} It was", Text(app))
+        Assert.True(app.ActiveDocument.Range(3, 4).Font.Hidden <> 0)
+        Assert.False(app.ActiveDocument.Bookmarks.Exists("otTU"))
+        Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
+    End Sub
+
+    <Fact> Public Sub W4_NoSegmentOpen_SaysSo()
+        Dim m = StartWord(app, 0, P1)
+        m.PressShortcut("Alt+End")
+        Assert.Equal("No segment currently opened!", app.StatusBar)
+        Assert.Equal(P1 & vbCr, Text(app))
+    End Sub
+
+    <Fact> Public Sub W5_CloseWithoutSaving_KeepsTranslationOutOfMemory()
+        Dim m = StartWord(app, 0, P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Le chat.")
+        Assert.True(m.PressShortcut("Shift+Alt+End"))
+        Assert.StartsWith("{0>" & Cat & "<}0{>Le chat.<0} It was", Text(app))
+        Assert.Empty(Fusion.Server.Memory)
+    End Sub
+
+    <Fact> Public Sub W7_NextSegment_ClosesAndOpensTheNext()
+        Dim m = StartWord(app, 0, P1, P2)
+        Fusion.Server.Store("It was a sunny day.", "Il faisait beau.")
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Le chat.")
+        Assert.True(m.PressShortcut("Alt+Down"))
+        Assert.Equal("It was a sunny day.|Il faisait beau.", Opened(app))
+        Assert.StartsWith("{0>" & Cat & "<}0{>Le chat.<0} " & vbCr & "{0>", Text(app))
+        Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
+    End Sub
+
+    <Fact> Public Sub W8_PreviousSegment_ClosesAndOpensThePrevious()
+        Dim m = StartWord(app, P1.IndexOf("It was"), P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Il faisait beau.")
+        Assert.True(m.PressShortcut("Alt+Up"))
+        Assert.Equal(Cat & "|", Opened(app))
+        Assert.Contains("{0>It was a sunny day.<}0{>Il faisait beau.<0}", Text(app))
+        Assert.Equal("Il faisait beau.", Fusion.Server.Memory("It was a sunny day."))
+        m.PressShortcut("Ctrl+Alt+Up")
+        Assert.Equal("Reached the beginning of the document.", app.StatusBar)
+    End Sub
+
+    <Fact> Public Sub Segments_FollowDelimitersAbbreviationsAndExceptions()
+        Dim m = StartWord(app, 0, "Mr. Smith came home. He was tired, e.g. very tired! Done? Yes.", "Number 12 follows. 3.")
+        For i = 1 To 5
+            m.PressShortcut("Ctrl+Alt+Down")
+        Next
+        Dim opened = Fusion.Server.Received.Where(Function(c) c.StartsWith("OpenSegment(")).ToList()
+        Assert.Equal({"OpenSegment(Mr. Smith came home.|False)", "OpenSegment(He was tired, e.g. very tired!|False)",
+                      "OpenSegment(Done?|False)", "OpenSegment(Yes.|False)", "OpenSegment(Number 12 follows.|False)"}, opened)
+    End Sub
+
+    <Fact> Public Sub DamagedTags_AreReportedAndTheSegmentStaysOpen()
+        Dim m = StartWord(app, 0, P1)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Dim close = app.ActiveDocument.Content
+        close.Find.Execute(FindText:="<0}")
+        close.Delete()
+        m.PressShortcut("Alt+Down")
+        Assert.StartsWith("Missing or damaged <0} tag", Kit.Shown.Single())
+        Assert.Equal(Cat & vbCr, app.ActiveDocument.Bookmarks.Item("otSource").Range.Text)
     End Sub
 End Class

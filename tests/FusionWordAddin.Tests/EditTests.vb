@@ -1,0 +1,109 @@
+' W6, W9-W18: review, expand/shrink, restore, copy, move object, fuzzy, Companion, new translation.
+Imports Word = Microsoft.Office.Interop.Word
+
+Public Class EditTests
+    Private app As Word.Application
+
+    <Fact> Public Sub W6_Review_MarksAndReopensForReview()
+        Dim m = StartWord(app, 0, P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Le chat.")
+        Assert.True(m.PressShortcut("Alt+C"))
+        Assert.Equal("fusionSegmentForReview", CType(app.ActiveDocument.Range(0, 3).Style, Word.Style).NameLocal)
+        app.Selection.SetRange(0, 0)
+        Assert.True(m.PressShortcut("Alt+R"))
+        Assert.Equal(Cat & "|Le chat.", Opened(app))
+        m.PressShortcut("Alt+End")
+        Assert.Equal(FusionWordAddin.Styles.TagStyle, CType(app.ActiveDocument.Range(0, 3).Style, Word.Style).NameLocal)
+        m.PressShortcut("Alt+R")
+        Assert.Equal(FusionWordAddin.Main.msgNoSegmentForReview, Kit.Shown.Single())
+    End Sub
+
+    <Fact> Public Sub W9_ExpandAndShrink_ResizeTheOpenSegment()
+        Dim m = StartWord(app, 0, P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Assert.True(m.PressShortcut("Alt+NumPad+"))
+        Assert.Equal(Cat & " It was a sunny day.|", Opened(app))
+        Assert.True(m.PressShortcut("Alt+NumPad-"))
+        Assert.Equal(Cat & "|", Opened(app))
+        m.PressShortcut("Alt+NumPad-")
+        Assert.Equal(Cat & "|", Opened(app))
+    End Sub
+
+    <Fact> Public Sub W10_RestoreSource_PutsTheTextBack()
+        Dim m = StartWord(app, 0, P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Le chat.")
+        Assert.True(m.PressShortcut("Alt+Del"))
+        Assert.Equal(P1 & vbCr & P2 & vbCr, Text(app))
+        Assert.False(app.ActiveDocument.Bookmarks.Exists("otTU"))
+    End Sub
+
+    <Fact> Public Sub W11_CopySource_FillsTheTarget()
+        Dim m = StartWord(app, 0, P1)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Assert.True(m.PressShortcut("Alt+Ins"))
+        Assert.Equal(Cat & "|" & Cat, Opened(app))
+    End Sub
+
+    <Fact> Public Sub W12_CopyFieldAndObject_FromTheSource()
+        Dim m = StartWord(app, 4, "See page now. Fine.")
+        app.Selection.TypeText(ChrW(19) & "PAGE" & ChrW(20) & "7" & ChrW(21) & " ")
+        app.ActiveDocument.InlineShapes.AddPicture("cat.png", Range:=app.ActiveDocument.Range(0, 0))
+        app.Selection.SetRange(0, 0)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Assert.True(m.PressShortcut("Alt+Shift+L"))
+        Assert.True(m.PressShortcut("Alt+Shift+Y"))
+        Dim target = app.ActiveDocument.Bookmarks.Item("otTU").Range
+        Assert.Equal(2, target.Fields.Count)
+        Assert.Equal(2, target.InlineShapes.Count)
+        m.PressShortcut("Alt+Shift+H")
+        Assert.Equal("No more hyperlinks to copy in the source segment!", app.StatusBar)
+    End Sub
+
+    <Fact> Public Sub W13_MoveObject_CopiesTheTaggedObject()
+        Dim m = StartWord(app, 0, "Object {1>here<1} is tagged. The end.")
+        m.PressShortcut("Ctrl+Alt+Home")
+        Assert.True(m.PressShortcut("Alt+1"))
+        Assert.Equal("Object {1>here<1} is tagged.|{1>here<1}", Opened(app))
+        m.PressShortcut("Alt+2")
+        Assert.Equal("Cannot find object  2 in the source segment!", app.StatusBar)
+    End Sub
+
+    <Fact> Public Sub W14_TranslateToFuzzy_StopsAtTheFirstFuzzyMatch()
+        Dim m = StartWord(app, 0, P1, P2)
+        Fusion.Server.Store(Cat, "Le chat.")
+        Fusion.Server.Store("It was a sunny day.", "Il faisait beau.")
+        Fusion.Server.Store("Birds sing.", "Les oiseaux chantent.")
+        Assert.True(m.PressShortcut("Alt+NumPad*"))
+        Assert.Equal("Birds sang.|Les oiseaux chantent.", Opened(app))
+        Assert.StartsWith("{0>" & Cat & "<}100{>Le chat.<0} {0>It was a sunny day.<}100{>Il faisait beau.<0}", Text(app))
+    End Sub
+
+    <Fact> Public Sub W15_W17_SearchInCompanionAndCompanion()
+        Dim m = StartWord(app, 5, P1)
+        Assert.True(m.PressShortcut("Ctrl+Alt+H"))
+        Assert.Contains("SearchInCompanion(cat )", Fusion.Server.Received)
+        Assert.True(m.PressShortcut("Alt+Shift+O"))
+        Assert.Equal(2, Fusion.Server.Received.Where(Function(c) c = "Companion()").Count())
+    End Sub
+
+    <Fact> Public Sub W16_AddAsNewTranslation_StoresAndKeepsTheSegmentOpen()
+        Dim m = StartWord(app, 0, P1)
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Le chat.")
+        Assert.True(m.PressShortcut("Alt+Shift+N"))
+        Assert.Contains("CloseSegment(" & Cat & "|Le chat.|" & app.ActiveDocument.Name & "|True)", Fusion.Server.Received)
+        Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
+        Assert.Equal(Cat & "|Le chat.", Opened(app))
+    End Sub
+
+    <Fact> Public Sub W18_ReplaceFromCompanion_PutsThePickedResult()
+        Dim m = StartWord(app, 0, P1)
+        m.PressShortcut("Ctrl+Alt+Home")
+        app.Selection.TypeText("Un chat.")
+        Fusion.Server.PickCompanion("Le chat assis.", 80)
+        Assert.Equal(Cat & "|Le chat assis.", Opened(app))
+        Assert.Contains("<}80{>", Text(app))
+    End Sub
+End Class
