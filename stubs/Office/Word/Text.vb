@@ -124,6 +124,7 @@ Friend Class Story
         f.Shape = ""
         f.Note = Nothing
         f.NoteText = Nothing
+        f.ParaShading = CharFmt.Unset : f.ParaBorder = 0 : f.ParaBorderColor = CharFmt.Unset
         Return f
     End Function
 
@@ -135,8 +136,19 @@ Friend Class Story
         b = Math.Max(a, Math.Min(b, Length))
         If f Is Nothing Then
             s = s.Replace(vbCrLf, vbCr).Replace(vbLf, vbCr)
-            Dim one = FmtAt(a)
-            f = Enumerable.Repeat(one, s.Length).Select(Function(x) x.Clone()).ToList()
+            ' New paragraph marks take the paragraph format of the paragraph they split.
+            Dim one = FmtAt(a), mark = a
+            While mark < Length - 1 AndAlso Text(mark) <> vbCr
+                mark += 1
+            End While
+            f = New List(Of CharFmt)
+            For Each ch In s
+                Dim c = one.Clone()
+                If ch = vbCr AndAlso mark < Length Then
+                    c.ParaShading = Fmts(mark).ParaShading : c.ParaBorder = Fmts(mark).ParaBorder : c.ParaBorderColor = Fmts(mark).ParaBorderColor
+                End If
+                f.Add(c)
+            Next
         End If
         ' Word keeps the last paragraph mark of a story.
         If b = Length AndAlso a < b Then b -= 1
