@@ -562,17 +562,12 @@ Public Class Range
         Return l
     End Function
 
+    ''' <summary>The characters; a collapsed range has the one after it.</summary>
     Public ReadOnly Property Characters As RangeList
         Get
-            Dim l As New List(Of Range)
-            For i = S To Math.Max(S + 1, E) - 1
-                If i < St.Length Then l.Add(New Range(St, i, i + 1))
-            Next
-            Return New RangeList(l)
+            Return New RangeList(St, S, Math.Min(Math.Max(S + 1, E), St.Length) - S)
         End Get
     End Property
-
-
 
     Public ReadOnly Property Paragraphs As Paragraphs
         Get
@@ -747,35 +742,33 @@ Friend Module Clipboard
     End Sub
 End Module
 
-''' <summary>A list of ranges (Characters, Words, Sentences): Count, Item(i) from 1, First, Last.</summary>
+''' <summary>The characters of a range: Count, Item(i) from 1, First, Last; each made when asked.</summary>
 Public Class RangeList
     Implements IEnumerable
-    Friend ReadOnly List As List(Of Range)
-    Friend Sub New(ByVal l As List(Of Range))
-        List = l
-    End Sub
+    Private ReadOnly st As Story
+    Private ReadOnly s As Integer
     Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
+    Friend Sub New(ByVal aStory As Story, ByVal aStart As Integer, ByVal aCount As Integer)
+        st = aStory : s = aStart : Count = aCount
+    End Sub
     Default Public ReadOnly Property Item(ByVal Index As Integer) As Range
         Get
-            Return List(Index - 1)
+            If Index < 1 OrElse Index > Count Then Throw WordError(5941, "The requested member of the collection does not exist.")
+            Return New Range(st, s + Index - 1, s + Index)
         End Get
     End Property
     Public ReadOnly Property First As Range
         Get
-            Return List.First()
+            Return Item(1)
         End Get
     End Property
     Public ReadOnly Property Last As Range
         Get
-            Return List.Last()
+            Return Item(Count)
         End Get
     End Property
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.GetEnumerator()
+        Return Enumerable.Range(1, Count).Select(Function(i) Item(i)).GetEnumerator()
     End Function
 End Class
 
