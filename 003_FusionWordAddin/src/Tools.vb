@@ -111,7 +111,6 @@ Public Module Tools
         AnalyseRunning = True
         Try
             Doc = GetDocument(FileName, Opened)
-            Styles.GetTagStyles()
             Util.SaveSelection()
             Try
                 ProcessSegments(ptAnalyse)
@@ -146,7 +145,6 @@ Public Module Tools
         Try
             Doc = GetDocument(FileName, Opened)
             If SaveAsFileName <> "" Then ConfirmSave(msgTranslateConfirmSave)
-            Styles.AddTagStyles(Doc)
             ProcessSegments(ptTranslate)
             Server.FusionServer.ProcessComplete(ptTranslate, True, 0, "")
             If SaveAsFileName <> "" Then
@@ -182,7 +180,6 @@ Public Module Tools
         Try
             Doc = GetDocument(FileName, Opened)
             ConfirmSave(msgCleanupConfirmSave)
-            Styles.AddTagStyles(Doc)
             CountTotal()
             Cancel = False
             Main.PrepareSegment(False)
@@ -261,6 +258,7 @@ Public Module Tools
     ''' <summary>
     ''' Walks the segments of every story with the add-in's own segment search (guarded parts are
     ''' skipped, segments already tagged are left as they are) and sends each to Fusion.
+    ''' PrepareSegment, around the walk, also makes the tag styles.
     ''' </summary>
     Private Sub ProcessSegments(ByVal Process As Integer)
         Dim aStory As Word.Range

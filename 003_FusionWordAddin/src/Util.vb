@@ -1344,7 +1344,6 @@ ErrorHandler:
                 Dim StartPos As Integer = aRange.Start
                 InsertGuardTag(aRange, aRange.End, "<0}")
                 InsertGuardTag(aRange, StartPos, "{0>")
-                HasGuardedRanges = True
             End If
         Finally
             ReleaseSelection()
@@ -1379,7 +1378,6 @@ ErrorHandler:
                     aStory = aStory.NextStoryRange
                 Loop
             Next
-            HasGuardedRanges = False
         Finally
             ReleaseDocument()
         End Try
