@@ -1694,6 +1694,14 @@ ErrorHandler:
 
         Dim tuStart As Integer = openRange.Start
         If Not KeepTarget Then
+            ' Footnotes moved into the target go back to their places in the source.
+            r = middleRange.Duplicate
+            r.SetRange(middleRange.End, closeRange.Start)
+            If Segment.FindFootNoteTagRange(r.Duplicate) IsNot Nothing Then
+                Dim aSource As Word.Range = openRange.Duplicate
+                aSource.SetRange(openRange.End, middleRange.Start)
+                Segment.RestoreFootNoteTags(aSource, r)
+            End If
             Dim sourceLength As Integer = middleRange.Start - openRange.End
             r = middleRange.Duplicate
             r.End = closeRange.End
