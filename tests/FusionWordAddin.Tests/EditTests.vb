@@ -80,12 +80,16 @@ Public Class EditTests
         Assert.StartsWith("{0>" & Cat & "<}100{>Le chat.<0} {0>It was a sunny day.<}100{>Il faisait beau.<0}", Text(app))
     End Sub
 
-    <Fact> Public Sub W15_W17_SearchInCompanionAndCompanion()
+    <Fact> Public Sub W15_SearchInCompanion_SendsTheWordAndShowsCompanion()
         Dim m = StartWord(app, 5, P1)
         Assert.True(m.PressShortcut("Ctrl+Alt+H"))
-        Assert.Contains("SearchInCompanion(cat )", Fusion.Server.Received)
-        Assert.True(m.PressShortcut("Alt+Shift+O"))
-        Assert.Equal(2, Fusion.Server.Received.Where(Function(c) c = "Companion()").Count())
+        Assert.Equal({"SearchInCompanion(cat )", "Companion()"}, Fusion.Server.Received)
+    End Sub
+
+    <Fact> Public Sub W17_Companion_IsShown()
+        Dim m = StartWord(app, 0, P1)
+        Assert.True(m.Click("Companion"))
+        Assert.Equal({"Companion()"}, Fusion.Server.Received)
     End Sub
 
     <Fact> Public Sub W16_AddAsNewTranslation_StoresAndKeepsTheSegmentOpen()
