@@ -60,6 +60,18 @@ Public Class ToolsTests
         Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
     End Sub
 
+    <Fact> Public Sub Cleanup_KeepSourceWithBreaks_AndGuardTagsGo()
+        Dim m = StartSaved("{0>" & Cat & "<}100{>Le chat.<0} It was a sunny day.", "{0>" & P2 & "<}80{>Il.<0}")
+        Fusion.Server.KeepSource = True : Fusion.Server.SourceBreak = True : Fusion.Server.TargetBreak = True
+        app.ActiveDocument.Range(3, 3 + Cat.Length).Font.Hidden = True
+        app.Selection.SetRange(45, 64)
+        m.PressShortcut("Alt+G")
+        app.ActiveDocument.Save()
+        m.Click("Cleanup")
+        Assert.Equal(Cat & vbCr & "Le chat." & vbCr & " It was a sunny day." & vbCr & P2 & vbCr & "Il." & vbCr & vbCr, Text(app))
+        Assert.Equal(0, app.ActiveDocument.Range(0, Cat.Length).Font.Hidden)
+    End Sub
+
     <Fact> Public Sub W25_WordCount_SendsCountPerStory()
         StartWord(app, 0, P1, P2).Click("Word Count")
         Assert.Equal(20, Fusion.Server.WordCounts("Main Text"))
