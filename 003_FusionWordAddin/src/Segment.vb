@@ -1014,20 +1014,19 @@ ErrorCopyingField:
     End Sub
 
     ''' <summary>
-    ''' Counterpart of RestoreFootNoteTags: the nth footnote placeholder (Chr(2)) in the target
-    ''' receives the nth footnote reference of the source, cut from there; both places are tagged
+    ''' Counterpart of RestoreFootNoteTags: each footnote placeholder (Chr(2)) in the target
+    ''' receives the next footnote reference of the source, cut from there; both places are tagged
     ''' {n&gt;…&lt;n} so that RestoreFootNoteTags can put the reference back. Hide hides the tags.
     ''' </summary>
     Public Sub ArrangeFootNoteTagsInRange(ByRef aSourceRange As Word.Range, ByRef aTargetRange As Word.Range, ByVal Hide As Boolean)
         Dim placeRange As Word.Range = Nothing
         Dim refRange As Word.Range
         Dim n As Integer = 0
-        Do While n < aSourceRange.Footnotes.Count
+        Do While aSourceRange.Footnotes.Count > 0
             If Not FindSpecial(Chr(2), aTargetRange, placeRange) Then Exit Do
             If placeRange.Footnotes.Count > 0 Then Continue Do
             n = n + 1
-            refRange = aSourceRange.Footnotes.Item(n).Reference.Duplicate
-            If ObjectAlreadyTagged(refRange) Then Continue Do
+            refRange = aSourceRange.Footnotes.Item(1).Reference.Duplicate
             refRange.Cut()
             refRange.Text = "{" & n & "><" & n & "}"
             If Hide Then refRange.Font.Hidden = True

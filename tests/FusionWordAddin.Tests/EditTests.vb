@@ -39,6 +39,20 @@ Public Class EditTests
         Assert.False(app.ActiveDocument.Bookmarks.Exists("otTU"))
     End Sub
 
+    <Fact> Public Sub Footnote_MovesToTheTranslationAndBackOnRestore()
+        Dim m = StartWord(app, 0, P1)
+        Dim d = app.ActiveDocument
+        d.Footnotes.Add(d.Range(7, 7), Text:="A note.")
+        app.Selection.SetRange(0, 0)
+        Fusion.Server.Store(d.Range(0, 24).Text, "Le chat" & ChrW(2) & " était là.")
+        m.PressShortcut("Alt+Home")
+        Assert.Equal(Cat.Insert(7, "{1><1}") & "|Le chat{1>" & ChrW(2) & "<1} était là.", Opened(app))
+        Assert.True(d.Footnotes(1).Reference.InRange(d.Bookmarks.Item("otTarget").Range))
+        m.PressShortcut("Alt+Del")
+        Assert.Equal(7, d.Footnotes(1).Reference.Start)
+        Assert.Equal(P1.Insert(7, ChrW(2)) & vbCr, Text(app))
+    End Sub
+
     <Fact> Public Sub W11_CopySource_FillsTheTarget()
         Dim m = StartWord(app, 0, P1)
         m.PressShortcut("Ctrl+Alt+Home")
