@@ -69,7 +69,7 @@ Public Class WordSide
                 If arg = "" Then app.ActiveDocument.Save() Else app.ActiveDocument.SaveAs(arg)
                 Console.WriteLine("saved " & app.ActiveDocument.FullName)
             Case "print" : Print()
-            Case "translate" : Fusion.Server.Translate(arg)
+            Case "translate" : Fusion.Server.EnterTranslation(arg)
             Case "pick"
                 Dim p = arg.Split({" "c}, 2)
                 Fusion.Server.PickCompanion(p(1), CInt(p(0)))

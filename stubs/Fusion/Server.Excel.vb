@@ -13,7 +13,6 @@ Partial Public Class Server
     ''' <summary>The segment open in Fusion's editor; OpenKind -1 = none, else the add-in's
     ''' openType (0 cell, 1 chart, 2 text box, 3 comment).</summary>
     Public Shared OpenKind As Integer = -1
-    Public Shared OpenSource As String = ""
     Public Shared OpenTarget As String = ""
     Public Shared OpenMapping As String = ""
     Public Shared OpenBook As String = ""
@@ -22,26 +21,16 @@ Partial Public Class Server
     ''' (False: the target maximized); the locale; the suffix of the cleaned book's name.</summary>
     Public Shared SkipHidden As Boolean = False
     Public Shared SideBySide As Boolean = True
-    Public Shared Lcid As Integer = 1033
     Public Shared CleanSuffix As String = "_clean"
-
-    ''' <summary>The batch job's book and the name its result is saved under.</summary>
-    Public Shared BatchFile As String = ""
-    Public Shared BatchSaveAs As String = ""
 
     Public Shared Sub ResetExcel()
         Reset()
         OpenKind = -1 : OpenSource = "" : OpenTarget = "" : OpenMapping = "" : OpenBook = ""
-        SkipHidden = False : SideBySide = True : Lcid = 1033 : CleanSuffix = "_clean"
-        BatchFile = "" : BatchSaveAs = "" : PretranslateMin = 70
+        SkipHidden = False : SideBySide = True : CleanSuffix = "_clean"
+        PretranslateMin = 70
     End Sub
 
     ' ---- called by the add-in ----
-
-    ''' <summary>Translatable: holds at least one letter.</summary>
-    Public Function IsSegmentValid(ByVal text As Object) As Boolean
-        Return System.Text.RegularExpressions.Regex.IsMatch(CStr(If(text, "")), "\p{L}")
-    End Function
 
     Public Sub OpenCell(ByVal source As String, ByVal target As String, ByVal mapping As String, ByVal bookName As String,
                         ByVal openType As Integer, ByVal ctl As Integer, ByVal getMatch As Boolean, ByVal hwnd As Object)
@@ -89,14 +78,6 @@ Partial Public Class Server
         isCancel = False
     End Sub
 
-    Public Sub Companion()
-        Record("Companion")
-    End Sub
-
-    Public Sub Preferences(ByVal kind As Integer)
-        Record("Preferences", kind)
-    End Sub
-
     Public Sub AnalyseXL(ByVal fileName As String, ByVal hwnd As Object)
         Record("AnalyseXL", fileName)
         StartBatch(fileName)
@@ -115,21 +96,8 @@ Partial Public Class Server
         Client.Ext_FusionCleanup()
     End Sub
 
-    Public Sub GetAnalyseOptions(ByRef fileName As String, ByRef lcid As Integer)
-        fileName = BatchFile : lcid = Server.Lcid
-    End Sub
-
-    Public Sub GetTranslateOptions(ByRef fileName As String, ByRef saveAsName As String, ByRef lcid As Integer)
-        fileName = BatchFile : saveAsName = BatchSaveAs : lcid = Server.Lcid
-    End Sub
-
     Public Sub GetExcelCleanUpOptions(ByRef fileName As String, ByRef saveAsName As String)
         fileName = BatchFile : saveAsName = BatchSaveAs
-    End Sub
-
-    ''' <summary>End of a batch: kind 1 analyse, 2 pretranslate, 3 cleanup.</summary>
-    Public Sub ProcessComplete(ByVal kind As Integer, ByVal success As Boolean, ByVal errCode As Integer, ByVal message As String)
-        Record("ProcessComplete", kind, success, errCode, message)
     End Sub
 
     Public Sub isExcelSkipHidden(ByRef skip As Boolean)
@@ -140,16 +108,8 @@ Partial Public Class Server
         userWantsPair = SideBySide
     End Sub
 
-    Public Sub CountWords(ByVal bookName As String, ByVal kind As Integer)
-        Record("CountWords", bookName, kind)
-    End Sub
-
     Public Sub GetWordCount(ByVal text As String, ByVal index As Integer, ByRef count As Integer)
         count = Words(text)
-    End Sub
-
-    Public Sub SetCountWord(ByVal label As String, ByVal count As Integer, ByVal kind As Integer)
-        Record("SetCountWord", label, count, kind)
     End Sub
 
     ' ---- the translator's side ----

@@ -14,8 +14,6 @@
 '   and ends with ProcessComplete(process, success, errorCode, message) (Completed).
 Partial Public Class Server
 
-    ''' <summary>The source of the segment open in Word, or Nothing.</summary>
-    Public Shared OpenSource As String
     ''' <summary>Matches for the open segment, best first (target, score), and the one shown.</summary>
     Public Shared ReadOnly Results As New List(Of KeyValuePair(Of String, Integer))
     Public Shared ResultIndex As Integer
@@ -23,27 +21,12 @@ Partial Public Class Server
     Public Shared ReadOnly Colors As New Dictionary(Of String, Integer)
     Public Shared ReadOnly BoolOptions As New Dictionary(Of String, Boolean)
     Public Shared ReadOnly StOptions As New Dictionary(Of String, String)
-    ''' <summary>Segmentation: delimiter entries (see GetSegmentationOptions) and abbreviations.</summary>
-    Public Shared Delimiters As String() = {}
-    Public Shared Abbreviations As String() = {}
-    ''' <summary>Save-as file of the next pretranslate / cleanup; Nothing: "&lt;name&gt;_(Fusion)&lt;ext&gt;".</summary>
-    Public Shared SaveAsName As String
-    ''' <summary>Cleanup options.</summary>
-    Public Shared UseColors As Boolean, KeepSource As Boolean, SourceBreak As Boolean, TargetBreak As Boolean
-    ''' <summary>The options of the batch running, and what it produced.</summary>
-    Public Shared BatchFile As String, BatchSaveAs As String
-    Public Shared ReadOnly Analysed As New List(Of String)
-    Public Shared AnalysedWords As Integer
-    Public Shared ReadOnly Completed As New List(Of String)
-    ''' <summary>Word counts by label from the last CountWords.</summary>
-    Public Shared ReadOnly WordCounts As New Dictionary(Of String, Integer)
 
     Shared Sub New()
         ResetWord()
     End Sub
 
     Public Shared Sub ResetWord()
-        OpenSource = Nothing
         Results.Clear()
         ResultIndex = 0
         Colors.Clear()
@@ -58,18 +41,6 @@ Partial Public Class Server
         BoolOptions("ProtectTags") = False
         StOptions.Clear()
         StOptions("TagStyleType") = ""
-        ' " ", the delimiter, 6 flags (space, abbreviation, except upper/lower/symbol/number),
-        ' the extend chars, ";".
-        Delimiters = {" .110100)""';", " !100000)""';", " ?100000)""';"}
-        ' Abbreviations as the add-in compares them: the word before the dot.
-        Abbreviations = {"Mr", "Mrs", "Ms", "Dr", "No", "etc", "vs"}
-        SaveAsName = Nothing
-        UseColors = False : KeepSource = False : SourceBreak = False : TargetBreak = False
-        BatchFile = Nothing : BatchSaveAs = Nothing
-        Analysed.Clear()
-        AnalysedWords = 0
-        Completed.Clear()
-        WordCounts.Clear()
     End Sub
 
     ' ---- segment ----
@@ -150,21 +121,6 @@ Partial Public Class Server
         Return s
     End Function
 
-    ''' <summary>Abbreviations CR-separated; delimiter entries LF-separated (format in ResetWord);
-    ''' no ordinal or number rules; the target language is the source one.</summary>
-    Public Sub GetSegmentationOptions(ByVal lcid As Integer, ByRef abbrevs As String, ByRef delims As String, ByRef ordinalNumbers As Boolean, ByRef exceptRange As Boolean, ByRef startRange As Integer, ByRef endRange As Integer, ByRef ignoreDots As Boolean, ByRef withoutLetters As Boolean, ByRef numbersOnly As Boolean, ByRef targetLang As Integer)
-        abbrevs = String.Join(vbCr, Abbreviations)
-        delims = String.Join(vbLf, Delimiters)
-        ordinalNumbers = False : exceptRange = False : startRange = 0 : endRange = 0
-        ignoreDots = False : withoutLetters = False : numbersOnly = False
-        targetLang = lcid
-    End Sub
-
-    ''' <summary>A segment is worth translating when it holds a letter.</summary>
-    Public Function IsSegmentValid(ByVal text As String) As Boolean
-        Return text IsNot Nothing AndAlso text.Any(Function(c) Char.IsLetter(c))
-    End Function
-
     Public Function ShortCutKeysDialog() As Boolean
         Record("ShortCutKeysDialog")
         Return False
@@ -172,20 +128,8 @@ Partial Public Class Server
 
     ' ---- windows ----
 
-    Public Sub SearchInCompanion(ByVal text As String)
-        Record("SearchInCompanion", text)
-    End Sub
-
-    Public Sub Companion()
-        Record("Companion")
-    End Sub
-
     Public Sub Activate()
         Record("Activate")
-    End Sub
-
-    Public Sub Preferences(ByVal page As Integer)
-        Record("Preferences", page)
     End Sub
 
     Public Sub Extract(ByVal fullName As String)
@@ -193,16 +137,6 @@ Partial Public Class Server
     End Sub
 
     ' ---- word count ----
-
-    Public Sub CountWords(ByVal docName As String, ByVal host As Integer)
-        Record("CountWords", docName, host)
-        WordCounts.Clear()
-    End Sub
-
-    Public Sub SetCountWord(ByVal label As String, ByVal count As Integer, ByVal host As Integer)
-        Record("SetCountWord", label, count, host)
-        WordCounts(label) = count
-    End Sub
 
     ' ---- batches ----
 
@@ -247,45 +181,11 @@ Partial Public Class Server
         Client.Ext_FusionCleanup()
     End Sub
 
-    Public Sub GetAnalyseOptions(ByRef fileName As String, ByRef lcid As Integer)
-        fileName = BatchFile : lcid = 1033
-    End Sub
-
-    Public Sub GetTranslateOptions(ByRef fileName As String, ByRef saveAsFileName As String, ByRef lcid As Integer)
-        fileName = BatchFile : saveAsFileName = If(BatchSaveAs, "") : lcid = 1033
-    End Sub
-
-    Public Sub GetCleanUpOptions(ByRef fileName As String, ByRef saveAsFileName As String, ByRef lcid As Integer, ByRef aUseColors As Boolean, ByRef aKeepSource As Boolean, ByRef aSourceBreak As Boolean, ByRef aTargetBreak As Boolean)
-        fileName = BatchFile : saveAsFileName = If(BatchSaveAs, "") : lcid = 1033
-        aUseColors = UseColors : aKeepSource = KeepSource : aSourceBreak = SourceBreak : aTargetBreak = TargetBreak
-    End Sub
-
-    Public Sub ProcessSegment(ByVal process As Integer, ByVal current As Integer, ByVal total As Integer, ByVal source As String, ByRef translation As String, ByRef score As Integer, ByVal lcid As Integer, ByRef cancel As Boolean, ByRef canClean As Boolean)
-        Record("ProcessSegment", process, source, translation)
-        cancel = False
-        Select Case process
-            Case 1
-                Analysed.Add(source)
-                AnalysedWords += Words(source)
-            Case 2
-                translation = Lookup(source, score)
-            Case 3
-                Store(source, translation)
-                canClean = True
-        End Select
-    End Sub
-
-    Public Sub ProcessComplete(ByVal process As Integer, ByVal success As Boolean, ByVal errorCode As Integer, ByVal message As String)
-        Record("ProcessComplete", process, success, errorCode, message)
-        Completed.Add(process & If(success, " done", " failed: " & message))
-        BatchFile = Nothing
-    End Sub
-
     ' ---- the translator's side ----
 
     ''' <summary>The translator enters the translation of the open segment in Fusion: the pair is
     ''' stored, it becomes the result, and Fusion tells the add-in (Ext_GetTranslation).</summary>
-    Public Shared Sub Translate(ByVal target As String)
+    Public Shared Sub EnterTranslation(ByVal target As String)
         If OpenSource Is Nothing Then Throw New InvalidOperationException("No segment is open in Fusion.")
         Store(OpenSource, target)
         Results.Insert(0, New KeyValuePair(Of String, Integer)(target, 100))

@@ -161,7 +161,7 @@ Public Class PowerPointJobs
         Fusion.Server.CloseOpenSegmentPP("Salut.")
         Key("Shift+Alt+N")
         Assert.Contains("CloseSegment(Hello world.|Salut.|deck.pptx|True)", Fusion.Server.Received)
-        Assert.Contains("OpenSegment(Hello world.|Salut.|100)", Fusion.Server.Received)
+        Assert.Contains("OpenSegment(Hello world.|False)", Fusion.Server.Received)
         Assert.StartsWith("{0>Hello world.<}100{>Salut.<0}", Box())
     End Sub
 

@@ -55,7 +55,7 @@ Public Class SegmentTests
     <Fact> Public Sub W3_GetTranslation_FromFusionsCallback()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
-        Fusion.Server.Translate("Le chat était là.")
+        Fusion.Server.EnterTranslation("Le chat était là.")
         Assert.Equal(Cat & "|Le chat était là.", Opened(app))
     End Sub
 
