@@ -405,12 +405,11 @@ Public Class ParagraphFormat
         End Get
     End Property
 
-    Public Property PageBreakBefore As Boolean
+    ''' <summary>The stand-in's documents have no page breaks before paragraphs.</summary>
+    Public ReadOnly Property PageBreakBefore As Boolean
         Get
             Return False
         End Get
-        Set(ByVal value As Boolean)
-        End Set
     End Property
 End Class
 
