@@ -24,8 +24,6 @@ End Enum
 
 Public Enum WdStatistic
     wdStatisticWords = 0
-    wdStatisticCharacters = 3
-    wdStatisticParagraphs = 4
 End Enum
 
 Public Enum WdInformation

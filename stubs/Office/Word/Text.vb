@@ -45,10 +45,6 @@ Friend Class CharFmt
         Return c
     End Function
 
-    Public Function SameAs(ByVal o As CharFmt) As Boolean
-        Return Save() = o.Save() AndAlso Note Is o.Note
-    End Function
-
     Friend Shared Function Escape(ByVal s As String) As String
         Dim b As New Global.System.Text.StringBuilder
         For Each ch In s
@@ -90,11 +86,6 @@ Friend Class Story
             Return Text.Length
         End Get
     End Property
-
-    Public Function Chr(ByVal i As Integer) As Char
-        If i < 0 OrElse i >= Text.Length Then Return ChrW(0)
-        Return Text(i)
-    End Function
 
     Private pruneAt As Integer = 64
 
@@ -348,25 +339,14 @@ Public Class Range
         Place(St, a, a + Clipboard.Text.Length)
     End Sub
 
+    ''' <summary>wdStatisticWords: the words of the visible text (field results, not codes).</summary>
     Public Function ComputeStatistics(ByVal Statistic As WdStatistic) As Integer
         Dim b As New Global.System.Text.StringBuilder
         For i = S To E - 1
-            If Not Hidden(i) Then b.Append(St.Text(i))
+            If Not Font.EffHidden(St, i) Then b.Append(St.Text(i))
         Next
-        Select Case Statistic
-            Case WdStatistic.wdStatisticWords
-                Return Global.System.Text.RegularExpressions.Regex.Matches(b.ToString(), "[^\s\x01-\x15]+").Count
-            Case WdStatistic.wdStatisticCharacters
-                Return b.ToString().Count(Function(c) Not Char.IsWhiteSpace(c))
-            Case WdStatistic.wdStatisticParagraphs
-                Return Paragraphs.Count
-            Case Else
-                Return b.Length
-        End Select
-    End Function
-
-    Friend Function Hidden(ByVal i As Integer) As Boolean
-        Return Font.EffHidden(St, i)
+        Dim t = Global.System.Text.RegularExpressions.Regex.Replace(b.ToString(), "\x13[^\x14\x15]*\x14?", " ")
+        Return Global.System.Text.RegularExpressions.Regex.Matches(t, "[^\s\x01-\x15]+").Count
     End Function
 #End Region
 
