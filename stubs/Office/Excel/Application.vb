@@ -75,7 +75,7 @@ Public Class _Application
         End Get
     End Property
 
-    Public Sub Volatile(Optional ByVal Volatile As Object = Nothing)
+    Public Sub Volatile()
     End Sub
 
     ''' <summary>Raises WorkbookBeforeClose; True when a handler cancels.</summary>
@@ -147,7 +147,7 @@ Public Class Workbooks
     End Property
 
     ''' <summary>Opens the book saved at that path (or returns it when it is open) and activates it.</summary>
-    Public Function Open(ByVal Filename As String, Optional ByVal UpdateLinks As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing) As Workbook
+    Public Function Open(ByVal Filename As String) As Workbook
         Dim full As String = Path.GetFullPath(Filename)
         Dim b As Workbook = List.FirstOrDefault(Function(w) String.Equals(w.FullName, full, StringComparison.OrdinalIgnoreCase))
         If b Is Nothing Then
@@ -160,13 +160,9 @@ Public Class Workbooks
         Return b
     End Function
 
-    ''' <summary>A new book "BookN" with one sheet, never saved; it becomes active.</summary>
-    Public Function Add(Optional ByVal Template As Object = Nothing) As Workbook
-        Dim n As Integer = 1
-        While List.Any(Function(w) w.Name = "Book" & n)
-            n += 1
-        End While
-        Dim b As New Workbook(app, Nothing) With {.BookName = "Book" & n}
+    ''' <summary>A new book with one sheet, not saved yet; it becomes active.</summary>
+    Public Function Add() As Workbook
+        Dim b As New Workbook(app, Nothing)
         b.Worksheets.Add()
         List.Add(b)
         b.Activate()
@@ -181,7 +177,6 @@ End Class
 Public Class Workbook
     Friend ReadOnly App As _Application
     Friend FilePath As String
-    Friend BookName As String
     Friend ReadOnly Items As New List(Of Worksheet)
     Friend ActSheet As Worksheet
     Friend ReadOnly Win As Window
@@ -189,18 +184,17 @@ Public Class Workbook
     Friend Sub New(ByVal app As _Application, ByVal path As String)
         Me.App = app
         FilePath = path
-        If path IsNot Nothing Then BookName = IO.Path.GetFileName(path)
-        Win = New Window(Me)
+        Win = New Window()
     End Sub
 
     Public ReadOnly Property Name As String
         Get
-            Return BookName
+            Return IO.Path.GetFileName(FilePath)
         End Get
     End Property
     Public ReadOnly Property FullName As String
         Get
-            Return If(FilePath, BookName)
+            Return FilePath
         End Get
     End Property
     Public ReadOnly Property Sheets As Sheets
@@ -243,24 +237,17 @@ Public Class Workbook
         App.Active = Me
     End Sub
 
-    ''' <summary>Writes the book to its file; a never-saved book goes to "Name.xlsx" in the current folder.</summary>
     Public Sub Save()
-        If FilePath Is Nothing Then
-            FilePath = IO.Path.GetFullPath(BookName & ".xlsx")
-            BookName = IO.Path.GetFileName(FilePath)
-        End If
         Storage.Save(Me, FilePath)
     End Sub
 
     ''' <summary>Writes the book to that file, which becomes its name.</summary>
-    Public Sub SaveAs(Optional ByVal Filename As Object = Nothing, Optional ByVal FileFormat As Object = Nothing,
+    Public Sub SaveAs(ByVal Filename As Object, Optional ByVal FileFormat As Object = Nothing,
                       Optional ByVal Password As Object = Nothing, Optional ByVal WriteResPassword As Object = Nothing,
                       Optional ByVal ReadOnlyRecommended As Object = Nothing, Optional ByVal CreateBackup As Object = Nothing,
                       Optional ByVal AccessMode As XlSaveAsAccessMode = XlSaveAsAccessMode.xlNoChange)
-        If Filename Is Nothing Then Save() : Return
         FilePath = IO.Path.GetFullPath(CStr(Filename))
-        BookName = IO.Path.GetFileName(FilePath)
-        Storage.Save(Me, FilePath)
+        Save()
     End Sub
 
     ''' <summary>Writes a copy to that file; the open book keeps its name.</summary>
@@ -269,12 +256,10 @@ Public Class Workbook
     End Sub
 
     ''' <summary>Closes the book (WorkbookBeforeClose first), saving it when SaveChanges is True.</summary>
-    Public Sub Close(Optional ByVal SaveChanges As Object = Nothing, Optional ByVal Filename As Object = Nothing)
+    Public Sub Close(ByVal SaveChanges As Object)
         If Not App.Workbooks.List.Contains(Me) Then Return
         If App.BeforeClose(Me) Then Return
-        If SaveChanges IsNot Nothing AndAlso CBool(SaveChanges) Then
-            If Filename IsNot Nothing Then SaveAs(Filename) Else Save()
-        End If
+        If CBool(SaveChanges) Then Save()
         App.Workbooks.List.Remove(Me)
         If App.Active Is Me Then App.Active = App.Workbooks.List.LastOrDefault()
     End Sub
@@ -329,10 +314,9 @@ Public Class Sheets
         End Get
     End Property
 
-    ''' <summary>A new sheet (a chart sheet in Charts), placed before Before, after After, or before
-    ''' the active sheet; it becomes the active sheet.</summary>
-    Public Function Add(Optional ByVal Before As Object = Nothing, Optional ByVal After As Object = Nothing,
-                        Optional ByVal Count As Object = Nothing, Optional ByVal Type As Object = Nothing) As Object
+    ''' <summary>A new sheet (a chart sheet in Charts), placed after After, or before the active
+    ''' sheet; it becomes the active sheet.</summary>
+    Public Function Add(Optional ByVal Before As Object = Nothing, Optional ByVal After As Object = Nothing) As Object
         Dim s As Worksheet = If(kind = 2, New Chart(book, Nothing), New Worksheet(book))
         Dim prefix As String = If(kind = 2, "Chart", "Sheet")
         Dim n As Integer = 1
@@ -343,8 +327,6 @@ Public Class Sheets
         Dim at As Integer
         If After IsNot Nothing Then
             at = book.Items.IndexOf(CType(After, Worksheet)) + 1
-        ElseIf Before IsNot Nothing Then
-            at = book.Items.IndexOf(CType(Before, Worksheet))
         ElseIf book.ActSheet IsNot Nothing Then
             at = book.Items.IndexOf(book.ActSheet)
         Else
@@ -362,7 +344,6 @@ End Class
 
 ''' <summary>The windows of all open books, or of one book.</summary>
 Public Class Windows
-    Implements IEnumerable
     Private ReadOnly app As _Application
     Private ReadOnly book As Workbook
 
@@ -371,55 +352,34 @@ Public Class Windows
         Me.book = book
     End Sub
 
-    Private Function All() As List(Of Window)
-        If book IsNot Nothing Then Return New List(Of Window) From {book.Win}
-        Return app.Workbooks.List.Select(Function(b) b.Win).ToList()
+    Private Function Books() As List(Of Workbook)
+        If book IsNot Nothing Then Return New List(Of Workbook) From {book}
+        Return app.Workbooks.List
     End Function
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return All().Count
-        End Get
-    End Property
-
+    ''' <summary>Windows(n), or Windows(book name).</summary>
     Default Public ReadOnly Property Item(ByVal Index As Object) As Window
         Get
             If TypeOf Index Is String Then
-                Dim w = All().FirstOrDefault(Function(x) String.Equals(x.Caption, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If w Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
-                Return w
+                Dim b = Books().FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                If b Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
+                Return b.Win
             End If
-            Return All()(CInt(Index) - 1)
+            Return Books()(CInt(Index) - 1).Win
         End Get
     End Property
 
     ''' <summary>Arranges the windows that are not minimized: they become normal windows side by side.</summary>
-    Public Function Arrange(Optional ByVal ArrangeStyle As XlArrangeStyle = XlArrangeStyle.xlArrangeStyleVertical,
-                            Optional ByVal ActiveWorkbook As Object = Nothing) As Object
-        For Each w In All()
-            If w.WindowState <> XlWindowState.xlMinimized Then w.WindowState = XlWindowState.xlNormal
+    Public Function Arrange(ByVal ArrangeStyle As XlArrangeStyle) As Object
+        For Each b In Books()
+            If b.Win.WindowState <> XlWindowState.xlMinimized Then b.Win.WindowState = XlWindowState.xlNormal
         Next
         Return Nothing
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return All().GetEnumerator()
     End Function
 End Class
 
 Public Class Window
-    Private ReadOnly book As Workbook
     Public Property WindowState As XlWindowState = XlWindowState.xlNormal
     Public Property ScrollRow As Integer = 1
     Public Property ScrollColumn As Integer = 1
-
-    Friend Sub New(ByVal book As Workbook)
-        Me.book = book
-    End Sub
-
-    Public ReadOnly Property Caption As String
-        Get
-            Return book.Name
-        End Get
-    End Property
 End Class

@@ -24,7 +24,6 @@ End Enum
 
 Public Enum XlReferenceStyle
     xlA1 = 1
-    xlR1C1 = -4150
 End Enum
 
 Public Enum XlChartType
@@ -56,7 +55,6 @@ Public Enum XlBordersIndex
 End Enum
 
 Public Enum XlLineStyle
-    xlContinuous = 1
     xlLineStyleNone = -4142
 End Enum
 
@@ -67,12 +65,10 @@ End Enum
 
 Public Enum XlPictureAppearance
     xlScreen = 1
-    xlPrinter = 2
 End Enum
 
 Public Enum XlCopyPictureFormat
     xlPicture = -4147
-    xlBitmap = 2
 End Enum
 
 Public Enum XlFileFormat
@@ -96,13 +92,11 @@ Public Enum XlCellType
 End Enum
 
 Public Enum XlLookAt
-    xlWhole = 1
     xlPart = 2
 End Enum
 
 Public Enum XlSearchOrder
     xlByRows = 1
-    xlByColumns = 2
 End Enum
 
 Public Enum XlSaveAsAccessMode

@@ -172,11 +172,11 @@ End Class
 Public Class Shape
     Friend ReadOnly Sheet As Worksheet
     Friend ReadOnly Kind As MsoShapeType
-    Friend ShapeName As String
     Friend Hidden As Boolean
     Friend FillColor As Integer = XlColorIndex.xlColorIndexAutomatic
     Friend ReadOnly Box As TextBox
     Friend ChartObj As ChartObject
+    Public Property Name As String
     Public Property Left As Single
     Public Property Top As Single
     Public Property Width As Single
@@ -185,19 +185,10 @@ Public Class Shape
     Friend Sub New(ByVal sheet As Worksheet, ByVal kind As MsoShapeType, ByVal name As String, ByVal left As Single, ByVal top As Single, ByVal width As Single, ByVal height As Single)
         Me.Sheet = sheet
         Me.Kind = kind
-        ShapeName = name
+        Me.Name = name
         Me.Left = left : Me.Top = top : Me.Width = width : Me.Height = height
         If kind <> MsoShapeType.msoChart Then Box = New TextBox(Me)
     End Sub
-
-    Public Property Name As String
-        Get
-            Return ShapeName
-        End Get
-        Set(ByVal value As String)
-            ShapeName = value
-        End Set
-    End Property
 
     Public ReadOnly Property Type As MsoShapeType
         Get
@@ -244,7 +235,7 @@ Public Class Shape
     End Property
 
     ''' <summary>Selects the shape: its drawing object becomes the selection.</summary>
-    Public Sub [Select](Optional ByVal Replace As Object = Nothing)
+    Public Sub [Select]()
         Sheet.Activate()
         Sheet.Sel = DrawingObject
         Sheet.ActChart = Nothing
@@ -290,7 +281,7 @@ Public Class Shapes
     Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
         Get
             If TypeOf Index Is String Then
-                Dim s = sheet.ShapeList.FirstOrDefault(Function(x) String.Equals(x.ShapeName, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                Dim s = sheet.ShapeList.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 If s Is Nothing Then Throw New ArgumentException("The item with the specified name wasn't found: " & CStr(Index))
                 Return s
             End If
@@ -384,7 +375,7 @@ Public Class TextBox
         End Get
     End Property
 
-    Public Function [Select](Optional ByVal Replace As Object = Nothing) As Object
+    Public Function [Select]() As Object
         Shape.Select()
         Return True
     End Function
@@ -474,19 +465,10 @@ Public Class Comment
         End Get
     End Property
 
-    ''' <summary>Returns the text; with NewText and no Start replaces it; with Start writes NewText
-    ''' over the text from there on (inserts it there when Overwrite is False).</summary>
-    Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing, Optional ByVal Overwrite As Object = Nothing) As String
+    ''' <summary>Returns the text; with NewText, first writes it over the text from Start on.</summary>
+    Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing) As String
         Dim box = Shape_.Box
-        If NewText IsNot Nothing Then
-            If Start Is Nothing Then
-                box.SetText(CStr(NewText))
-            Else
-                Dim at As Integer = Math.Min(Math.Max(CInt(Start) - 1, 0), box.TextValue.Length)
-                Dim rest As String = If(Overwrite Is Nothing OrElse CBool(Overwrite), "", box.TextValue.Substring(at))
-                box.TextValue = box.TextValue.Substring(0, at) & CStr(NewText) & rest
-            End If
-        End If
+        If NewText IsNot Nothing Then box.TextValue = box.TextValue.Substring(0, Math.Min(CInt(Start) - 1, box.TextValue.Length)) & CStr(NewText)
         Return box.TextValue
     End Function
 End Class

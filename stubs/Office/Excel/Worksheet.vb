@@ -164,7 +164,7 @@ Public Class Worksheet
     End Function
 
     ''' <summary>The legacy drawing object (TextBox) of the shape of that name.</summary>
-    Public Function DrawingObjects(Optional ByVal Index As Object = Nothing) As Object
+    Public Function DrawingObjects(ByVal Index As Object) As Object
         Return Shapes.Item(Index).DrawingObject
     End Function
 
@@ -175,7 +175,7 @@ Public Class Worksheet
         If vis = XlSheetVisibility.xlSheetVisible Then Book.ActSheet = Me
     End Sub
 
-    Public Sub [Select](Optional ByVal Replace As Object = Nothing)
+    Public Sub [Select]()
         Activate()
     End Sub
 
@@ -186,10 +186,10 @@ Public Class Worksheet
     End Sub
 
     ''' <summary>Pastes Excel's clipboard (cells, or a text box) at this sheet's selection.</summary>
-    Public Sub Paste(Optional ByVal Destination As Object = Nothing, Optional ByVal Link As Object = Nothing)
+    Public Sub Paste()
         Dim clip As Object = Book.App.Clip
         If TypeOf clip Is CellsCopy Then
-            Dim at As Range = If(TryCast(Destination, Range), TryCast(Sel, Range))
+            Dim at As Range = TryCast(Sel, Range)
             If at Is Nothing Then Throw New InvalidOperationException("Paste needs a selected range.")
             CType(clip, CellsCopy).PasteAt(Me, at.R1, at.C1).Select()
         ElseIf TypeOf clip Is Shape Then
@@ -202,10 +202,7 @@ Public Class Worksheet
 
     ''' <summary>Pastes the Windows clipboard's text (HTML is reduced to its text) into the selected
     ''' cell; without text there, Excel's own clipboard.</summary>
-    Public Sub PasteSpecial(Optional ByVal Format As Object = Nothing, Optional ByVal Link As Object = Nothing,
-                            Optional ByVal DisplayAsIcon As Object = Nothing, Optional ByVal IconFileName As Object = Nothing,
-                            Optional ByVal IconIndex As Object = Nothing, Optional ByVal IconLabel As Object = Nothing,
-                            Optional ByVal NoHTMLFormatting As Object = Nothing)
+    Public Sub PasteSpecial()
         Dim text As String = Storage.ClipboardText()
         If text Is Nothing Then Paste() : Return
         Dim at As Range = TryCast(Sel, Range)
@@ -307,7 +304,7 @@ Public Class Range
 
     ''' <summary>The top-left cell's value (Nothing when empty); setting it fills every cell of the
     ''' range. A text starting with "=" becomes a formula unless the number format is text (@).</summary>
-    Public Property Value(Optional ByVal RangeValueDataType As Object = Nothing) As Object
+    Public Property Value As Object
         Get
             Dim c = Top()
             Return If(c Is Nothing, Nothing, c.Value)
@@ -363,9 +360,7 @@ Public Class Range
         End Get
     End Property
 
-    Public ReadOnly Property Address(Optional ByVal RowAbsolute As Object = True, Optional ByVal ColumnAbsolute As Object = True,
-                                     Optional ByVal ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1,
-                                     Optional ByVal External As Object = False, Optional ByVal RelativeTo As Object = Nothing) As String
+    Public ReadOnly Property Address(Optional ByVal ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1) As String
         Get
             Dim a As String = "$" & ColName(C1) & "$" & R1
             If R2 <> R1 OrElse C2 <> C1 Then a &= ":$" & ColName(C2) & "$" & R2
@@ -389,7 +384,7 @@ Public Class Range
     End Property
 
     ''' <summary>Merges the range into one area; the top-left value stays.</summary>
-    Public Sub Merge(Optional ByVal Across As Object = Nothing)
+    Public Sub Merge()
         UnMerge()
         Dim keep As Object = Value
         For Each c In Each_()
@@ -456,16 +451,11 @@ Public Class Range
         End Get
     End Property
 
-    ''' <summary>Rows: all rows hidden; columns: all columns hidden; cells: either.</summary>
+    ''' <summary>Of Rows(i) or Columns(i): all its rows or columns hidden.</summary>
     Public Property Hidden As Object
         Get
-            Dim rowsHidden As Boolean = Enumerable.Range(R1, Math.Min(R2 - R1 + 1, 100000)).All(Function(r) Sheet.HiddenRows.Contains(r))
-            Dim colsHidden As Boolean = Enumerable.Range(C1, C2 - C1 + 1).All(Function(c) Sheet.HiddenCols.Contains(c))
-            Select Case Mode
-                Case RangeMode.Rows : Return rowsHidden
-                Case RangeMode.Columns : Return colsHidden
-                Case Else : Return rowsHidden OrElse colsHidden
-            End Select
+            If Mode = RangeMode.Columns Then Return Enumerable.Range(C1, C2 - C1 + 1).All(Function(c) Sheet.HiddenCols.Contains(c))
+            Return Enumerable.Range(R1, R2 - R1 + 1).All(Function(r) Sheet.HiddenRows.Contains(r))
         End Get
         Set(ByVal v As Object)
             If Mode = RangeMode.Columns Then
@@ -546,19 +536,15 @@ Public Class Range
     End Property
 
     ''' <summary>xlCellTypeLastCell: the last cell of the sheet's used range.</summary>
-    Public Function SpecialCells(ByVal Type As XlCellType, Optional ByVal Value As Object = Nothing) As Range
+    Public Function SpecialCells(ByVal Type As XlCellType) As Range
         Dim u As Range = Sheet.UsedRange
         Return New Range(Sheet, u.R2, u.C2, u.R2, u.C2)
     End Function
 
     ''' <summary>The first cell, row by row, whose text contains What; Nothing when none.</summary>
-    Public Function Find(ByVal What As Object, Optional ByVal After As Object = Nothing, Optional ByVal LookIn As Object = Nothing,
-                         Optional ByVal LookAt As Object = Nothing, Optional ByVal SearchOrder As Object = Nothing,
-                         Optional ByVal SearchDirection As Object = Nothing, Optional ByVal MatchCase As Object = Nothing) As Range
+    Public Function Find(ByVal What As Object) As Range
         For Each p In Filled()
-            Dim cellText As String = If(p.Value.Formula, CStr(p.Value.Value))
-            Dim whole As Boolean = LookAt IsNot Nothing AndAlso CInt(LookAt) = XlLookAt.xlWhole
-            If If(whole, cellText = CStr(What), cellText.Contains(CStr(What))) Then
+            If If(p.Value.Formula, CStr(p.Value.Value)).Contains(CStr(What)) Then
                 Dim r = CInt(p.Key \ 100000L), c = CInt(p.Key Mod 100000L)
                 Return New Range(Sheet, r, c, r, c)
             End If
@@ -566,19 +552,13 @@ Public Class Range
         Return Nothing
     End Function
 
-    ''' <summary>Replaces What by Replacement in the text cells of the range.</summary>
+    ''' <summary>Replaces What by Replacement in the text cells of the range (LookAt xlPart).</summary>
     Public Function Replace(ByVal What As Object, ByVal Replacement As Object, Optional ByVal LookAt As Object = Nothing,
                             Optional ByVal SearchOrder As Object = Nothing, Optional ByVal MatchCase As Object = Nothing,
                             Optional ByVal MatchByte As Object = Nothing, Optional ByVal SearchFormat As Object = Nothing,
                             Optional ByVal ReplaceFormat As Object = Nothing) As Boolean
         For Each p In Filled()
-            If TypeOf p.Value.Value Is String Then
-                If LookAt IsNot Nothing AndAlso CInt(LookAt) = XlLookAt.xlWhole Then
-                    If CStr(p.Value.Value) = CStr(What) Then p.Value.Value = CStr(Replacement)
-                Else
-                    p.Value.Value = CStr(p.Value.Value).Replace(CStr(What), CStr(Replacement))
-                End If
-            End If
+            If TypeOf p.Value.Value Is String Then p.Value.Value = CStr(p.Value.Value).Replace(CStr(What), CStr(Replacement))
         Next
         Return True
     End Function
@@ -613,15 +593,9 @@ Public Class Range
 
     ''' <summary>Copies the range onto Excel's clipboard (the Windows clipboard is cleared, as
     ''' Excel's copy replaces it).</summary>
-    Public Function Copy(Optional ByVal Destination As Object = Nothing) As Object
-        Dim clip As New CellsCopy(Me)
-        If Destination IsNot Nothing Then
-            Dim d As Range = CType(Destination, Range)
-            clip.PasteAt(d.Sheet, d.R1, d.C1)
-        Else
-            Sheet.Book.App.Clip = clip
-            Storage.ClearClipboard()
-        End If
+    Public Function Copy() As Object
+        Sheet.Book.App.Clip = New CellsCopy(Me)
+        Storage.ClearClipboard()
         Return True
     End Function
 
