@@ -84,7 +84,26 @@ Public Class _Application
         RaiseEvent WorkbookBeforeClose(wb, cancel)
         Return cancel
     End Function
+
+    ''' <summary>An Excel copy: it goes on Excel's clipboard, and the Windows clipboard is cleared
+    ''' (Excel's copy replaces it).</summary>
+    Friend Function Copied(ByVal what As Object) As Object
+        Clip = what
+        Storage.ClearClipboard()
+        Return True
+    End Function
 End Class
+
+Friend Module Lookup
+    ''' <summary>Item(Index) of a collection: by name (any case) or by number from 1.</summary>
+    Friend Function Pick(Of T)(ByVal items As IList(Of T), ByVal Index As Object, ByVal name As Func(Of T, String),
+                               Optional ByVal missing As String = "Subscript out of range: ") As T
+        If Not TypeOf Index Is String Then Return items(CInt(Index) - 1)
+        Dim found = items.FirstOrDefault(Function(x) String.Equals(name(x), CStr(Index), StringComparison.OrdinalIgnoreCase))
+        If found Is Nothing Then Throw New ArgumentException(missing & CStr(Index))
+        Return found
+    End Function
+End Module
 
 ''' <summary>The application object the host creates.</summary>
 Public Class Application
@@ -137,12 +156,7 @@ Public Class Workbooks
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Workbook
         Get
-            If TypeOf Index Is String Then
-                Dim b = List.FirstOrDefault(Function(w) String.Equals(w.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If b Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
-                Return b
-            End If
-            Return List(CInt(Index) - 1)
+            Return Pick(List, Index, Function(w) w.Name)
         End Get
     End Property
 
@@ -304,13 +318,7 @@ Public Class Sheets
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Object
         Get
-            Dim list = All()
-            If TypeOf Index Is String Then
-                Dim s = list.FirstOrDefault(Function(w) String.Equals(w.SheetName, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If s Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
-                Return s
-            End If
-            Return list(CInt(Index) - 1)
+            Return Pick(All(), Index, Function(w) w.SheetName)
         End Get
     End Property
 
@@ -360,12 +368,7 @@ Public Class Windows
     ''' <summary>Windows(n), or Windows(book name).</summary>
     Default Public ReadOnly Property Item(ByVal Index As Object) As Window
         Get
-            If TypeOf Index Is String Then
-                Dim b = Books().FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If b Is Nothing Then Throw New ArgumentException("Subscript out of range: " & CStr(Index))
-                Return b.Win
-            End If
-            Return Books()(CInt(Index) - 1).Win
+            Return Pick(Books(), Index, Function(b) b.Name).Win
         End Get
     End Property
 

@@ -5,7 +5,7 @@
 Imports Microsoft.Office.Core
 
 ''' <summary>Text with font runs: a text box, a comment, a chart or axis title.</summary>
-Public MustInherit Class TextHolder
+Public Class TextHolder
     Friend TextValue As String = ""
     ''' <summary>Font settings in the order made: start (1-based), length, property, value.</summary>
     Friend ReadOnly Runs As New List(Of Tuple(Of Integer, Integer, String, Object))
@@ -254,12 +254,10 @@ Public Class Shape
 
     ''' <summary>A copy of this text box on that sheet, named "TextBox N".</summary>
     Friend Function CopyTo(ByVal target As Worksheet) As Shape
-        Dim s As New Shape(target, Kind, "TextBox " & target.NextShapeId, Left, Top, Width, Height)
-        target.NextShapeId += 1
+        Dim s As Shape = target.AddShape(Kind, "TextBox", Left, Top, Width, Height)
         s.FillColor = FillColor
-        s.Box.TextValue = Box.TextValue
-        s.Box.Runs.AddRange(Box.Runs)
-        target.ShapeList.Add(s)
+        s.Box.Text = Box.Text
+        s.Box.Txt.Runs.AddRange(Box.Txt.Runs)
         Return s
     End Function
 End Class
@@ -280,21 +278,13 @@ Public Class Shapes
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
         Get
-            If TypeOf Index Is String Then
-                Dim s = sheet.ShapeList.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If s Is Nothing Then Throw New ArgumentException("The item with the specified name wasn't found: " & CStr(Index))
-                Return s
-            End If
-            Return sheet.ShapeList(CInt(Index) - 1)
+            Return Pick(sheet.ShapeList, Index, Function(x) x.Name, "The item with the specified name wasn't found: ")
         End Get
     End Property
 
     ''' <summary>A new empty text box "TextBox N".</summary>
     Public Function AddTextbox(ByVal Orientation As MsoTextOrientation, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
-        Dim s As New Shape(sheet, MsoShapeType.msoTextBox, "TextBox " & sheet.NextShapeId, Left, Top, Width, Height)
-        sheet.NextShapeId += 1
-        sheet.ShapeList.Add(s)
-        Return s
+        Return sheet.AddShape(MsoShapeType.msoTextBox, "TextBox", Left, Top, Width, Height)
     End Function
 
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -313,9 +303,8 @@ Public Class TextFrame
     End Function
 End Class
 
-''' <summary>The legacy drawing object of a text box or comment shape.</summary>
-Public Class TextBox
-    Inherits TextHolder
+''' <summary>A shape's legacy drawing object (TextBox, ChartObject): its name and place are the shape's.</summary>
+Public MustInherit Class ShapeObject
     Friend ReadOnly Shape As Shape
 
     Friend Sub New(ByVal shape As Shape)
@@ -330,12 +319,38 @@ Public Class TextBox
             Shape.Name = value
         End Set
     End Property
+    Public ReadOnly Property TopLeftCell As Range
+        Get
+            Return Shape.TopLeftCell
+        End Get
+    End Property
+    Public ReadOnly Property BottomRightCell As Range
+        Get
+            Return Shape.BottomRightCell
+        End Get
+    End Property
+End Class
+
+''' <summary>The legacy drawing object of a text box or comment shape, holding its text.</summary>
+Public Class TextBox
+    Inherits ShapeObject
+    Friend ReadOnly Txt As New TextHolder()
+
+    Friend Sub New(ByVal shape As Shape)
+        MyBase.New(shape)
+    End Sub
+
+    Public ReadOnly Property Characters(Optional ByVal Start As Object = Nothing, Optional ByVal Length As Object = Nothing) As Characters
+        Get
+            Return Txt.Characters(Start, Length)
+        End Get
+    End Property
     Public Property Text As String
         Get
-            Return TextValue
+            Return Txt.TextValue
         End Get
         Set(ByVal value As String)
-            SetText(value)
+            Txt.SetText(value)
         End Set
     End Property
     Public Property Left As Double
@@ -354,16 +369,6 @@ Public Class TextBox
             Shape.Top = CSng(value)
         End Set
     End Property
-    Public ReadOnly Property TopLeftCell As Range
-        Get
-            Return Shape.TopLeftCell
-        End Get
-    End Property
-    Public ReadOnly Property BottomRightCell As Range
-        Get
-            Return Shape.BottomRightCell
-        End Get
-    End Property
     Public ReadOnly Property Interior As Interior
         Get
             Return New Interior(Function() Shape.FillColor, Sub(v) Shape.FillColor = CInt(v))
@@ -380,9 +385,7 @@ Public Class TextBox
         Return True
     End Function
     Public Function Copy() As Object
-        Shape.Sheet.Book.App.Clip = Shape
-        Storage.ClearClipboard()
-        Return True
+        Return Shape.Sheet.Book.App.Copied(Shape)
     End Function
     Public Function Delete() As Object
         Shape.Delete()
@@ -467,7 +470,7 @@ Public Class Comment
 
     ''' <summary>Returns the text; with NewText, first writes it over the text from Start on.</summary>
     Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing) As String
-        Dim box = Shape_.Box
+        Dim box = Shape_.Box.Txt
         If NewText IsNot Nothing Then box.TextValue = box.TextValue.Substring(0, Math.Min(CInt(Start) - 1, box.TextValue.Length)) & CStr(NewText)
         Return box.TextValue
     End Function
@@ -488,33 +491,14 @@ Public Class Comments
 End Class
 
 Public Class ChartObject
-    Friend ReadOnly Shape As Shape
+    Inherits ShapeObject
     Public ReadOnly Property Chart As Chart
 
     Friend Sub New(ByVal shape As Shape)
-        Me.Shape = shape
+        MyBase.New(shape)
         shape.ChartObj = Me
         Chart = New Chart(shape.Sheet.Book, Me)
     End Sub
-
-    Public Property Name As String
-        Get
-            Return Shape.Name
-        End Get
-        Set(ByVal value As String)
-            Shape.Name = value
-        End Set
-    End Property
-    Public ReadOnly Property TopLeftCell As Range
-        Get
-            Return Shape.TopLeftCell
-        End Get
-    End Property
-    Public ReadOnly Property BottomRightCell As Range
-        Get
-            Return Shape.BottomRightCell
-        End Get
-    End Property
     Public ReadOnly Property Interior As Interior
         Get
             Return Chart.ChartArea.Interior
@@ -546,20 +530,12 @@ Public Class ChartObjects
     End Property
     Default Public ReadOnly Property Item(ByVal Index As Object) As ChartObject
         Get
-            If TypeOf Index Is String Then
-                Dim c = All().FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If c Is Nothing Then Throw New ArgumentException("The item with the specified name wasn't found: " & CStr(Index))
-                Return c
-            End If
-            Return All()(CInt(Index) - 1)
+            Return Pick(All(), Index, Function(x) x.Name, "The item with the specified name wasn't found: ")
         End Get
     End Property
     ''' <summary>A new empty chart "Chart N".</summary>
     Public Function Add(ByVal Left As Double, ByVal Top As Double, ByVal Width As Double, ByVal Height As Double) As ChartObject
-        Dim s As New Shape(sheet, MsoShapeType.msoChart, "Chart " & sheet.NextShapeId, CSng(Left), CSng(Top), CSng(Width), CSng(Height))
-        sheet.NextShapeId += 1
-        sheet.ShapeList.Add(s)
-        Return New ChartObject(s)
+        Return New ChartObject(sheet.AddShape(MsoShapeType.msoChart, "Chart", CSng(Left), CSng(Top), CSng(Width), CSng(Height)))
     End Function
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return All().GetEnumerator()
@@ -622,12 +598,17 @@ Public Class Chart
         End Get
     End Property
 
+    ''' <summary>AxisMap's key of an axis: type * 10 + group.</summary>
+    Private Shared Function AxisKey(ByVal type As Object, ByVal group As Object) As Integer
+        Return CInt(type) * 10 + CInt(If(group, 1))
+    End Function
+
     Public Property HasAxis(Optional ByVal Index1 As Object = Nothing, Optional ByVal Index2 As Object = Nothing) As Object
         Get
-            Return AxisMap.ContainsKey(CInt(Index1) * 10 + CInt(If(Index2, 1)))
+            Return AxisMap.ContainsKey(AxisKey(Index1, Index2))
         End Get
         Set(ByVal value As Object)
-            Dim k As Integer = CInt(Index1) * 10 + CInt(If(Index2, 1))
+            Dim k As Integer = AxisKey(Index1, Index2)
             If CBool(value) AndAlso Not AxisMap.ContainsKey(k) Then AxisMap(k) = New Axis()
             If Not CBool(value) Then AxisMap.Remove(k)
         End Set
@@ -635,7 +616,7 @@ Public Class Chart
 
     Public Function Axes(Optional ByVal Type As Object = Nothing, Optional ByVal AxisGroup As Object = Nothing) As Object
         Dim a As Axis = Nothing
-        If Not AxisMap.TryGetValue(CInt(Type) * 10 + CInt(If(AxisGroup, 1)), a) Then Throw New InvalidOperationException("The chart has no such axis.")
+        If Not AxisMap.TryGetValue(AxisKey(Type, AxisGroup), a) Then Throw New InvalidOperationException("The chart has no such axis.")
         Return a
     End Function
 
@@ -651,9 +632,7 @@ Public Class Chart
 
     Public Function CopyPicture(Optional ByVal Appearance As XlPictureAppearance = XlPictureAppearance.xlScreen,
                                 Optional ByVal Format As XlCopyPictureFormat = XlCopyPictureFormat.xlPicture) As Object
-        Book.App.Clip = Me
-        Storage.ClearClipboard()
-        Return True
+        Return Book.App.Copied(Me)
     End Function
 End Class
 

@@ -94,7 +94,7 @@ Friend Module Storage
                 Next
                 o.Append(vbLf)
                 If c.Comment IsNot Nothing Then
-                    o.Append("comment" & vbTab & a & vbTab & Esc(c.Comment.Shape.Box.TextValue) & vbTab & "name=" & Esc(c.Comment.Shape.Name) &
+                    o.Append("comment" & vbTab & a & vbTab & Esc(c.Comment.Shape.Box.Text) & vbTab & "name=" & Esc(c.Comment.Shape.Name) &
                              If(c.Comment.Shape.Hidden, "", vbTab & "shown") & vbLf)
                 End If
             Next
@@ -110,7 +110,7 @@ Friend Module Storage
             For Each s In sh.ShapeList
                 Dim pos As String = vbTab & Num(s.Left) & vbTab & Num(s.Top) & vbTab & Num(s.Width) & vbTab & Num(s.Height)
                 If s.Kind = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
-                    o.Append("textbox" & vbTab & Esc(s.Name) & pos & vbTab & Esc(s.Box.TextValue) & vbTab & "fill=" & s.FillColor &
+                    o.Append("textbox" & vbTab & Esc(s.Name) & pos & vbTab & Esc(s.Box.Text) & vbTab & "fill=" & s.FillColor &
                              If(s.Hidden, vbTab & "hidden", "") & vbLf)
                 ElseIf s.ChartObj IsNot Nothing Then
                     o.Append("chart" & vbTab & Esc(s.Name) & pos & vbTab & ChartKeys(s.ChartObj.Chart) & vbLf)
@@ -207,7 +207,7 @@ Friend Module Storage
                     If kind = "textbox" Then
                         Dim s As Shape = sh.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, l, t, w, h)
                         s.Name = Unesc(f(1))
-                        s.Box.TextValue = If(f.Length > 6, Unesc(f(6)), "")
+                        s.Box.Text = If(f.Length > 6, Unesc(f(6)), "")
                         For Each k In Keys(f, 7)
                             If k.Key = "fill" Then s.FillColor = CInt(k.Value)
                             If k.Key = "hidden" Then s.Hidden = True

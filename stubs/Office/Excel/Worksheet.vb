@@ -64,6 +64,14 @@ Public Class Worksheet
         Return cell
     End Function
 
+    ''' <summary>A new shape "prefix N" on this sheet.</summary>
+    Friend Function AddShape(ByVal kind As Microsoft.Office.Core.MsoShapeType, ByVal prefix As String, ByVal left As Single, ByVal top As Single, ByVal width As Single, ByVal height As Single) As Shape
+        Dim s As New Shape(Me, kind, prefix & " " & NextShapeId, left, top, width, height)
+        NextShapeId += 1
+        ShapeList.Add(s)
+        Return s
+    End Function
+
     Friend Function MergeAt(ByVal r As Integer, ByVal c As Integer) As Integer()
         Return Merges.FirstOrDefault(Function(m) r >= m(0) AndAlso r <= m(2) AndAlso c >= m(1) AndAlso c <= m(3))
     End Function
@@ -105,12 +113,12 @@ Public Class Worksheet
     End Property
     Public ReadOnly Property Rows As Range
         Get
-            Return New Range(Me, 1, 1, Excel.Range.MaxRow, Excel.Range.MaxCol, RangeMode.Rows)
+            Return Cells.Rows
         End Get
     End Property
     Public ReadOnly Property Columns As Range
         Get
-            Return New Range(Me, 1, 1, Excel.Range.MaxRow, Excel.Range.MaxCol, RangeMode.Columns)
+            Return Cells.Columns
         End Get
     End Property
 
@@ -582,21 +590,16 @@ Public Class Range
     Public Function AddComment(Optional ByVal Text As Object = Nothing) As Comment
         Dim cell = Sheet.GetCell(R1, C1, True)
         If cell.Comment IsNot Nothing Then Throw New InvalidOperationException("The cell already has a comment.")
-        Dim s As New Shape(Sheet, Microsoft.Office.Core.MsoShapeType.msoComment, "Comment " & Sheet.NextShapeId, C1 * 48 + 10, (R1 - 1) * 15, 96, 55)
+        Dim s As Shape = Sheet.AddShape(Microsoft.Office.Core.MsoShapeType.msoComment, "Comment", C1 * 48 + 10, (R1 - 1) * 15, 96, 55)
         s.Hidden = True
-        Sheet.NextShapeId += 1
-        Sheet.ShapeList.Add(s)
         cell.Comment = New Comment(s, R1, C1)
         s.Box.Text = CStr(If(Text, ""))
         Return cell.Comment
     End Function
 
-    ''' <summary>Copies the range onto Excel's clipboard (the Windows clipboard is cleared, as
-    ''' Excel's copy replaces it).</summary>
+    ''' <summary>Copies the range onto Excel's clipboard.</summary>
     Public Function Copy() As Object
-        Sheet.Book.App.Clip = New CellsCopy(Me)
-        Storage.ClearClipboard()
-        Return True
+        Return Sheet.Book.App.Copied(New CellsCopy(Me))
     End Function
 
     ''' <summary>Selects the range (its sheet and book become active).</summary>
