@@ -288,10 +288,10 @@ Public Class Workbook
     End Function
 
     ''' <summary>After the active sheet was hidden or deleted: the nearest visible sheet.</summary>
-    Friend Sub ActivateNeighbour(ByVal gone As Worksheet, ByVal index As Integer)
+    Friend Sub ActivateNeighbour(ByVal gone As Worksheet)
         If ActSheet IsNot gone Then Return
         Dim vis = Items.Where(Function(s) s IsNot gone AndAlso s.Visible = XlSheetVisibility.xlSheetVisible).ToList()
-        ActSheet = If(vis.LastOrDefault(Function(s) Items.IndexOf(s) < index), vis.FirstOrDefault())
+        ActSheet = If(vis.LastOrDefault(Function(s) Items.IndexOf(s) < Items.IndexOf(gone)), vis.FirstOrDefault())
     End Sub
 End Class
 

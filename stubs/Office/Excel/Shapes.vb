@@ -208,7 +208,7 @@ Public Class Shape
     Public ReadOnly Property TopLeftCell As Range
         Get
             Dim r As Integer = CInt(Math.Floor(Top / 15)) + 1, c As Integer = CInt(Math.Floor(Left / 48)) + 1
-            Return New Range(Sheet, r, c, r, c)
+            Return New Range(Sheet, r, c)
         End Get
     End Property
 
@@ -216,7 +216,7 @@ Public Class Shape
         Get
             Dim r As Integer = CInt(Math.Floor((Top + Math.Max(Height - 0.01, 0)) / 15)) + 1
             Dim c As Integer = CInt(Math.Floor((Left + Math.Max(Width - 0.01, 0)) / 48)) + 1
-            Return New Range(Sheet, r, c, r, c)
+            Return New Range(Sheet, r, c)
         End Get
     End Property
 
@@ -269,12 +269,6 @@ Public Class Shapes
     Friend Sub New(ByVal sheet As Worksheet)
         Me.sheet = sheet
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return sheet.ShapeList.Count
-        End Get
-    End Property
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
         Get
@@ -464,7 +458,7 @@ Public Class Comment
     ''' <summary>The cell the comment belongs to.</summary>
     Public ReadOnly Property Parent As Object
         Get
-            Return New Range(Shape_.Sheet, Row, Col, Row, Col)
+            Return New Range(Shape_.Sheet, Row, Col)
         End Get
     End Property
 

@@ -86,7 +86,7 @@ Friend Module Storage
                      If(sel Is Nothing, "", vbTab & "sel=" & sel.Address.Replace("$", "")) & vbLf)
             For Each p In sh.Cells_.OrderBy(Function(x) x.Key)
                 Dim c = p.Value
-                Dim a As String = Range.ColName(CInt(p.Key Mod 100000L)) & (p.Key \ 100000L)
+                Dim a As String = Range.ColName(Worksheet.ColOf(p.Key)) & Worksheet.RowOf(p.Key)
                 Dim v As String = If(c.Formula, If(c.Value Is Nothing, "", EncV(c.Value)))
                 o.Append("cell" & vbTab & a & vbTab & Esc(v))
                 For Each kv In c.Props

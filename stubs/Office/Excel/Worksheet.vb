@@ -46,12 +46,18 @@ Public Class Worksheet
 
     Friend Sub New(ByVal book As Workbook)
         Me.Book = book
-        ActCell = New Range(Me, 1, 1, 1, 1)
+        ActCell = New Range(Me, 1, 1)
         Sel = ActCell
     End Sub
 
     Friend Shared Function Key(ByVal r As Integer, ByVal c As Integer) As Long
         Return CLng(r) * 100000L + c
+    End Function
+    Friend Shared Function RowOf(ByVal key As Long) As Integer
+        Return CInt(key \ 100000L)
+    End Function
+    Friend Shared Function ColOf(ByVal key As Long) As Integer
+        Return CInt(key Mod 100000L)
     End Function
 
     ''' <summary>The cell at r, c; created when create is True, else Nothing when it has nothing.</summary>
@@ -100,7 +106,7 @@ Public Class Worksheet
         End Get
         Set(ByVal value As XlSheetVisibility)
             vis = value
-            If value <> XlSheetVisibility.xlSheetVisible Then Book.ActivateNeighbour(Me, Book.Items.IndexOf(Me))
+            If value <> XlSheetVisibility.xlSheetVisible Then Book.ActivateNeighbour(Me)
         End Set
     End Property
 
@@ -145,9 +151,9 @@ Public Class Worksheet
     ''' <summary>From the first to the last filled cell (A1 when the sheet is empty).</summary>
     Public ReadOnly Property UsedRange As Range
         Get
-            If Cells_.Count = 0 Then Return New Range(Me, 1, 1, 1, 1)
-            Dim rows = Cells_.Keys.Select(Function(k) CInt(k \ 100000L)).ToList()
-            Dim cols = Cells_.Keys.Select(Function(k) CInt(k Mod 100000L)).ToList()
+            If Cells_.Count = 0 Then Return New Range(Me, 1, 1)
+            Dim rows = Cells_.Keys.Select(AddressOf RowOf).ToList()
+            Dim cols = Cells_.Keys.Select(AddressOf ColOf).ToList()
             Return New Range(Me, rows.Min(), cols.Min(), rows.Max(), cols.Max())
         End Get
     End Property
@@ -188,8 +194,7 @@ Public Class Worksheet
     End Sub
 
     Public Sub Delete()
-        Dim i As Integer = Book.Items.IndexOf(Me)
-        Book.ActivateNeighbour(Me, i)
+        Book.ActivateNeighbour(Me)
         Book.Items.Remove(Me)
     End Sub
 
@@ -240,6 +245,11 @@ Public Class Range
         Me.Mode = mode
     End Sub
 
+    ''' <summary>The single cell r, c.</summary>
+    Friend Sub New(ByVal sheet As Worksheet, ByVal r As Integer, ByVal c As Integer)
+        Me.New(sheet, r, c, r, c)
+    End Sub
+
     ''' <summary>"A1", "$B$2", "A1:C3" → {row1, col1, row2, col2}.</summary>
     Friend Shared Function Parse(ByVal address As String) As Integer()
         Dim parts = address.Replace("$", "").ToUpperInvariant().Split(":"c)
@@ -274,7 +284,7 @@ Public Class Range
     ''' <summary>The filled cells of this range, row by row.</summary>
     Friend Function Filled() As IEnumerable(Of KeyValuePair(Of Long, Cell))
         Return Sheet.Cells_.Where(Function(p)
-                                      Dim r = CInt(p.Key \ 100000L), c = CInt(p.Key Mod 100000L)
+                                      Dim r = Worksheet.RowOf(p.Key), c = Worksheet.ColOf(p.Key)
                                       Return r >= R1 AndAlso r <= R2 AndAlso c >= C1 AndAlso c <= C2 AndAlso
                                              (p.Value.Value IsNot Nothing OrElse p.Value.Formula IsNot Nothing)
                                   End Function).OrderBy(Function(p) p.Key).ToList()
@@ -386,7 +396,7 @@ Public Class Range
     Public ReadOnly Property MergeArea As Range
         Get
             Dim m = Sheet.MergeAt(R1, C1)
-            If m Is Nothing Then Return New Range(Sheet, R1, C1, R1, C1)
+            If m Is Nothing Then Return New Range(Sheet, R1, C1)
             Return New Range(Sheet, m(0), m(1), m(2), m(3))
         End Get
     End Property
@@ -452,10 +462,9 @@ Public Class Range
             End Select
             If ColumnIndex Is Nothing Then
                 Dim w As Integer = C2 - C1 + 1
-                Return New Range(Sheet, R1 + (i - 1) \ w, C1 + (i - 1) Mod w, R1 + (i - 1) \ w, C1 + (i - 1) Mod w)
+                Return New Range(Sheet, R1 + (i - 1) \ w, C1 + (i - 1) Mod w)
             End If
-            Dim r As Integer = R1 + i - 1, c As Integer = C1 + CInt(ColumnIndex) - 1
-            Return New Range(Sheet, r, c, r, c)
+            Return New Range(Sheet, R1 + i - 1, C1 + CInt(ColumnIndex) - 1)
         End Get
     End Property
 
@@ -546,15 +555,14 @@ Public Class Range
     ''' <summary>xlCellTypeLastCell: the last cell of the sheet's used range.</summary>
     Public Function SpecialCells(ByVal Type As XlCellType) As Range
         Dim u As Range = Sheet.UsedRange
-        Return New Range(Sheet, u.R2, u.C2, u.R2, u.C2)
+        Return New Range(Sheet, u.R2, u.C2)
     End Function
 
     ''' <summary>The first cell, row by row, whose text contains What; Nothing when none.</summary>
     Public Function Find(ByVal What As Object) As Range
         For Each p In Filled()
             If If(p.Value.Formula, CStr(p.Value.Value)).Contains(CStr(What)) Then
-                Dim r = CInt(p.Key \ 100000L), c = CInt(p.Key Mod 100000L)
-                Return New Range(Sheet, r, c, r, c)
+                Return New Range(Sheet, Worksheet.RowOf(p.Key), Worksheet.ColOf(p.Key))
             End If
         Next
         Return Nothing
@@ -606,7 +614,7 @@ Public Class Range
     Public Function [Select]() As Object
         Sheet.Activate()
         Sheet.Sel = Me
-        Sheet.ActCell = New Range(Sheet, R1, C1, R1, C1)
+        Sheet.ActCell = New Range(Sheet, R1, C1)
         Sheet.ActChart = Nothing
         Return True
     End Function
@@ -718,7 +726,7 @@ Friend Class CellsCopy
             sheet.Cells_(Worksheet.Key(r + p.Key(0), c + p.Key(1))) = p.Value.Clone()
         Next
         For Each p In comments
-            Call New Range(sheet, r + p.Key(0), c + p.Key(1), r + p.Key(0), c + p.Key(1)).AddComment(p.Value)
+            Call New Range(sheet, r + p.Key(0), c + p.Key(1)).AddComment(p.Value)
         Next
         For Each m In merges
             sheet.Merges.Add({m(0) + r, m(1) + c, m(2) + r, m(3) + c})
