@@ -68,14 +68,15 @@ Public Class ExcelSide
                 Dim ref As String = Split2(rest, rest)
                 Dim sheet As Worksheet = SheetOf(ref)
                 Dim at As Range = sheet.Range(ref)
+                Dim x As Single = (at.Column - 1) * 48, y As Single = (at.Row - 1) * 15
                 Select Case kind
                     Case "textbox"
-                        sheet.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, (at.Column - 1) * 48, (at.Row - 1) * 15, 144, 45).TextFrame.Characters().Text = rest
+                        sheet.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, x, y, 144, 45).TextFrame.Characters().Text = rest
                     Case "comment"
                         at.AddComment(rest)
                     Case "chart"
                         Dim parts As String() = rest.Split("|"c)
-                        Dim ch As Chart = CType(sheet.ChartObjects(), ChartObjects).Add((at.Column - 1) * 48, (at.Row - 1) * 15, 240, 150).Chart
+                        Dim ch As Chart = CType(sheet.ChartObjects(), ChartObjects).Add(x, y, 240, 150).Chart
                         ch.HasTitle = True
                         ch.ChartTitle.Text = parts(0)
                         For Each s In parts.Skip(1)
@@ -147,8 +148,9 @@ Public Class ExcelSide
                 Next
                 For Each sh As Shape In s.Shapes
                     If sh.Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
-                        Console.WriteLine("    chart " & sh.Name & "  [colour " & CStr(CType(sh.DrawingObject, ChartObject).Interior.ColorIndex) & "]")
-                        PrintChart(CType(sh.DrawingObject, ChartObject).Chart)
+                        Dim co As ChartObject = CType(sh.DrawingObject, ChartObject)
+                        Console.WriteLine("    chart " & sh.Name & "  [colour " & CStr(co.Interior.ColorIndex) & "]")
+                        PrintChart(co.Chart)
                     Else
                         Dim box As TextBox = CType(sh.DrawingObject, TextBox)
                         Console.WriteLine("    " & If(sh.Type = Microsoft.Office.Core.MsoShapeType.msoComment, "comment", "textbox") & " " & sh.Name &

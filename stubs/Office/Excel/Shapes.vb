@@ -574,8 +574,7 @@ Public Class Chart
             Return TitleObj IsNot Nothing
         End Get
         Set(ByVal value As Boolean)
-            If value AndAlso TitleObj Is Nothing Then TitleObj = New ChartTitle()
-            If Not value Then TitleObj = Nothing
+            TitleObj = If(value, If(TitleObj, New ChartTitle()), Nothing)
         End Set
     End Property
 
@@ -676,8 +675,7 @@ Public Class Axis
             Return TitleObj IsNot Nothing
         End Get
         Set(ByVal value As Boolean)
-            If value AndAlso TitleObj Is Nothing Then TitleObj = New AxisTitle()
-            If Not value Then TitleObj = Nothing
+            TitleObj = If(value, If(TitleObj, New AxisTitle()), Nothing)
         End Set
     End Property
     Public ReadOnly Property AxisTitle As AxisTitle

@@ -303,12 +303,6 @@ Public Class Range
         Next
     End Function
 
-    Private ReadOnly Property Whole As Boolean
-        Get
-            Return R1 = 1 AndAlso C1 = 1 AndAlso R2 = MaxRow AndAlso C2 = MaxCol
-        End Get
-    End Property
-
     Friend Function GetProp(ByVal name As String) As Object
         Dim c = Top()
         Return If(c Is Nothing, New Cell().GetProp(name), c.GetProp(name))
@@ -543,12 +537,9 @@ Public Class Range
     End Property
 
     ''' <summary>Setting it on the whole sheet sets the sheet's default.</summary>
-    Public Property NumberFormat As Object
-        Get
-            Return If(GetProp("nf"), Sheet.DefaultFormat)
-        End Get
+    Public WriteOnly Property NumberFormat As Object
         Set(ByVal v As Object)
-            If Whole Then Sheet.DefaultFormat = CStr(v) Else SetProp("nf", CStr(v))
+            If R1 = 1 AndAlso C1 = 1 AndAlso R2 = MaxRow AndAlso C2 = MaxCol Then Sheet.DefaultFormat = CStr(v) Else SetProp("nf", CStr(v))
         End Set
     End Property
 
