@@ -68,7 +68,7 @@ Public Class Characters
     End Property
 End Class
 
-''' <summary>The font of a span of characters; reading gives the last setting covering its start.</summary>
+''' <summary>The font of a span of characters; FontStyle reads the last setting covering its start.</summary>
 Public Class Font
     Private ReadOnly holder As TextHolder
     Private ReadOnly start, length As Integer
@@ -79,90 +79,60 @@ Public Class Font
         Me.length = length
     End Sub
 
-    Private Function GetP(ByVal name As String, ByVal dflt As Object) As Object
-        Dim r = holder.Runs.LastOrDefault(Function(x) x.Item3 = name AndAlso start >= x.Item1 AndAlso start < x.Item1 + Math.Max(x.Item2, 1))
-        Return If(r Is Nothing, dflt, r.Item4)
-    End Function
     Private Sub SetP(ByVal name As String, ByVal value As Object)
         holder.Runs.Add(Tuple.Create(start, length, name, value))
     End Sub
 
-    Public Property Name As Object
-        Get
-            Return GetP("Name", "Calibri")
-        End Get
+    Public WriteOnly Property Name As Object
         Set(ByVal v As Object)
             SetP("Name", v)
         End Set
     End Property
     Public Property FontStyle As Object
         Get
-            Return GetP("FontStyle", "Regular")
+            Dim r = holder.Runs.LastOrDefault(Function(x) x.Item3 = "FontStyle" AndAlso start >= x.Item1 AndAlso start < x.Item1 + Math.Max(x.Item2, 1))
+            Return If(r Is Nothing, "Regular", r.Item4)
         End Get
         Set(ByVal v As Object)
             SetP("FontStyle", v)
         End Set
     End Property
-    Public Property Size As Object
-        Get
-            Return GetP("Size", 11)
-        End Get
+    Public WriteOnly Property Size As Object
         Set(ByVal v As Object)
             SetP("Size", v)
         End Set
     End Property
-    Public Property Strikethrough As Object
-        Get
-            Return GetP("Strikethrough", False)
-        End Get
+    Public WriteOnly Property Strikethrough As Object
         Set(ByVal v As Object)
             SetP("Strikethrough", v)
         End Set
     End Property
-    Public Property Superscript As Object
-        Get
-            Return GetP("Superscript", False)
-        End Get
+    Public WriteOnly Property Superscript As Object
         Set(ByVal v As Object)
             SetP("Superscript", v)
         End Set
     End Property
-    Public Property Subscript As Object
-        Get
-            Return GetP("Subscript", False)
-        End Get
+    Public WriteOnly Property Subscript As Object
         Set(ByVal v As Object)
             SetP("Subscript", v)
         End Set
     End Property
-    Public Property OutlineFont As Object
-        Get
-            Return GetP("OutlineFont", False)
-        End Get
+    Public WriteOnly Property OutlineFont As Object
         Set(ByVal v As Object)
             SetP("OutlineFont", v)
         End Set
     End Property
-    Public Property Shadow As Object
-        Get
-            Return GetP("Shadow", False)
-        End Get
+    Public WriteOnly Property Shadow As Object
         Set(ByVal v As Object)
             SetP("Shadow", v)
         End Set
     End Property
-    Public Property Underline As Object
-        Get
-            Return GetP("Underline", CInt(XlUnderlineStyle.xlUnderlineStyleNone))
-        End Get
+    Public WriteOnly Property Underline As Object
         Set(ByVal v As Object)
             SetP("Underline", v)
         End Set
     End Property
-    Public Property Color As Object
-        Get
-            Return GetP("Color", 0)
-        End Get
+    Public WriteOnly Property Color As Object
         Set(ByVal v As Object)
             SetP("Color", v)
         End Set
