@@ -94,6 +94,23 @@ Public Class _Application
     End Function
 End Class
 
+''' <summary>What Excel's collections share: Count, and For Each over a copy of the items (so
+''' they may change meanwhile).</summary>
+Public MustInherit Class Items(Of T)
+    Implements IEnumerable
+    Friend MustOverride Function All() As List(Of T)
+
+    Public ReadOnly Property Count As Integer
+        Get
+            Return All().Count
+        End Get
+    End Property
+
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return All().ToList().GetEnumerator()
+    End Function
+End Class
+
 Friend Module Lookup
     ''' <summary>Item(Index) of a collection: by name (any case) or by number from 1.</summary>
     Friend Function Pick(Of T)(ByVal items As IList(Of T), ByVal Index As Object, ByVal name As Func(Of T, String),
@@ -140,19 +157,17 @@ Public Class WorksheetFunction
 End Class
 
 Public Class Workbooks
-    Implements IEnumerable
+    Inherits Items(Of Workbook)
     Private ReadOnly app As _Application
     Friend ReadOnly List As New List(Of Workbook)
+
+    Friend Overrides Function All() As List(Of Workbook)
+        Return List
+    End Function
 
     Friend Sub New(ByVal app As _Application)
         Me.app = app
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Workbook
         Get
@@ -181,10 +196,6 @@ Public Class Workbooks
         List.Add(b)
         b.Activate()
         Return b
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
     End Function
 End Class
 
@@ -297,7 +308,7 @@ End Class
 
 ''' <summary>A book's sheets: all (kind 0), worksheets only (1) or chart sheets only (2).</summary>
 Public Class Sheets
-    Implements IEnumerable
+    Inherits Items(Of Worksheet)
     Private ReadOnly book As Workbook
     Private ReadOnly kind As Integer
 
@@ -306,15 +317,9 @@ Public Class Sheets
         Me.kind = kind
     End Sub
 
-    Private Function All() As List(Of Worksheet)
+    Friend Overrides Function All() As List(Of Worksheet)
         Return book.Items.Where(Function(s) kind = 0 OrElse (kind = 2) = (TypeOf s Is Chart)).ToList()
     End Function
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return All().Count
-        End Get
-    End Property
 
     Default Public ReadOnly Property Item(ByVal Index As Object) As Object
         Get
@@ -343,10 +348,6 @@ Public Class Sheets
         book.Items.Insert(at, s)
         book.ActSheet = s
         Return s
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return All().GetEnumerator()
     End Function
 End Class
 

@@ -233,8 +233,12 @@ Public Class Shape
 End Class
 
 Public Class Shapes
-    Implements IEnumerable
+    Inherits Items(Of Shape)
     Private ReadOnly sheet As Worksheet
+
+    Friend Overrides Function All() As List(Of Shape)
+        Return sheet.ShapeList
+    End Function
 
     Friend Sub New(ByVal sheet As Worksheet)
         Me.sheet = sheet
@@ -249,10 +253,6 @@ Public Class Shapes
     ''' <summary>A new empty text box "TextBox N".</summary>
     Public Function AddTextbox(ByVal Orientation As MsoTextOrientation, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
         Return sheet.AddShape(MsoShapeType.msoTextBox, "TextBox", Left, Top, Width, Height)
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return sheet.ShapeList.ToList().GetEnumerator()
     End Function
 End Class
 
@@ -441,16 +441,13 @@ Public Class Comment
 End Class
 
 Public Class Comments
-    Implements IEnumerable
+    Inherits Items(Of Comment)
     Private ReadOnly sheet As Worksheet
     Friend Sub New(ByVal sheet As Worksheet)
         Me.sheet = sheet
     End Sub
-    Private Function All() As List(Of Comment)
+    Friend Overrides Function All() As List(Of Comment)
         Return sheet.Cells_.OrderBy(Function(p) p.Key).Select(Function(p) p.Value.Comment).Where(Function(c) c IsNot Nothing).ToList()
-    End Function
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return All().GetEnumerator()
     End Function
 End Class
 
@@ -479,19 +476,14 @@ Public Class ChartObject
 End Class
 
 Public Class ChartObjects
-    Implements IEnumerable
+    Inherits Items(Of ChartObject)
     Private ReadOnly sheet As Worksheet
     Friend Sub New(ByVal sheet As Worksheet)
         Me.sheet = sheet
     End Sub
-    Private Function All() As List(Of ChartObject)
+    Friend Overrides Function All() As List(Of ChartObject)
         Return sheet.ShapeList.Where(Function(s) s.ChartObj IsNot Nothing).Select(Function(s) s.ChartObj).ToList()
     End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return All().Count
-        End Get
-    End Property
     Default Public ReadOnly Property Item(ByVal Index As Object) As ChartObject
         Get
             Return Pick(All(), Index, Function(x) x.Name, "The item with the specified name wasn't found: ")
@@ -500,9 +492,6 @@ Public Class ChartObjects
     ''' <summary>A new empty chart "Chart N".</summary>
     Public Function Add(ByVal Left As Double, ByVal Top As Double, ByVal Width As Double, ByVal Height As Double) As ChartObject
         Return New ChartObject(sheet.AddShape(MsoShapeType.msoChart, "Chart", CSng(Left), CSng(Top), CSng(Width), CSng(Height)))
-    End Function
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return All().GetEnumerator()
     End Function
 End Class
 
@@ -624,10 +613,7 @@ Public Class ChartTitle
             SetText(value)
         End Set
     End Property
-    Public Property Caption As String
-        Get
-            Return TextValue
-        End Get
+    Public WriteOnly Property Caption As String
         Set(ByVal value As String)
             SetText(value)
         End Set
@@ -661,16 +647,14 @@ Public Class Series
 End Class
 
 Public Class SeriesCollection
-    Implements IEnumerable
+    Inherits Items(Of Series)
     Private ReadOnly chart As Chart
+    Friend Overrides Function All() As List(Of Series)
+        Return chart.SeriesList
+    End Function
     Friend Sub New(ByVal chart As Chart)
         Me.chart = chart
     End Sub
-    Public ReadOnly Property Count As Integer
-        Get
-            Return chart.SeriesList.Count
-        End Get
-    End Property
     Default Public ReadOnly Property Item(ByVal Index As Object) As Series
         Get
             Return chart.SeriesList(CInt(Index) - 1)
@@ -680,8 +664,5 @@ Public Class SeriesCollection
         Dim s As New Series()
         chart.SeriesList.Add(s)
         Return s
-    End Function
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return chart.SeriesList.ToList().GetEnumerator()
     End Function
 End Class
