@@ -13,14 +13,12 @@ Public Enum PpSelectionType
 End Enum
 
 Public Enum PpViewType
-    ppViewSlide = 1
     ppViewNotesPage = 3
     ppViewNormal = 9
 End Enum
 
 Public Enum PpMouseActivation
     ppMouseClick = 1
-    ppMouseOver = 2
 End Enum
 
 Public Enum PpSaveAsFileType
@@ -38,12 +36,6 @@ Public Class _Application
     ''' <summary>Every open window, the active one last.</summary>
     Friend ReadOnly WindowList As New List(Of DocumentWindow)
     Public Property Version As String = "16.0"
-
-    Public ReadOnly Property Windows As DocumentWindows
-        Get
-            Return New DocumentWindows(WindowList)
-        End Get
-    End Property
 
     Public ReadOnly Property ActiveWindow As DocumentWindow
         Get
@@ -147,36 +139,20 @@ Public Class Presentation
         End Get
     End Property
 
-    Public ReadOnly Property Path As String
-        Get
-            Return If(IO.Path.IsPathRooted(FullName), IO.Path.GetDirectoryName(FullName), "")
-        End Get
-    End Property
-
     Public ReadOnly Property Windows As DocumentWindows
         Get
             Return New DocumentWindows(WindowList)
         End Get
     End Property
 
-    Public ReadOnly Property Application As _Application
-        Get
-            Return App
-        End Get
-    End Property
-
     Public Sub Save()
         If Not IO.Path.IsPathRooted(FullName) Then Throw New InvalidOperationException("The presentation has no file yet: use SaveAs.")
-        SaveCopyAs(FullName)
+        IO.File.WriteAllText(FullName, Store.Write(Me))
     End Sub
 
     Public Sub SaveAs(ByVal FileName As String, Optional ByVal FileFormat As PpSaveAsFileType = PpSaveAsFileType.ppSaveAsDefault, Optional ByVal EmbedTrueTypeFonts As MsoTriState = MsoTriState.msoFalse)
         FullName = IO.Path.GetFullPath(FileName)
         Save()
-    End Sub
-
-    Public Sub SaveCopyAs(ByVal FileName As String)
-        IO.File.WriteAllText(FileName, Store.Write(Me))
     End Sub
 
     Public Sub Close()
@@ -190,7 +166,6 @@ Public Class Presentation
 End Class
 
 Public Class DocumentWindows
-    Implements IEnumerable
     Private ReadOnly list As List(Of DocumentWindow)
 
     Friend Sub New(ByVal list As List(Of DocumentWindow))
@@ -208,10 +183,6 @@ Public Class DocumentWindows
             Return list(Index - 1)
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return list.ToList().GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>A presentation's window: its view (slide shown, Normal or Notes Page) and its selection.</summary>
@@ -378,10 +349,6 @@ Public Class Selection
             Return New ShapeRange(New List(Of Shape) From {w.SelChild}, False)
         End Get
     End Property
-
-    Public Sub Unselect()
-        w.Unselect()
-    End Sub
 End Class
 
 Public Class Slides
@@ -426,7 +393,6 @@ Public Class Slides
 End Class
 
 Public Class SlideRange
-    Implements IEnumerable
     Private ReadOnly list As List(Of Slide)
 
     Friend Sub New(ByVal list As List(Of Slide))
@@ -451,15 +417,6 @@ Public Class SlideRange
         End Get
     End Property
 
-    Public ReadOnly Property SlideIndex As Integer
-        Get
-            Return list(0).SlideIndex
-        End Get
-    End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return list.GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>A slide, or a slide's notes page (IsNotes; its SlideIndex is its slide's).</summary>
@@ -496,12 +453,6 @@ Public Class Slide
     Public ReadOnly Property NotesPage As SlideRange
         Get
             Return New SlideRange(New List(Of Slide) From {If(Notes, Me)})
-        End Get
-    End Property
-
-    Public ReadOnly Property Parent As Object
-        Get
-            Return Pres
         End Get
     End Property
 
@@ -598,12 +549,6 @@ Public Class Placeholders
     Friend Sub New(ByVal list As List(Of Shape))
         Me.list = list
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
 
     Default Public ReadOnly Property Item(ByVal Index As Integer) As Shape
         Get
