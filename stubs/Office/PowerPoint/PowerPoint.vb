@@ -63,14 +63,13 @@ Public Class Application
     Inherits _Application
 End Class
 
-Public Class Presentations
+''' <summary>What the collections share: Count, Item by position (1-based) and For Each.</summary>
+Public Class ItemList(Of T)
     Implements IEnumerable
-    Friend ReadOnly List As New List(Of Presentation)
-    Private ReadOnly app As _Application
-    Private untitled As Integer
+    Friend ReadOnly List As List(Of T)
 
-    Friend Sub New(ByVal app As _Application)
-        Me.app = app
+    Friend Sub New(ByVal list As List(Of T))
+        Me.List = list
     End Sub
 
     Public ReadOnly Property Count As Integer
@@ -79,14 +78,8 @@ Public Class Presentations
         End Get
     End Property
 
-    ''' <summary>By position (1-based), or by name or full name.</summary>
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Presentation
+    Default Public Overridable ReadOnly Property Item(ByVal Index As Object) As T
         Get
-            If TypeOf Index Is String Then
-                Dim p = List.FirstOrDefault(Function(x) String.Equals(x.FullName, CStr(Index), StringComparison.OrdinalIgnoreCase) OrElse String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If p Is Nothing Then Throw New ArgumentException("No open presentation is named " & CStr(Index))
-                Return p
-            End If
             Return List(CInt(Index) - 1)
         End Get
     End Property
@@ -94,6 +87,27 @@ Public Class Presentations
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return List.ToList().GetEnumerator()
     End Function
+End Class
+
+Public Class Presentations
+    Inherits ItemList(Of Presentation)
+    Private ReadOnly app As _Application
+    Private untitled As Integer
+
+    Friend Sub New(ByVal app As _Application)
+        MyBase.New(New List(Of Presentation))
+        Me.app = app
+    End Sub
+
+    ''' <summary>By position (1-based), or by name or full name.</summary>
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Presentation
+        Get
+            If Not TypeOf Index Is String Then Return MyBase.Item(Index)
+            Dim p = List.FirstOrDefault(Function(x) String.Equals(x.FullName, CStr(Index), StringComparison.OrdinalIgnoreCase) OrElse String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+            If p Is Nothing Then Throw New ArgumentException("No open presentation is named " & CStr(Index))
+            Return p
+        End Get
+    End Property
 
     Public Function Add(Optional ByVal WithWindow As MsoTriState = MsoTriState.msoTrue) As Presentation
         untitled += 1
@@ -166,23 +180,11 @@ Public Class Presentation
 End Class
 
 Public Class DocumentWindows
-    Private ReadOnly list As List(Of DocumentWindow)
+    Inherits ItemList(Of DocumentWindow)
 
     Friend Sub New(ByVal list As List(Of DocumentWindow))
-        Me.list = list
+        MyBase.New(list)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As DocumentWindow
-        Get
-            Return list(Index - 1)
-        End Get
-    End Property
 End Class
 
 ''' <summary>A presentation's window: its view (slide shown, Normal or Notes Page) and its selection.</summary>
@@ -352,29 +354,13 @@ Public Class Selection
 End Class
 
 Public Class Slides
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Slide)
+    Inherits ItemList(Of Slide)
     Private ReadOnly pres As Presentation
 
     Friend Sub New(ByVal pres As Presentation)
+        MyBase.New(New List(Of Slide))
         Me.pres = pres
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Slide
-        Get
-            Return List(CInt(Index) - 1)
-        End Get
-    End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
-    End Function
 
     ''' <summary>A new empty slide at Index (1-based; past the end appends).</summary>
     Public Function Add(ByVal Index As Integer, Optional ByVal Layout As Integer = 12) As Slide
@@ -393,30 +379,17 @@ Public Class Slides
 End Class
 
 Public Class SlideRange
-    Private ReadOnly list As List(Of Slide)
+    Inherits ItemList(Of Slide)
 
     Friend Sub New(ByVal list As List(Of Slide))
-        Me.list = list
+        MyBase.New(list)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Slide
-        Get
-            Return list(Index - 1)
-        End Get
-    End Property
 
     Public ReadOnly Property Shapes As Shapes
         Get
-            Return list(0).Shapes
+            Return List(0).Shapes
         End Get
     End Property
-
 End Class
 
 ''' <summary>A slide, or a slide's notes page (IsNotes; its SlideIndex is its slide's).</summary>
@@ -466,12 +439,34 @@ Public Class Slide
     End Sub
 End Class
 
+''' <summary>Shapes by position (1-based) or by name: what Shapes, Placeholders, GroupShapes and ShapeRange share.</summary>
+Public Class ShapeList
+    Inherits ItemList(Of Shape)
+
+    Friend Sub New(ByVal list As List(Of Shape))
+        MyBase.New(list)
+    End Sub
+
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Shape
+        Get
+            If TypeOf Index Is String Then
+                Dim s = List.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                If s Is Nothing Then Throw New ArgumentException("No shape is named " & CStr(Index))
+                Return s
+            End If
+            Dim i As Integer = CInt(Index)
+            If i < 1 OrElse i > List.Count Then Throw New ArgumentOutOfRangeException("Index", "No shape at " & i)
+            Return List(i - 1)
+        End Get
+    End Property
+End Class
+
 Public Class Shapes
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Shape)
+    Inherits ShapeList
     Private ReadOnly slide As Slide
 
     Friend Sub New(ByVal slide As Slide)
+        MyBase.New(New List(Of Shape))
         Me.slide = slide
     End Sub
 
@@ -482,34 +477,6 @@ Public Class Shapes
         End If
         List.Add(s)
         Return s
-    End Function
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-
-    ''' <summary>By position (1-based) or by name.</summary>
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
-        Get
-            Return Pick(List, Index)
-        End Get
-    End Property
-
-    Friend Shared Function Pick(ByVal l As List(Of Shape), ByVal index As Object) As Shape
-        If TypeOf index Is String Then
-            Dim s = l.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(index), StringComparison.OrdinalIgnoreCase))
-            If s Is Nothing Then Throw New ArgumentException("No shape is named " & CStr(index))
-            Return s
-        End If
-        Dim i As Integer = CInt(index)
-        If i < 1 OrElse i > l.Count Then Throw New ArgumentOutOfRangeException("Index", "No shape at " & i)
-        Return l(i - 1)
-    End Function
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
     End Function
 
     Public ReadOnly Property Placeholders As Placeholders
@@ -539,22 +506,16 @@ Public Class Shapes
     ''' <summary>The shapes named or numbered in Index (one or an array).</summary>
     Public Function Range(ByVal Index As Object) As ShapeRange
         Dim keys As IEnumerable = If(TypeOf Index Is Array, CType(Index, IEnumerable), {Index})
-        Return New ShapeRange(keys.Cast(Of Object)().Select(Function(k) Pick(List, k)).ToList(), False)
+        Return New ShapeRange(keys.Cast(Of Object)().Select(Function(k) Item(k)).ToList(), False)
     End Function
 End Class
 
 Public Class Placeholders
-    Private ReadOnly list As List(Of Shape)
+    Inherits ShapeList
 
     Friend Sub New(ByVal list As List(Of Shape))
-        Me.list = list
+        MyBase.New(list)
     End Sub
-
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Shape
-        Get
-            Return Shapes.Pick(list, Index)
-        End Get
-    End Property
 End Class
 
 Friend Enum ShapeKind
@@ -718,46 +679,29 @@ Public Class LineFormat
 End Class
 
 Public Class ShapeRange
-    Implements IEnumerable
-    Private ReadOnly list As List(Of Shape)
+    Inherits ShapeList
     Private ReadOnly inNotesPane As Boolean
 
     Friend Sub New(ByVal list As List(Of Shape), ByVal inNotesPane As Boolean)
-        Me.list = list.ToList()
+        MyBase.New(list.ToList())
         Me.inNotesPane = inNotesPane
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
-        Get
-            Return Shapes.Pick(list, Index)
-        End Get
-    End Property
 
     Public ReadOnly Property Name As String
         Get
             If inNotesPane Then Throw New InvalidOperationException("The notes pane has no shape range.")
-            Return list(0).Name
+            Return List(0).Name
         End Get
     End Property
 
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return list.GetEnumerator()
-    End Function
-
     ''' <summary>Puts the shapes (of one slide) into a new group, where the first of them was.</summary>
     Public Function Group() As Shape
-        Dim slide As Slide = list(0).Slide
+        Dim slide As Slide = List(0).Slide
         Dim l As List(Of Shape) = slide.Shapes.List
-        Dim at As Integer = l.IndexOf(list(0))
+        Dim at As Integer = l.IndexOf(List(0))
         Dim g As New Shape(slide, ShapeKind.Group, "Group " & slide.Pres.NextId) With {.Id = slide.Pres.NextId}
         slide.Pres.NextId += 1
-        For Each it In list
+        For Each it In List
             l.Remove(it)
             it.Group = g
             g.Items.Add(it)
@@ -768,28 +712,11 @@ Public Class ShapeRange
 End Class
 
 Public Class GroupShapes
-    Implements IEnumerable
-    Private ReadOnly list As List(Of Shape)
+    Inherits ShapeList
 
     Friend Sub New(ByVal list As List(Of Shape))
-        Me.list = list
+        MyBase.New(list)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Shape
-        Get
-            Return Shapes.Pick(list, Index)
-        End Get
-    End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return list.ToList().GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>A table: a grid of cell shapes; merged cells share one shape.</summary>
