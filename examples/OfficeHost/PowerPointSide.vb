@@ -73,7 +73,7 @@ Public Class PowerPointSide
                 Next
                 Console.WriteLine(s.Name)
             Case "group"
-                Console.WriteLine(CurrentSlide().Shapes.Range(arg.Split(" "c).Select(Function(k) If(IsNumeric(k), CObj(CInt(k)), k)).ToArray()).Group().Name)
+                Console.WriteLine(CurrentSlide().Shapes.Range(arg.Split(" "c).Select(AddressOf Key).ToArray()).Group().Name)
             Case "select"
                 SelectShape(arg)
             Case "type"
@@ -93,13 +93,11 @@ Public Class PowerPointSide
             Case "export"
                 Dim files = arg.Split(" "c)
                 Console.WriteLine(Fusion.Server.SaveAsText(files(0), files(1)))
-            Case "activate"
+            Case "activate", "close"
                 app.Presentations(arg).Windows(1).Activate()
+                If verb = "close" Then app.Presentations(arg).Close()
             Case "save"
                 app.ActivePresentation.Save()
-            Case "close"
-                app.Presentations(arg).Windows(1).Activate()
-                app.Presentations(arg).Close()
             Case "print"
                 For Each p In app.Presentations
                     Print(p)
@@ -116,25 +114,29 @@ Public Class PowerPointSide
         Return w.Presentation.Slides(CType(w.View.Slide, Microsoft.Office.Interop.PowerPoint.Slide).SlideIndex)
     End Function
 
+    ''' <summary>A shape's number or name, as Shapes and GroupItems take it.</summary>
+    Private Shared Function Key(ByVal k As String) As Object
+        Return If(IsNumeric(k), CObj(CInt(k)), k)
+    End Function
+
     ''' <summary>select notes | shape | group/item | table/row,col, then optionally start and length in its text.</summary>
     Private Sub SelectShape(ByVal arg As String)
         Dim parts = arg.Split(" "c)
         Dim path = parts(0).Split("/"c)
-        Dim key As Object = If(IsNumeric(path(0)), CObj(CInt(path(0))), path(0))
         Dim w = app.ActiveWindow
         Dim s As Microsoft.Office.Interop.PowerPoint.Shape
         Dim cell As Microsoft.Office.Interop.PowerPoint.Cell = Nothing
         If path(0) = "notes" Then
             s = CurrentSlide().NotesPage(1).Shapes.Placeholders(2)
         Else
-            s = CurrentSlide().Shapes(key)
+            s = CurrentSlide().Shapes(Key(path(0)))
         End If
         If path.Length > 1 AndAlso path(1).Contains(",") Then
             Dim rc = path(1).Split(","c)
             cell = s.Table.Cell(CInt(rc(0)), CInt(rc(1)))
             s = cell.Shape
         ElseIf path.Length > 1 Then
-            s = s.GroupItems(If(IsNumeric(path(1)), CObj(CInt(path(1))), path(1)))
+            s = s.GroupItems(Key(path(1)))
         End If
         If parts.Length >= 3 Then
             s.TextFrame.TextRange.Characters(CInt(parts(1)), CInt(parts(2))).Select()
