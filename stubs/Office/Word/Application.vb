@@ -58,7 +58,7 @@ Public Class Document
 
     Public ReadOnly Property Content As Range
         Get
-            Return New Range(Main, 0, Main.Length)
+            Return Main.Whole
         End Get
     End Property
 
@@ -84,7 +84,6 @@ Public Class Document
         End Get
     End Property
 
-
     Public ReadOnly Property InlineShapes As InlineShapes
         Get
             Return Content.InlineShapes
@@ -108,10 +107,6 @@ Public Class Document
             Return Content.Paragraphs
         End Get
     End Property
-
-
-
-
 
     Public Sub UndoClear()
     End Sub
@@ -188,7 +183,6 @@ Public Class Document
         File.WriteAllLines(FullName, o)
         Saved = True
     End Sub
-
 
     Friend Sub Load(ByVal path As String)
         Dim lines = File.ReadAllLines(path)
@@ -436,7 +430,6 @@ Public Class _Application
     Public ReadOnly Property Options As New Options
     Public ReadOnly Property System As New SystemObject
     Public ReadOnly Property Templates As New Templates
-    Public ReadOnly Property NormalTemplate As Template
     Public Property CustomizationContext As Object
     Public Property ScreenUpdating As Boolean = True
     Public Property StatusBar As String = ""
@@ -446,9 +439,8 @@ Public Class _Application
 
     Public Sub New()
         Documents = New Documents(CType(Me, Application))
-        NormalTemplate = New Template(IO.Path.Combine(IO.Path.GetTempPath(), "Normal.dotm"))
-        Templates.List.Add(NormalTemplate)
-        CustomizationContext = NormalTemplate
+        CustomizationContext = New Template(IO.Path.Combine(IO.Path.GetTempPath(), "Normal.dotm"))
+        Templates.List.Add(CustomizationContext)
     End Sub
 
     Public ReadOnly Property Application As Application

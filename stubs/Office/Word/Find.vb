@@ -152,11 +152,7 @@ Public Class Find
                 ElseIf n = "t"c Then
                     o.Append(vbTab)
                 ElseIf Char.IsDigit(n) Then
-                    Dim j = i - 1
-                    While i < r.Length AndAlso Char.IsDigit(r(i))
-                        i += 1
-                    End While
-                    o.Append(ChrW(CInt(r.Substring(j, i - j))))
+                    o.Append(CharCode(r, i))
                 Else
                     o.Append(n)
                 End If
@@ -176,6 +172,15 @@ Public Class Find
         Return t.Length
     End Function
 
+    ''' <summary>The character of a ^nnn code whose digits start at i - 1; i moves past them.</summary>
+    Private Shared Function CharCode(ByVal p As String, ByRef i As Integer) As Char
+        Dim j = i - 1
+        While i < p.Length AndAlso Char.IsDigit(p(i))
+            i += 1
+        End While
+        Return ChrW(CInt(p.Substring(j, i - j)))
+    End Function
+
     ''' <summary>Word's search syntax as a .NET regular expression.</summary>
     Friend Shared Function ToRegex(ByVal p As String, ByVal wild As Boolean, ByVal matchCase As Boolean, ByVal wholeWord As Boolean) As Regex
         Dim b As New Global.System.Text.StringBuilder, i = 0
@@ -185,11 +190,7 @@ Public Class Find
                 Dim n = p(i + 1)
                 i += 2
                 If Char.IsDigit(n) Then
-                    Dim j = i - 1
-                    While i < p.Length AndAlso Char.IsDigit(p(i))
-                        i += 1
-                    End While
-                    b.Append(Regex.Escape(ChrW(CInt(p.Substring(j, i - j))).ToString()))
+                    b.Append(Regex.Escape(CharCode(p, i).ToString()))
                 Else
                     Select Case n
                         Case "p"c : b.Append("\r")
@@ -317,8 +318,8 @@ Public Class Font
     Private Shared Sub SetAll(ByVal aRange As Range, ByVal name As String, ByVal v As Integer)
         Dim f = GetType(CharFmt).GetField(name)
         If name <> "Color" AndAlso v <> CharFmt.Unset Then v = If(v <> 0, 1, 0)
-        For i = aRange.S To aRange.E - 1
-            f.SetValue(aRange.St.Fmts(i), v)
+        For Each c In aRange.Fmts
+            f.SetValue(c, v)
         Next
     End Sub
 
@@ -348,9 +349,6 @@ Public Class Font
         End Set
     End Property
 
-
-
-
     Public Property Color As Integer
         Get
             Return GetFlag("Color")
@@ -366,8 +364,8 @@ Public Class Font
         If r Is Nothing Then
             vals.Clear()
         Else
-            For i = r.S To r.E - 1
-                r.St.Fmts(i).Style = ""
+            For Each f In r.Fmts
+                f.Style = ""
             Next
             For Each n In {"Hidden", "Color"}
                 SetAll(r, n, CharFmt.Unset)
@@ -382,16 +380,10 @@ Public Class ParagraphFormat
         r = aRange
     End Sub
 
-    ''' <summary>The paragraph marks of the paragraphs the range touches.</summary>
-    Friend Function Marks() As List(Of Integer)
-        Return r.Units(WdUnits.wdParagraph).Select(Function(p) p.E - 1).ToList()
+    ''' <summary>The formatting of the paragraph marks of the paragraphs the range touches.</summary>
+    Friend Function Marks() As List(Of CharFmt)
+        Return r.Units(WdUnits.wdParagraph).Select(Function(p) r.St.Fmts(p.E - 1)).ToList()
     End Function
-
-    Friend ReadOnly Property Story As Story
-        Get
-            Return r.St
-        End Get
-    End Property
 
     Public ReadOnly Property Shading As Shading
         Get
@@ -423,13 +415,13 @@ Public Class Shading
     Public Property BackgroundPatternColor As Integer
         Get
             Dim l = pf.Marks()
-            Dim v = If(l.Count = 0, CharFmt.Unset, pf.Story.Fmts(l(0)).ParaShading)
+            Dim v = If(l.Count = 0, CharFmt.Unset, l(0).ParaShading)
             Return If(v = CharFmt.Unset, WdColor.wdColorAutomatic, v)
         End Get
         Set(ByVal value As Integer)
             If value = WdColor.wdColorAutomatic Then value = CharFmt.Unset
-            For Each i In pf.Marks()
-                pf.Story.Fmts(i).ParaShading = value
+            For Each f In pf.Marks()
+                f.ParaShading = value
             Next
         End Set
     End Property
@@ -462,22 +454,22 @@ Public Class Border
     Public Property LineStyle As Integer
         Get
             Dim l = pf.Marks()
-            Return If(l.Count = 0, 0, pf.Story.Fmts(l(0)).ParaBorder)
+            Return If(l.Count = 0, 0, l(0).ParaBorder)
         End Get
         Set(ByVal value As Integer)
-            For Each i In pf.Marks()
-                pf.Story.Fmts(i).ParaBorder = value
+            For Each f In pf.Marks()
+                f.ParaBorder = value
             Next
         End Set
     End Property
     Public Property Color As Integer
         Get
             Dim l = pf.Marks()
-            Return If(l.Count = 0 OrElse pf.Story.Fmts(l(0)).ParaBorderColor = CharFmt.Unset, WdColor.wdColorAutomatic, pf.Story.Fmts(l(0)).ParaBorderColor)
+            Return If(l.Count = 0 OrElse l(0).ParaBorderColor = CharFmt.Unset, WdColor.wdColorAutomatic, l(0).ParaBorderColor)
         End Get
         Set(ByVal value As Integer)
-            For Each i In pf.Marks()
-                pf.Story.Fmts(i).ParaBorderColor = value
+            For Each f In pf.Marks()
+                f.ParaBorderColor = value
             Next
         End Set
     End Property

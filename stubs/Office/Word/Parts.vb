@@ -7,6 +7,10 @@ Friend Module Errors
     Public Function WordError(ByVal n As Integer, ByVal message As String) As Exception
         Return New COMException(message, &H800A0000 Or n)
     End Function
+
+    Public Function NoSuchMember() As Exception
+        Return WordError(5941, "The requested member of the collection does not exist.")
+    End Function
 End Module
 
 ''' <summary>The selection of a document's window: a range with the typing members.</summary>
@@ -23,7 +27,6 @@ Public Class Selection
         End Get
     End Property
 
-
     Public Overrides Sub [Select]()
     End Sub
 
@@ -32,13 +35,8 @@ Public Class Selection
         Collapse(WdCollapseDirection.wdCollapseEnd)
     End Sub
 
-
     Public Sub TypeBackspace()
-        If S = E Then
-            If S > 0 Then St.Replace(S - 1, S, "")
-        Else
-            St.Replace(S, E, "")
-        End If
+        Delete(WdUnits.wdCharacter, -1)
     End Sub
 
     Public Overrides Sub Paste()
@@ -48,7 +46,6 @@ Public Class Selection
 
     Public Sub ShrinkDiscontiguousSelection()
     End Sub
-
 
 End Class
 
@@ -137,7 +134,7 @@ Public Class Bookmarks
     Default Public ReadOnly Property Item(ByVal Index As Object) As Bookmark
         Get
             If TypeOf Index Is String Then
-                If Not doc.Marks.ContainsKey(CStr(Index)) Then Throw WordError(5941, "The requested member of the collection does not exist.")
+                If Not doc.Marks.ContainsKey(CStr(Index)) Then Throw NoSuchMember()
                 Return doc.Marks(CStr(Index))
             End If
             Return List()(CInt(Index) - 1)
@@ -189,7 +186,7 @@ Public Class Styles
         Get
             If TypeOf Index Is String Then
                 Dim s = Find(CStr(Index))
-                If s Is Nothing Then Throw WordError(5941, "The requested member of the collection does not exist.")
+                If s Is Nothing Then Throw NoSuchMember()
                 Return s
             End If
             Select Case CInt(Index)
@@ -268,8 +265,6 @@ Public Class Fields
         Return List.GetEnumerator()
     End Function
 End Class
-
-
 
 ''' <summary>An inline picture: a Chr(1) character that carries its source name.</summary>
 Public Class InlineShape
@@ -355,7 +350,7 @@ Public Class Footnotes
         If doc Is Nothing Then Return New List(Of Footnote)
         If r Is Nothing Then Return doc.Notes.ToList()
         If r.St Is doc.Main Then
-            Return Enumerable.Range(r.S, r.E - r.S).Select(Function(i) r.St.Fmts(i).Note).Where(Function(n) n IsNot Nothing).ToList()
+            Return r.Fmts.Select(Function(f) f.Note).Where(Function(n) n IsNot Nothing).ToList()
         End If
         Return doc.Notes.Where(Function(n) n.R.St Is r.St AndAlso n.R.E >= r.S AndAlso n.R.S <= r.E).ToList()
     End Function
@@ -400,16 +395,18 @@ Public Class Section
     Public ReadOnly Property ProtectedForForms As Boolean
     Public ReadOnly Property Headers(ByVal Index As WdHeaderFooterIndex) As HeaderFooter
         Get
-            Return New HeaderFooter(doc, If(Index = WdHeaderFooterIndex.wdHeaderFooterFirstPage, WdStoryType.wdFirstPageHeaderStory,
-                If(Index = WdHeaderFooterIndex.wdHeaderFooterEvenPages, WdStoryType.wdEvenPagesHeaderStory, WdStoryType.wdPrimaryHeaderStory)))
+            Return HeaderOrFooter(Index, WdStoryType.wdFirstPageHeaderStory, WdStoryType.wdEvenPagesHeaderStory, WdStoryType.wdPrimaryHeaderStory)
         End Get
     End Property
     Public ReadOnly Property Footers(ByVal Index As WdHeaderFooterIndex) As HeaderFooter
         Get
-            Return New HeaderFooter(doc, If(Index = WdHeaderFooterIndex.wdHeaderFooterFirstPage, WdStoryType.wdFirstPageFooterStory,
-                If(Index = WdHeaderFooterIndex.wdHeaderFooterEvenPages, WdStoryType.wdEvenPagesFooterStory, WdStoryType.wdPrimaryFooterStory)))
+            Return HeaderOrFooter(Index, WdStoryType.wdFirstPageFooterStory, WdStoryType.wdEvenPagesFooterStory, WdStoryType.wdPrimaryFooterStory)
         End Get
     End Property
+    Private Function HeaderOrFooter(ByVal Index As WdHeaderFooterIndex, ByVal first As WdStoryType, ByVal even As WdStoryType, ByVal primary As WdStoryType) As HeaderFooter
+        Return New HeaderFooter(doc, If(Index = WdHeaderFooterIndex.wdHeaderFooterFirstPage, first,
+            If(Index = WdHeaderFooterIndex.wdHeaderFooterEvenPages, even, primary)))
+    End Function
 End Class
 
 Public Class PageSetup
@@ -426,8 +423,7 @@ Public Class HeaderFooter
     End Sub
     Public ReadOnly Property Range As Range
         Get
-            Dim s = doc.GetStory(type, True)
-            Return New Range(s, 0, s.Length)
+            Return doc.GetStory(type, True).Whole
         End Get
     End Property
     Public Property LinkToPrevious As Boolean
@@ -466,8 +462,8 @@ Public Class StoryRanges
     Default Public ReadOnly Property Item(ByVal Index As WdStoryType) As Range
         Get
             Dim s = doc.GetStory(Index, False)
-            If s Is Nothing Then Throw WordError(5941, "The requested member of the collection does not exist.")
-            Return New Range(s, 0, s.Length)
+            If s Is Nothing Then Throw NoSuchMember()
+            Return s.Whole
         End Get
     End Property
     Public ReadOnly Property Count As Integer
@@ -476,7 +472,7 @@ Public Class StoryRanges
         End Get
     End Property
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return doc.Stories.Values.Select(Function(s) New Range(s, 0, s.Length)).ToList().GetEnumerator()
+        Return doc.Stories.Values.Select(Function(s) s.Whole).ToList().GetEnumerator()
     End Function
 End Class
 
@@ -487,7 +483,7 @@ Public Class Tables
     Public ReadOnly Property Count As Integer
     Default Public ReadOnly Property Item(ByVal Index As Integer) As TableOfContents
         Get
-            Throw WordError(5941, "The requested member of the collection does not exist.")
+            Throw NoSuchMember()
         End Get
     End Property
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator

@@ -87,6 +87,10 @@ Friend Class Story
         End Get
     End Property
 
+    Public Function Whole() As Range
+        Return New Range(Me, 0, Length)
+    End Function
+
     Private pruneAt As Integer = 64
 
     Public Sub Register(ByVal r As Range)
@@ -121,8 +125,8 @@ Friend Class Story
 
     ''' <summary>Replaces [a, b) by s with the formats given (or those of the place), moving the
     ''' live ranges as Word does: ranges holding the whole span hold the new text, ranges after it
-    ''' shift, ranges inside it shrink to its start.</summary>
-    Public Sub Replace(ByVal a As Integer, ByVal b As Integer, ByVal s As String, Optional ByVal f As List(Of CharFmt) = Nothing)
+    ''' shift, ranges inside it shrink to its start. Returns the length of the new text.</summary>
+    Public Function Replace(ByVal a As Integer, ByVal b As Integer, ByVal s As String, Optional ByVal f As List(Of CharFmt) = Nothing) As Integer
         a = Math.Max(0, Math.Min(a, Length))
         b = Math.Max(a, Math.Min(b, Length))
         If f Is Nothing Then
@@ -173,7 +177,8 @@ Friend Class Story
             r.E = Math.Max(rs, re)
         Next
         Doc.Edited(Me, removed, f)
-    End Sub
+        Return n
+    End Function
 End Class
 
 ''' <summary>A live span of a story.</summary>
@@ -228,8 +233,7 @@ Public Class Range
         Set(ByVal value As String)
             If value Is Nothing Then value = ""
             Dim a = S
-            St.Replace(S, E, value)
-            Place(St, a, a + value.Replace(vbCrLf, vbCr).Length)
+            Place(St, a, a + St.Replace(S, E, value))
         End Set
     End Property
 
@@ -263,12 +267,10 @@ Public Class Range
         End Get
     End Property
 
-
     Public ReadOnly Property TextRetrievalMode As New TextRetrievalMode
 
     Public Sub SetRange(ByVal aStart As Integer, ByVal anEnd As Integer)
-        S = Clamp(aStart)
-        E = Math.Max(S, Clamp(anEnd))
+        Place(St, aStart, anEnd)
     End Sub
 
     Public Sub Collapse(Optional ByVal Direction As Object = WdCollapseDirection.wdCollapseStart)
@@ -280,24 +282,26 @@ Public Class Range
         St.Doc.Activate()
     End Sub
 
+    ''' <summary>The formatting of the range's characters.</summary>
+    Friend ReadOnly Property Fmts As List(Of CharFmt)
+        Get
+            Return St.Fmts.GetRange(S, E - S)
+        End Get
+    End Property
+
     Public Function InRange(ByVal aRange As Range) As Boolean
         Return aRange.St Is St AndAlso S >= aRange.S AndAlso E <= aRange.E
     End Function
 
-
-
 #Region "Editing"
     Public Sub InsertBefore(ByVal aText As String)
         Dim a = S, b = E
-        St.Replace(a, a, aText)
-        Dim n = aText.Replace(vbCrLf, vbCr).Length
-        Place(St, a, b + n)
+        Place(St, a, b + St.Replace(a, a, aText))
     End Sub
 
     Public Sub InsertAfter(ByVal aText As String)
         Dim a = S, b = E
-        St.Replace(b, b, aText)
-        Place(St, a, b + aText.Replace(vbCrLf, vbCr).Length)
+        Place(St, a, b + St.Replace(b, b, aText))
     End Sub
 
     Public Sub InsertParagraphBefore()
@@ -307,7 +311,6 @@ Public Class Range
     Public Sub InsertParagraphAfter()
         InsertAfter(vbCr)
     End Sub
-
 
     Public Overridable Function Delete(Optional ByVal Unit As Object = WdUnits.wdCharacter, Optional ByVal Count As Object = 1) As Integer
         If E > S Then
@@ -335,8 +338,7 @@ Public Class Range
     Public Overridable Sub Paste()
         If Clipboard.Text Is Nothing Then Return
         Dim a = S
-        St.Replace(S, E, Clipboard.Text, Clipboard.Fmts.Select(Function(x) x.Clone()).ToList())
-        Place(St, a, a + Clipboard.Text.Length)
+        Place(St, a, a + St.Replace(S, E, Clipboard.Text, Clipboard.Fmts.Select(Function(x) x.Clone()).ToList()))
     End Sub
 
     ''' <summary>wdStatisticWords: the words of the visible text (field results, not codes).</summary>
@@ -484,8 +486,6 @@ Public Class Range
         Return (E - S) - before
     End Function
 
-
-
     Private Function InSet(ByVal i As Integer, ByVal cset As String) As Boolean
         Return i >= 0 AndAlso i < St.Length AndAlso cset.IndexOf(St.Text(i)) >= 0
     End Function
@@ -498,22 +498,25 @@ Public Class Range
         Return If(Count Is Nothing, Integer.MaxValue, Math.Abs(CInt(Count)))
     End Function
 
-    Public Function MoveStartWhile(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
-        Dim n = 0, d = Dir(Count), m = Limit(Count)
-        While n < m AndAlso InSet(If(d > 0, S, S - 1), Cset)
-            S += d : n += 1
+    ''' <summary>Moves p over the characters in cset; returns how far.</summary>
+    Private Function MoveWhile(ByRef p As Integer, ByVal cset As String, ByVal count As Object) As Integer
+        Dim n = 0, d = Dir(count), m = Limit(count)
+        While n < m AndAlso InSet(If(d > 0, p, p - 1), cset)
+            p += d : n += 1
         End While
-        If E < S Then E = S
         Return n * d
     End Function
 
+    Public Function MoveStartWhile(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
+        Dim n = MoveWhile(S, Cset, Count)
+        If E < S Then E = S
+        Return n
+    End Function
+
     Public Function MoveEndWhile(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
-        Dim n = 0, d = Dir(Count), m = Limit(Count)
-        While n < m AndAlso InSet(If(d > 0, E, E - 1), Cset)
-            E += d : n += 1
-        End While
+        Dim n = MoveWhile(E, Cset, Count)
         If S > E Then S = E
-        Return n * d
+        Return n
     End Function
 
     Public Function MoveStartUntil(ByVal Cset As String, Optional ByVal Count As Object = WdConstants.wdForward) As Integer
@@ -529,9 +532,6 @@ Public Class Range
         If E < S Then E = S
         Return n * d
     End Function
-
-
-
 
     ''' <summary>The units of this range, whole, as ranges.</summary>
     Friend Function Units(ByVal unit As WdUnits) As List(Of Range)
@@ -561,8 +561,8 @@ Public Class Range
             Return If(S < St.Length, St.Fmts(S).Language, 1033)
         End Get
         Set(ByVal value As Integer)
-            For i = S To E - 1
-                St.Fmts(i).Language = value
+            For Each f In Fmts
+                f.Language = value
             Next
         End Set
     End Property
@@ -595,13 +595,11 @@ Public Class Range
             Dim sty = St.Doc.Styles.Find(n)
             If sty Is Nothing Then Throw WordError(5834, "Item with specified name does not exist.")
             If sty.Type = WdStyleType.wdStyleTypeParagraph OrElse sty.NameLocal = "Default Paragraph Font" Then n = ""
-            For i = S To E - 1
-                St.Fmts(i).Style = n
+            For Each f In Fmts
+                f.Style = n
             Next
         End Set
     End Property
-
-
 
     Public ReadOnly Property Find As Find
         Get
@@ -621,7 +619,6 @@ Public Class Range
             Return New Fields(Me)
         End Get
     End Property
-
 
     Public ReadOnly Property InlineShapes As InlineShapes
         Get
@@ -680,17 +677,16 @@ Public Class Range
     End Property
 
     Public Function GoToNext(ByVal What As WdGoToItem) As Range
-        Dim l = New Fields(New Range(St, 0, St.Length)).List
-        Dim f = l.FirstOrDefault(Function(x) x.S > S)
-        If f Is Nothing Then f = l.LastOrDefault()
-        If f Is Nothing Then Return Duplicate
-        Return New Range(St, f.S, f.S)
+        Dim l = St.Whole.Fields.List
+        Return GoToField(If(l.FirstOrDefault(Function(x) x.S > S), l.LastOrDefault()))
     End Function
 
     Public Function GoToPrevious(ByVal What As WdGoToItem) As Range
-        Dim l = New Fields(New Range(St, 0, St.Length)).List
-        Dim f = l.LastOrDefault(Function(x) x.S < S)
-        If f Is Nothing Then f = l.FirstOrDefault()
+        Dim l = St.Whole.Fields.List
+        Return GoToField(If(l.LastOrDefault(Function(x) x.S < S), l.FirstOrDefault()))
+    End Function
+
+    Private Function GoToField(ByVal f As Field) As Range
         If f Is Nothing Then Return Duplicate
         Return New Range(St, f.S, f.S)
     End Function
@@ -715,7 +711,7 @@ Friend Module Clipboard
 
     Public Sub Take(ByVal r As Range)
         Text = r.Text
-        Fmts = r.St.Fmts.GetRange(r.S, r.E - r.S).Select(Function(x) x.Clone()).ToList()
+        Fmts = r.Fmts.Select(Function(x) x.Clone()).ToList()
         For i = 0 To Fmts.Count - 1
             If Fmts(i).Note IsNot Nothing Then Fmts(i).NoteText = Fmts(i).Note.Range.Text
         Next
@@ -733,7 +729,7 @@ Public Class RangeList
     End Sub
     Default Public ReadOnly Property Item(ByVal Index As Integer) As Range
         Get
-            If Index < 1 OrElse Index > Count Then Throw WordError(5941, "The requested member of the collection does not exist.")
+            If Index < 1 OrElse Index > Count Then Throw NoSuchMember()
             Return New Range(st, s + Index - 1, s + Index)
         End Get
     End Property
