@@ -240,19 +240,13 @@ Public Class Document
 End Class
 
 Public Class Documents
-    Implements IEnumerable
+    Inherits WordCollection(Of Document)
     Private ReadOnly app As Application
-    Friend ReadOnly List As New List(Of Document)
     Private made As Integer
     Friend Sub New(ByVal anApp As Application)
         app = anApp
     End Sub
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Document
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Document
         Get
             If TypeOf Index Is String Then
                 Dim d = List.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) OrElse
@@ -260,7 +254,7 @@ Public Class Documents
                 If d Is Nothing Then Throw WordError(4160, "Bad file name.")
                 Return d
             End If
-            Return List(CInt(Index) - 1)
+            Return MyBase.Item(Index)
         End Get
     End Property
     Public Function Add(Optional ByVal Template As Object = Nothing, Optional ByVal NewTemplate As Object = Nothing,
@@ -292,9 +286,6 @@ Public Class Documents
         List.Remove(d)
         If wasActive Then app.Activate(List.LastOrDefault())
     End Sub
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
-    End Function
 End Class
 
 Public Class Window
@@ -374,22 +365,13 @@ Public Class Template
 End Class
 
 Public Class Templates
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Template)
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Template
+    Inherits WordCollection(Of Template)
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Template
         Get
             If TypeOf Index Is String Then Return List.First(Function(t) String.Equals(t.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-            Return List(CInt(Index) - 1)
+            Return MyBase.Item(Index)
         End Get
     End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.GetEnumerator()
-    End Function
 End Class
 
 Public Class KeyBinding

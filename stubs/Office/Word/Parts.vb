@@ -13,6 +13,29 @@ Friend Module Errors
     End Function
 End Module
 
+''' <summary>A collection as Word's: Count, Item from 1 and For Each over its members: the stored
+''' list, or the list a collection reads when asked.</summary>
+Public Class WordCollection(Of T)
+    Implements IEnumerable
+    Friend ReadOnly List As New List(Of T)
+    Friend Overridable Function Items() As List(Of T)
+        Return List
+    End Function
+    Public ReadOnly Property Count As Integer
+        Get
+            Return Items().Count
+        End Get
+    End Property
+    Default Public Overridable ReadOnly Property Item(ByVal Index As Object) As T
+        Get
+            Return Items()(CInt(Index) - 1)
+        End Get
+    End Property
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Return Items().ToList().GetEnumerator()
+    End Function
+End Class
+
 ''' <summary>The selection of a document's window: a range with the typing members.</summary>
 Public Class Selection
     Inherits Range
@@ -105,14 +128,14 @@ End Class
 
 ''' <summary>A document's bookmarks (names without regard to case), or those inside a range.</summary>
 Public Class Bookmarks
-    Implements IEnumerable
+    Inherits WordCollection(Of Bookmark)
     Private ReadOnly doc As Document
     Private ReadOnly within As Range
     Friend Sub New(ByVal aDoc As Document, ByVal aRange As Range)
         doc = aDoc
         within = aRange
     End Sub
-    Private Function List() As List(Of Bookmark)
+    Friend Overrides Function Items() As List(Of Bookmark)
         Return doc.Marks.Values.Where(Function(b) within Is Nothing OrElse b.R.InRange(within)).OrderBy(Function(b) b.Name, StringComparer.OrdinalIgnoreCase).ToList()
     End Function
     Public Function Add(ByVal Name As String, Optional ByVal Range As Object = Nothing) As Bookmark
@@ -126,23 +149,15 @@ Public Class Bookmarks
     Public Function Exists(ByVal Name As String) As Boolean
         Return doc.Marks.ContainsKey(Name)
     End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List().Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Bookmark
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Bookmark
         Get
             If TypeOf Index Is String Then
                 If Not doc.Marks.ContainsKey(CStr(Index)) Then Throw NoSuchMember()
                 Return doc.Marks(CStr(Index))
             End If
-            Return List()(CInt(Index) - 1)
+            Return MyBase.Item(Index)
         End Get
     End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List().GetEnumerator()
-    End Function
 End Class
 
 Public Class Style
@@ -159,30 +174,24 @@ Public Class Style
 End Class
 
 Public Class Styles
-    Implements IEnumerable
-    Private ReadOnly list As New List(Of Style)
+    Inherits WordCollection(Of Style)
     Friend Sub New()
-        list.Add(New Style("Normal", WdStyleType.wdStyleTypeParagraph))
-        list.Add(New Style("Default Paragraph Font", WdStyleType.wdStyleTypeCharacter))
-        list.Add(New Style("Hyperlink", WdStyleType.wdStyleTypeCharacter))
-        list.Add(New Style("Footnote Reference", WdStyleType.wdStyleTypeCharacter))
-        list.Add(New Style("Footnote Text", WdStyleType.wdStyleTypeParagraph))
+        List.Add(New Style("Normal", WdStyleType.wdStyleTypeParagraph))
+        List.Add(New Style("Default Paragraph Font", WdStyleType.wdStyleTypeCharacter))
+        List.Add(New Style("Hyperlink", WdStyleType.wdStyleTypeCharacter))
+        List.Add(New Style("Footnote Reference", WdStyleType.wdStyleTypeCharacter))
+        List.Add(New Style("Footnote Text", WdStyleType.wdStyleTypeParagraph))
     End Sub
     Friend Function Find(ByVal name As String) As Style
-        Return list.FirstOrDefault(Function(s) String.Equals(s.NameLocal, name, StringComparison.OrdinalIgnoreCase))
+        Return List.FirstOrDefault(Function(s) String.Equals(s.NameLocal, name, StringComparison.OrdinalIgnoreCase))
     End Function
     Public Function Add(ByVal Name As String, Optional ByVal Type As Object = WdStyleType.wdStyleTypeParagraph) As Style
         If Find(Name) IsNot Nothing Then Throw WordError(5173, "This style name already exists.")
         Dim s As New Style(Name, CType(CInt(Type), WdStyleType))
-        list.Add(s)
+        List.Add(s)
         Return s
     End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Style
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Style
         Get
             If TypeOf Index Is String Then
                 Dim s = Find(CStr(Index))
@@ -196,12 +205,9 @@ Public Class Styles
                 Case WdBuiltinStyle.wdStyleFootnoteReference : Return Find("Footnote Reference")
                 Case WdBuiltinStyle.wdStyleFootnoteText : Return Find("Footnote Text")
             End Select
-            Return list(CInt(Index) - 1)
+            Return MyBase.Item(Index)
         End Get
     End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return list.ToList().GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>A field: Chr(19) code Chr(20) result Chr(21) in the text.</summary>
@@ -235,8 +241,7 @@ Public Class Field
 End Class
 
 Public Class Fields
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Field)
+    Inherits WordCollection(Of Field)
     Friend Sub New(ByVal r As Range)
         Dim t = r.St.Text.ToString(), open As New Stack(Of Integer()), all As New List(Of Field)
         For i = 0 To t.Length - 1
@@ -249,21 +254,8 @@ Public Class Fields
                 all.Add(New Field(r.St, f(0), f(1), i + 1))
             End If
         Next
-        List = all.Where(Function(f) (f.S < r.E AndAlso f.E > r.S) OrElse (r.S = r.E AndAlso f.S <= r.S AndAlso r.S < f.E)).OrderBy(Function(f) f.S).ToList()
+        List.AddRange(all.Where(Function(f) (f.S < r.E AndAlso f.E > r.S) OrElse (r.S = r.E AndAlso f.S <= r.S AndAlso r.S < f.E)).OrderBy(Function(f) f.S))
     End Sub
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Field
-        Get
-            Return List(Index - 1)
-        End Get
-    End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.GetEnumerator()
-    End Function
 End Class
 
 ''' <summary>An inline picture: a Chr(1) character that carries its source name.</summary>
@@ -275,36 +267,23 @@ Public Class InlineShape
 End Class
 
 Public Class InlineShapes
-    Implements IEnumerable
+    Inherits WordCollection(Of InlineShape)
     Private ReadOnly r As Range
     Friend Sub New(ByVal aRange As Range)
         r = aRange
     End Sub
-    Private Function List() As List(Of InlineShape)
+    Friend Overrides Function Items() As List(Of InlineShape)
         Dim l As New List(Of InlineShape)
         For i = r.S To r.E - 1
             If r.St.Text(i) = ChrW(1) Then l.Add(New InlineShape(New Range(r.St, i, i + 1)))
         Next
         Return l
     End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List().Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As InlineShape
-        Get
-            Return List()(Index - 1)
-        End Get
-    End Property
     Public Function AddPicture(ByVal FileName As String, Optional ByVal LinkToFile As Object = Nothing, Optional ByVal SaveWithDocument As Object = Nothing, Optional ByVal Range As Object = Nothing) As InlineShape
         Dim a As Range = If(CType(Range, Range), r.Duplicate)
         a.Text = ChrW(1)
         a.St.Fmts(a.S).Shape = FileName
         Return New InlineShape(a)
-    End Function
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List().GetEnumerator()
     End Function
 End Class
 
@@ -339,14 +318,14 @@ Public Class Footnote
 End Class
 
 Public Class Footnotes
-    Implements IEnumerable
+    Inherits WordCollection(Of Footnote)
     Private ReadOnly doc As Document
     Private ReadOnly r As Range
     Friend Sub New(ByVal aDoc As Document, ByVal aRange As Range)
         doc = aDoc
         r = aRange
     End Sub
-    Private Function List() As List(Of Footnote)
+    Friend Overrides Function Items() As List(Of Footnote)
         If doc Is Nothing Then Return New List(Of Footnote)
         If r Is Nothing Then Return doc.Notes.ToList()
         If r.St Is doc.Main Then
@@ -354,16 +333,6 @@ Public Class Footnotes
         End If
         Return doc.Notes.Where(Function(n) n.R.St Is r.St AndAlso n.R.E >= r.S AndAlso n.R.S <= r.E).ToList()
     End Function
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List().Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Footnote
-        Get
-            Return List()(Index - 1)
-        End Get
-    End Property
     ''' <summary>Puts a reference mark at the end of the range and the note's text in the
     ''' footnotes story.</summary>
     Public Function Add(ByVal Range As Range, Optional ByVal Reference As Object = Nothing, Optional ByVal Text As Object = Nothing) As Footnote
@@ -374,9 +343,6 @@ Public Class Footnotes
         f.Note = New Footnote(doc, Nothing)
         Range.St.Replace(p, p, ChrW(2), New List(Of CharFmt) From {f})
         Return Range.St.Fmts(p).Note
-    End Function
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List().GetEnumerator()
     End Function
 End Class
 

@@ -756,32 +756,18 @@ Public Class Paragraph
 End Class
 
 Public Class Paragraphs
-    Implements IEnumerable
-    Private ReadOnly list As List(Of Paragraph)
+    Inherits WordCollection(Of Paragraph)
     Friend Sub New(ByVal l As List(Of Range))
-        list = l.Select(Function(r) New Paragraph(r)).ToList()
+        List.AddRange(l.Select(Function(r) New Paragraph(r)))
     End Sub
-    Public ReadOnly Property Count As Integer
-        Get
-            Return list.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Paragraph
-        Get
-            Return list(Index - 1)
-        End Get
-    End Property
     Public ReadOnly Property First As Paragraph
         Get
-            Return list.First()
+            Return List.First()
         End Get
     End Property
     Public ReadOnly Property Last As Paragraph
         Get
-            Return list.Last()
+            Return List.Last()
         End Get
     End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return list.GetEnumerator()
-    End Function
 End Class
