@@ -50,12 +50,6 @@ Public Class Document
         End Get
     End Property
 
-    Public ReadOnly Property Path As String
-        Get
-            Return IO.Path.GetDirectoryName(FullName)
-        End Get
-    End Property
-
     Public ReadOnly Property Content As Range
         Get
             Return Main.Whole
@@ -121,7 +115,7 @@ Public Class Document
         Saved = False
         If st IsNot Main Then Return
         For Each f In removed.Where(Function(x) x.Note IsNot Nothing)
-            If Not Main.Fmts.Any(Function(x) x.Note Is f.Note) AndAlso Notes.Contains(f.Note) Then
+            If f.Note.RefPos() < 0 AndAlso Notes.Contains(f.Note) Then
                 Notes.Remove(f.Note)
                 f.Note.R.St.Replace(f.Note.R.S - 1, f.Note.R.E + 1, "")
             End If
@@ -131,7 +125,7 @@ Public Class Document
             Dim text = If(f.NoteText, "")
             Dim fs = GetStory(WdStoryType.wdFootnotesStory, True)
             Dim refPos = Main.Fmts.IndexOf(f)
-            Dim nextNote = Notes.FirstOrDefault(Function(n) Main.Fmts.FindIndex(Function(x) x.Note Is n) > refPos)
+            Dim nextNote = Notes.FirstOrDefault(Function(n) n.RefPos() > refPos)
             Dim p = If(nextNote Is Nothing, fs.Length - 1, nextNote.R.S - 1)
             fs.Replace(p, p, ChrW(2) & text & vbCr)
             Dim note As New Footnote(Me, New Range(fs, p + 1, p + 1 + text.Length))
@@ -355,11 +349,6 @@ Public Class Template
     Public ReadOnly Property Name As String
         Get
             Return IO.Path.GetFileName(FullName)
-        End Get
-    End Property
-    Public ReadOnly Property Path As String
-        Get
-            Return IO.Path.GetDirectoryName(FullName)
         End Get
     End Property
 End Class

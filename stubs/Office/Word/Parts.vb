@@ -303,13 +303,14 @@ Public Class Footnote
     End Property
     Public ReadOnly Property Reference As Range
         Get
-            Dim m = Doc.Main
-            For i = 0 To m.Length - 1
-                If m.Fmts(i).Note Is Me Then Return New Range(m, i, i + 1)
-            Next
-            Return Nothing
+            Dim i = RefPos()
+            Return If(i < 0, Nothing, New Range(Doc.Main, i, i + 1))
         End Get
     End Property
+    ''' <summary>Where the reference mark stands in the main text (-1 when it is gone).</summary>
+    Friend Function RefPos() As Integer
+        Return Doc.Main.Fmts.FindIndex(Function(x) x.Note Is Me)
+    End Function
     Public ReadOnly Property Index As Integer
         Get
             Return Doc.Notes.IndexOf(Me) + 1
