@@ -311,10 +311,6 @@ Public Class Font
         Return v
     End Function
 
-    Friend Shared Function EffHidden(ByVal st As Story, ByVal i As Integer) As Boolean
-        Return Eff(st, i, "Hidden") <> 0
-    End Function
-
     Private Shared Sub SetAll(ByVal aRange As Range, ByVal name As String, ByVal v As Integer)
         Dim f = GetType(CharFmt).GetField(name)
         If name <> "Color" AndAlso v <> CharFmt.Unset Then v = If(v <> 0, 1, 0)

@@ -154,21 +154,14 @@ Friend Class Story
         Text.Insert(a, s)
         Fmts.InsertRange(a, f)
         Dim n = s.Length, d = n - (b - a)
+        Dim shift = Function(p As Integer) If(p >= b, p + d, If(p > a, a, p))
         For Each w In live.ToArray()
             Dim r = TryCast(w.Target, Range)
             If r Is Nothing Then Continue For
             Dim rs = r.S, re = r.E
             If b > a Then
-                If rs >= b Then
-                    rs += d
-                ElseIf rs > a Then
-                    rs = a
-                End If
-                If re >= b Then
-                    re += d
-                ElseIf re > a Then
-                    re = a
-                End If
+                rs = shift(rs)
+                re = shift(re)
             Else
                 If rs >= a Then rs += n
                 If re > a OrElse (re = a AndAlso r.S >= a) Then re += n
@@ -345,7 +338,7 @@ Public Class Range
     Public Function ComputeStatistics(ByVal Statistic As WdStatistic) As Integer
         Dim b As New Global.System.Text.StringBuilder
         For i = S To E - 1
-            If Not Font.EffHidden(St, i) Then b.Append(St.Text(i))
+            If Font.Eff(St, i, "Hidden") = 0 Then b.Append(St.Text(i))
         Next
         Dim t = Global.System.Text.RegularExpressions.Regex.Replace(b.ToString(), "\x13[^\x14\x15]*\x14?", " ")
         Return Global.System.Text.RegularExpressions.Regex.Matches(t, "[^\s\x01-\x15]+").Count
