@@ -50,15 +50,9 @@ Public Class Document
         End Get
     End Property
 
-    Public ReadOnly Property Path As String
-        Get
-            Return IO.Path.GetDirectoryName(FullName)
-        End Get
-    End Property
-
     Public ReadOnly Property Content As Range
         Get
-            Return New Range(Main, 0, Main.Length)
+            Return Main.Whole
         End Get
     End Property
 
@@ -84,7 +78,6 @@ Public Class Document
         End Get
     End Property
 
-
     Public ReadOnly Property InlineShapes As InlineShapes
         Get
             Return Content.InlineShapes
@@ -109,10 +102,6 @@ Public Class Document
         End Get
     End Property
 
-
-
-
-
     Public Sub UndoClear()
     End Sub
 
@@ -126,7 +115,7 @@ Public Class Document
         Saved = False
         If st IsNot Main Then Return
         For Each f In removed.Where(Function(x) x.Note IsNot Nothing)
-            If Not Main.Fmts.Any(Function(x) x.Note Is f.Note) AndAlso Notes.Contains(f.Note) Then
+            If f.Note.RefPos() < 0 AndAlso Notes.Contains(f.Note) Then
                 Notes.Remove(f.Note)
                 f.Note.R.St.Replace(f.Note.R.S - 1, f.Note.R.E + 1, "")
             End If
@@ -136,7 +125,7 @@ Public Class Document
             Dim text = If(f.NoteText, "")
             Dim fs = GetStory(WdStoryType.wdFootnotesStory, True)
             Dim refPos = Main.Fmts.IndexOf(f)
-            Dim nextNote = Notes.FirstOrDefault(Function(n) Main.Fmts.FindIndex(Function(x) x.Note Is n) > refPos)
+            Dim nextNote = Notes.FirstOrDefault(Function(n) n.RefPos() > refPos)
             Dim p = If(nextNote Is Nothing, fs.Length - 1, nextNote.R.S - 1)
             fs.Replace(p, p, ChrW(2) & text & vbCr)
             Dim note As New Footnote(Me, New Range(fs, p + 1, p + 1 + text.Length))
@@ -188,7 +177,6 @@ Public Class Document
         File.WriteAllLines(FullName, o)
         Saved = True
     End Sub
-
 
     Friend Sub Load(ByVal path As String)
         Dim lines = File.ReadAllLines(path)
@@ -246,19 +234,13 @@ Public Class Document
 End Class
 
 Public Class Documents
-    Implements IEnumerable
+    Inherits WordCollection(Of Document)
     Private ReadOnly app As Application
-    Friend ReadOnly List As New List(Of Document)
     Private made As Integer
     Friend Sub New(ByVal anApp As Application)
         app = anApp
     End Sub
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Document
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Document
         Get
             If TypeOf Index Is String Then
                 Dim d = List.FirstOrDefault(Function(x) String.Equals(x.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) OrElse
@@ -266,7 +248,7 @@ Public Class Documents
                 If d Is Nothing Then Throw WordError(4160, "Bad file name.")
                 Return d
             End If
-            Return List(CInt(Index) - 1)
+            Return MyBase.Item(Index)
         End Get
     End Property
     Public Function Add(Optional ByVal Template As Object = Nothing, Optional ByVal NewTemplate As Object = Nothing,
@@ -298,9 +280,6 @@ Public Class Documents
         List.Remove(d)
         If wasActive Then app.Activate(List.LastOrDefault())
     End Sub
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.ToList().GetEnumerator()
-    End Function
 End Class
 
 Public Class Window
@@ -372,30 +351,16 @@ Public Class Template
             Return IO.Path.GetFileName(FullName)
         End Get
     End Property
-    Public ReadOnly Property Path As String
-        Get
-            Return IO.Path.GetDirectoryName(FullName)
-        End Get
-    End Property
 End Class
 
 Public Class Templates
-    Implements IEnumerable
-    Friend ReadOnly List As New List(Of Template)
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-    Default Public ReadOnly Property Item(ByVal Index As Object) As Template
+    Inherits WordCollection(Of Template)
+    Default Public Overrides ReadOnly Property Item(ByVal Index As Object) As Template
         Get
             If TypeOf Index Is String Then Return List.First(Function(t) String.Equals(t.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
-            Return List(CInt(Index) - 1)
+            Return MyBase.Item(Index)
         End Get
     End Property
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return List.GetEnumerator()
-    End Function
 End Class
 
 Public Class KeyBinding
@@ -436,7 +401,6 @@ Public Class _Application
     Public ReadOnly Property Options As New Options
     Public ReadOnly Property System As New SystemObject
     Public ReadOnly Property Templates As New Templates
-    Public ReadOnly Property NormalTemplate As Template
     Public Property CustomizationContext As Object
     Public Property ScreenUpdating As Boolean = True
     Public Property StatusBar As String = ""
@@ -446,9 +410,8 @@ Public Class _Application
 
     Public Sub New()
         Documents = New Documents(CType(Me, Application))
-        NormalTemplate = New Template(IO.Path.Combine(IO.Path.GetTempPath(), "Normal.dotm"))
-        Templates.List.Add(NormalTemplate)
-        CustomizationContext = NormalTemplate
+        CustomizationContext = New Template(IO.Path.Combine(IO.Path.GetTempPath(), "Normal.dotm"))
+        Templates.List.Add(CustomizationContext)
     End Sub
 
     Public ReadOnly Property Application As Application
