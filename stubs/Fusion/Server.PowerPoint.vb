@@ -1,6 +1,6 @@
-' Stand-in for the Fusion translation server: the members the PowerPoint add-in calls
-' (segmentation options, segment validity, open/close segment against the translation memory,
-' the analyse/pretranslate/cleanup batches and their options) and the translator's side of it
+' Stand-in for the Fusion translation server: the members only the PowerPoint add-in calls
+' (open a segment with its match, skip-notes option, the analyse/pretranslate/cleanup requests;
+' the shared ones stand in Server.vb and Server.Word.vb) and the translator's side of it
 ' (closing the open segment with a translation, picking a Companion entry), which call the
 ' add-in's Ext_* members back as Fusion does.
 Partial Public Class Server

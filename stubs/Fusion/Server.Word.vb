@@ -1,7 +1,8 @@
 ' Fusion stand-in, the members the Word add-in (FusionWordAddin) calls, late-bound, and the
 ' translator's side for Word. State is Shared like the rest of the server; ResetWord clears it.
 '
-' Batch protocol (Analyse / PreTranslate / CleanUp), as the PowerPoint and Excel siblings use it:
+' OpenSegment and CloseSegment serve the PowerPoint add-in too. Batch protocol (Analyse /
+' PreTranslate / CleanUp; the options, ProcessSegment and ProcessComplete stand in Server.vb):
 '   Analyse(doc, hwnd), PreTranslate(doc, hwnd), CleanUp(doc, hwnd) record their options (the file,
 '   the save-as name from SaveAsName, or "<name>_(Fusion)<ext>" beside it) and call back
 '   Ext_FusionAnalyse / Ext_FusionTranslate / Ext_FusionCleanup. The add-in reads them with
