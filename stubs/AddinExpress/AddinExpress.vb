@@ -372,13 +372,21 @@ Namespace AddinExpress.MSO
             Return s.Replace("&", "").Replace("...", "").Replace(" ", "").ToLowerInvariant()
         End Function
 
+        ''' <summary>The name of the module's field that holds a component ("" when none).</summary>
+        Private Function FieldName(ByVal c As Object) As String
+            For Each f As FieldInfo In Me.GetType().GetFields(BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+                If f.GetValue(Me) Is c Then Return f.Name.TrimStart("_"c)
+            Next
+            Return ""
+        End Function
+
         ''' <summary>Clicks the first visible, enabled button or ribbon button whose caption (or
-        ''' component name) fits; False when there is none.</summary>
+        ''' field name in the module) fits; False when there is none.</summary>
         Public Function Click(ByVal caption As String) As Boolean
             Dim want As String = Plain(caption)
             For Each c As ADXComponent In Controls(Of ADXComponent)()
                 If Not (c.Visible AndAlso c.Enabled) Then Continue For
-                If Plain(c.Caption) <> want AndAlso Plain(If(c.Site?.Name, "")) <> want Then Continue For
+                If Plain(c.Caption) <> want AndAlso Plain(FieldName(c)) <> want Then Continue For
                 If TypeOf c Is ADXCommandBarButton Then
                     CType(c, ADXCommandBarButton).DoClick()
                     Return True

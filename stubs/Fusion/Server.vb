@@ -25,8 +25,9 @@ Partial Public Class Server
     ''' <summary>Lowest fuzzy score that still counts as a match.</summary>
     Public Shared FuzzyThreshold As Integer = 50
 
+    ''' <summary>Not running: error 429, as GetObject/CreateObject give when COM can't create the server.</summary>
     Public Sub New()
-        If Not Running Then Throw New COMException("Fusion is not running.", &H800401E3)
+        If Not Running Then Err.Raise(429, , "Fusion is not running.")
     End Sub
 
     ''' <summary>Forgets everything: memory, calls, settings of each part.</summary>
