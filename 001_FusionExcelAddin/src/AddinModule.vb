@@ -875,6 +875,6 @@ Public Class AddinModule
     ''' Returns whatever SaveAsText returns.
     ''' </summary>
     Public Function Ext_SaveAsText(ByVal sourceFileName As String, ByVal targetFileName As String, ByVal importHidden As Boolean) As Boolean
-        Return SaveAsText(sourceFileName, targetFileName, importHidden)
+        Return SaveAsText(sourceFileName, targetFileName, Not importHidden)
     End Function
 End Class

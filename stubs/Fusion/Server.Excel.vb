@@ -35,16 +35,25 @@ Partial Public Class Server
     Public Sub OpenCell(ByVal source As String, ByVal target As String, ByVal mapping As String, ByVal bookName As String,
                         ByVal openType As Integer, ByVal ctl As Integer, ByVal getMatch As Boolean, ByVal hwnd As Object)
         Record("OpenCell", source, target, mapping, bookName, openType)
-        OpenSource = source : OpenTarget = If(target, "") : OpenMapping = If(mapping, "")
+        OpenSource = source : OpenMapping = If(mapping, "")
         OpenBook = bookName : OpenKind = openType
+        ' Fusion's editor holds the target given (a chart: its texts, one a line) or, with getMatch,
+        ' the memory's match (exact or fuzzy) of each text that has one.
+        Dim sources As String() = If(openType = 1, ChartLines(source), {source})
+        Dim targets As String() = If(openType = 1, ChartLines(target), {If(target, "")})
+        For i As Integer = 0 To Math.Min(sources.Length, targets.Length) - 1
+            Dim score As Integer, found As String = Lookup(sources(i), score)
+            If getMatch AndAlso score > 0 Then targets(i) = found
+        Next
+        OpenTarget = String.Join(vbLf, targets)
     End Sub
 
     ''' <summary>The user closes the open segment from Excel: Fusion closes it with what its
-    ''' editor holds (the target it was given) and calls the add-in back.</summary>
+    ''' editor holds and calls the add-in back.</summary>
     Public Sub CloseCell()
         Record("CloseCell")
         If OpenKind < 0 Then Return
-        Translate(If(OpenKind = 1, String.Join(vbLf, ChartLines(OpenTarget)), OpenTarget), "")
+        Translate(OpenTarget, "")
     End Sub
 
     ''' <summary>Batch step: ctl 1 analyses (records only), ctl 2 pretranslates from memory

@@ -88,10 +88,13 @@ Public Class JobTests
 
     <Fact> Public Sub X08_CloseManually()
         StartPair()
+        Fusion.Server.Store("Hello world", "Bonjour le monde")
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
         Assert.True(Addin.PressShortcut("Alt+End"))
         Assert.Single(Calls("CloseCell"))
+        Assert.Equal("Bonjour le monde", Text(Fus(), "A1"))
+        Assert.Equal("Bonjour le monde", Fusion.Server.Memory("Hello world"))
         Assert.Equal("", Ref("A1"))
         Assert.Equal("$A$1", Ref("D1"))
         Assert.Equal(-4142, CInt(Ori().Range("A1").Interior.ColorIndex))
@@ -206,10 +209,16 @@ Public Class JobTests
 
     <Fact> Public Sub X19_SaveAsText()
         XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words"}).ToArray())
+        Ori().Rows(2).Hidden = True
+        Dim secret As Worksheet = CType(Wb("book.xlsx").Worksheets.Add(After:=Ori()), Worksheet)
+        secret.Range("A1").Value = "Text on a hidden sheet"
+        secret.Visible = XlSheetVisibility.xlSheetHidden
         Dim txt As String = IO.Path.ChangeExtension(Book, ".txt")
         Assert.True(Fusion.Server.SaveAsText(Book, txt, False))
         Assert.Equal({&HFF, &HFE}, IO.File.ReadAllBytes(txt).Take(2).Select(Function(b) CInt(b)))
-        Assert.Equal({"Hello world", "Second column", "Good morning", "Text box words"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
+        Assert.Equal({"Hello world", "Second column", "Text box words"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
+        Assert.True(Fusion.Server.SaveAsText(Book, txt, True))
+        Assert.Equal({"Hello world", "Second column", "Good morning", "Text box words", "Text on a hidden sheet"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
     End Sub
 
     <Fact> Public Sub X20_ClosingABookDropsThePair()
