@@ -24,14 +24,17 @@ Module Import
         Dim curCell As Cell
         Dim prevCell As Cell
         Dim presentationList As Presentations
-        ' Its own reference, so an export leaves the pair being translated as it is.
+        ' Its own reference and flags, and the server reference put back, so an export leaves the
+        ' pair being translated and the add-in's translation state as they are.
         Dim sourcePP As Presentation
+        Dim isNotes, skipNotes As Boolean
+        Dim keptServer As Object = FusionServer
 
         'find out if the option skip notes is turned on
         skipNotes = False
         FusionServer = GetFusionServerNoCreate()
         FusionServer.GetPPTSkipNotes(skipNotes)
-        CloseFusionServer()
+        FusionServer = keptServer
 
         sourcePP = GetPresentation(sourceFileName)
         presentationList = CurApp.Presentations

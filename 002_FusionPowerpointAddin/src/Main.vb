@@ -3489,6 +3489,8 @@ LoopOutside1:
                             If tempBool Then Exit Sub
 
                             sourcePP.Windows(1).Activate()
+                            targetPP.Close()
+                            DeleteTranslatedFile(curApp.ActivePresentation.FullName)
                         End If
                     End If
                 Catch
@@ -3512,7 +3514,7 @@ LoopOutside1:
 
             FusionServer = GetFusionServerNoCreate()
 
-            FusionServer.PreTranslatePP(activeDoc.FullName, GetActiveWindow())
+            FusionServer.PreTranslatePP(curApp.ActivePresentation.FullName, GetActiveWindow())
         Finally
             tempBool = Not (activeDoc Is Nothing)
             If tempBool Then ReleaseObject(activeDoc)

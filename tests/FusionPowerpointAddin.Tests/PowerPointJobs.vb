@@ -210,8 +210,13 @@ Public Class PowerPointJobs
 
     <Fact> Public Sub P18_Pretranslate_FillsAndSavesTheCopy()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
+        OpenPair()
+        Key("Alt+Home")
+        Key("Alt+End")
         Click("Pretranslate")
+        Assert.StartsWith("A translated document already exists", Kit.Shown.Single())
         Assert.Equal("Bonjour le monde. This is a test.", Box())
+        Assert.Contains("(SlideShape_1,2,2,[<1,1,1,1,100><2,2,2,2,-1>])", Pres().Slides(1).Tags("{FusionTagSlideMappingInfo}"))
         Assert.Contains("Bonjour le monde.", IO.File.ReadAllText(IO.Path.Combine(dir, Copy)))
         Assert.Equal("ProcessComplete(2|True|0|)", Fusion.Server.Received.Last())
     End Sub
@@ -274,13 +279,15 @@ Public Class PowerPointJobs
     <Fact> Public Sub P24_SaveAsText_WritesEveryTextAsUtf16_DuringATranslation()
         OpenPair()
         Key("Alt+Home")
-        Fusion.Server.CloseOpenSegmentPP("Salut.")
         Dim txt As String = IO.Path.Combine(dir, "deck.txt")
         Assert.True(Fusion.Server.SaveAsText(deck, txt))
         Assert.Equal({"Hello world. This is a test.", "Speaker notes here.", "One cell.", "Two cell.", "Three cell.", "Four cell."},
                      IO.File.ReadAllLines(txt, Text.Encoding.Unicode).Where(Function(l) l <> ""))
+        Fusion.Server.CloseOpenSegmentPP("Salut.")
         Key("Alt+End")
         Assert.Equal("Salut. This is a test.", Box())
+        Assert.Empty(Kit.Shown)
+        Assert.Contains("CloseSegment(Hello world.|Salut.|deck.pptx|False)", Fusion.Server.Received)
     End Sub
 
     <Fact> Public Sub P25_DisableAndActivateShortcuts()
