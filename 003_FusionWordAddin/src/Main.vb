@@ -726,12 +726,14 @@ ErrorHandler:
         'Close Segment and invoke getResult
         markForReview = True
         CloseSegment()
+        markForReview = False
     End Sub
 
     Public Sub CloseSegmentNoSaveForReview()
         'Close Segment without invoking GetResult
         markForReview = True
         CloseSegmentNoSave()
+        markForReview = False
     End Sub
 
     Public Sub OpenSegment()
@@ -956,44 +958,52 @@ ErrorHandler:
         'Close Segment and invoke getResult
         markForReview = True
         NextSegment()
+        markForReview = False
     End Sub
 
     Public Sub NextSegmentNoGetForReview()
         markForReview = True
         NextSegmentNoGet()
+        markForReview = False
     End Sub
 
     Public Sub NextSegmentNoSaveForReview()
         'Close Segment and invoke getResult
         markForReview = True
         NextSegmentNoSave()
+        markForReview = False
     End Sub
 
     Public Sub NextSegmentNosaveNoGetForReview()
         markForReview = True
         NextSegmentNoSaveNoGet()
+        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentForReview()
         'Close Segment and invoke getResult
         markForReview = True
         PreviousSegment()
+        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentNoGetForReview()
         markForReview = True
         PreviousSegmentNoGet()
+        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentNoSaveForReview()
         'Close Segment and invoke getResult
         markForReview = True
         PreviousSegmentNoSave()
+        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentNosaveNoGetForReview()
         markForReview = True
         PreviousSegmentNoSaveNoGet()
+        markForReview = False
     End Sub
 
     Public Sub GetTranslation()

@@ -15,6 +15,12 @@ Public Class EditTests
         Assert.Equal(Cat & "|Le chat.", Opened(app))
         m.PressShortcut("Alt+End")
         Assert.Equal(FusionWordAddin.Styles.TagStyle, CType(app.ActiveDocument.Range(0, 3).Style, Word.Style).NameLocal)
+        ' Review commands that close nothing leave the next close plain.
+        Assert.True(m.PressShortcut("Alt+C"))
+        Assert.True(m.PressShortcut("Alt+Shift+Down"))
+        app.Selection.TypeText("Il faisait beau.")
+        m.PressShortcut("Alt+End")
+        app.Selection.SetRange(0, 0)
         m.PressShortcut("Alt+R")
         Assert.Equal(FusionWordAddin.Main.msgNoSegmentForReview, Kit.Shown.Single())
     End Sub
