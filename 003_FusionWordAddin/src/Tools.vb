@@ -318,6 +318,7 @@ Public Module Tools
         CloseRange = aRange.Duplicate
         CloseRange.SetRange(TargetRange.End, TargetRange.End + 3)
         SourceRange.SetRange(StartPos + 3, EndPos)
+        Segment.FusionToRange(SourceRange, TargetRange, False)
 
         openRange.Style = Styles.TagStyle
         MiddleRange.Style = Styles.TagStyle

@@ -31,15 +31,24 @@ Public Class ToolsTests
 
     <Fact> Public Sub W22_Pretranslate_TagsAndSavesUnderSaveAsName()
         Dim m = StartSaved()
-        Dim original As String = app.ActiveDocument.FullName
-        Fusion.Server.Store(Cat, "Le chat.")
+        Dim d = app.ActiveDocument
+        d.InlineShapes.AddPicture("cat.png", Range:=d.Range(4, 4))
+        d.Footnotes.Add(d.Range(8, 8), Text:="A note.")
+        d.Save()
+        Dim original As String = d.FullName
+        Fusion.Server.Store(d.Range(0, 25).Text, "Le " & ChrW(1) & "chat" & ChrW(2) & ".")
         m.Click("Pretranslate")
         Dim saved As String = IO.Path.Combine(IO.Path.GetDirectoryName(original), "doc_(Fusion).doc")
         Assert.Equal(saved, app.ActiveDocument.FullName)
-        Assert.StartsWith("{0>" & Cat & "<}100{>Le chat.<0} It was a sunny day.", Text(app))
-        Assert.Contains("Le chat.", IO.File.ReadAllText(saved))
-        Assert.DoesNotContain("Le chat.", IO.File.ReadAllText(original))
+        Assert.StartsWith("{0>The " & ChrW(1) & "cat{1><1} sat on the mat.<}100{>Le " & ChrW(1) & "chat{1>" & ChrW(2) & "<1}.<0} It was a sunny day.", Text(app))
+        Assert.Contains("chat", IO.File.ReadAllText(saved))
+        Assert.DoesNotContain("chat", IO.File.ReadAllText(original))
         Assert.Equal(-1, app.ActiveDocument.Range(3, 4).Font.Hidden)
+        Assert.Equal(2, app.ActiveDocument.InlineShapes.Count)
+        ' The picture and the footnote are in the translation, and Cleanup keeps them.
+        m.Click("Cleanup")
+        Assert.Equal(1, app.ActiveDocument.InlineShapes.Count)
+        Assert.Equal(1, app.ActiveDocument.Footnotes.Count)
     End Sub
 
     <Fact> Public Sub W23_QuickPretranslate_TagsInPlace()

@@ -275,7 +275,7 @@ Public Class InlineShapes
     Friend Overrides Function Items() As List(Of InlineShape)
         Dim l As New List(Of InlineShape)
         For i = r.S To r.E - 1
-            If r.St.Text(i) = ChrW(1) Then l.Add(New InlineShape(New Range(r.St, i, i + 1)))
+            If r.St.Text(i) = ChrW(1) AndAlso r.St.Fmts(i).Shape <> "" Then l.Add(New InlineShape(New Range(r.St, i, i + 1)))
         Next
         Return l
     End Function
