@@ -367,6 +367,9 @@ Public Module Tools
                 Translation = Segment.RangeToFusion(TargetRange)
                 Server.FusionServer.ProcessSegment(ptCleanup, Current, Total, Segment.RangeToFusion(SourceRange), Translation, OldScore, LCID, Cancel, CanClean)
                 If CanClean Then
+                    Segment.RemoveObjectTags(SourceRange)
+                    Segment.RemoveObjectTags(TargetRange)
+                    MiddleStart = MiddleRange.Start : MiddleEnd = MiddleRange.End : EndPos = CloseRange.End
                     If Not UseColors Then
                         TargetRange.Font.Color = &HFF000000
                         SourceRange.Font.Color = &HFF000000

@@ -61,12 +61,15 @@ Public Class ToolsTests
     End Sub
 
     <Fact> Public Sub W24_Cleanup_RemovesTagsKeepsTargetAndSaves()
-        Dim m = StartSaved("{0>" & Cat & "<}100{>Le chat.<0} It was a sunny day.", P2)
+        Dim m = StartSaved("{0>" & Cat & "<}100{>Le chat{1><1}.<0} It was a sunny day.", P2)
+        app.ActiveDocument.Footnotes.Add(app.ActiveDocument.Range(43, 43), Text:="A note.")
+        app.ActiveDocument.Save()
         m.Click("Cleanup")
-        Assert.Equal("Le chat. It was a sunny day." & vbCr & P2 & vbCr, Text(app))
+        Assert.Equal("Le chat" & ChrW(2) & ". It was a sunny day." & vbCr & P2 & vbCr, Text(app))
+        Assert.Equal(1, app.ActiveDocument.Footnotes.Count)
         Assert.EndsWith("doc_(Fusion).doc", app.ActiveDocument.FullName)
         Assert.True(app.ActiveDocument.Saved)
-        Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
+        Assert.Equal("Le chat{1>" & ChrW(2) & "<1}.", Fusion.Server.Memory(Cat))
     End Sub
 
     <Fact> Public Sub Cleanup_KeepSourceWithBreaks_AndGuardTagsGo()
