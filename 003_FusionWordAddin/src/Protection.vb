@@ -226,7 +226,8 @@ Public Module Protection
 
     ''' <summary>
     ''' True when the key would touch tag text: the selection, or with an empty selection the
-    ''' character after the caret (Forward) or before it, holds text in a protected tag style.
+    ''' character after the caret (Forward) or before it, holds text in a protected tag style. A
+    ''' paragraph mark goes with the character beyond it, as OpenBox puts them around the tags.
     ''' </summary>
     Public Function IsProtected(ByVal Forward As Boolean) As Boolean
         Dim aRange As Word.Range
@@ -236,8 +237,10 @@ Public Module Protection
             If aRange.Start = aRange.End Then
                 If Forward Then
                     aRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                    If aRange.Text = vbCr Then aRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
                 Else
                     aRange.MoveStart(Word.WdUnits.wdCharacter, -1)
+                    If aRange.Text = vbCr Then aRange.MoveStart(Word.WdUnits.wdCharacter, -1)
                 End If
                 ' At the edge of the story there is nothing to delete.
                 If aRange.Start = aRange.End Then Return False

@@ -39,6 +39,15 @@ Public Class ProtectionTests
         Assert.False(Key(m, 30, 40, Keys.X, True))
         m.PressShortcut("Ctrl+Alt+F12")
         Assert.True(FusionWordAddin.Protection.ProtectionOn)
+        ' The paragraph marks around the open segment's tags are refused too.
+        app.Selection.SetRange(0, 0)
+        m.PressShortcut("Ctrl+Alt+Home")
+        Dim t As Integer = app.Selection.Start
+        Assert.True(Key(m, t, t, 8))
+        app.Selection.TypeText("M. Smith.")
+        Assert.True(Key(m, t + 9, t + 9, 46))
+        m.PressShortcut("Alt+End")
+        Assert.Equal("{0>Mr. Smith came home.<}0{>M. Smith.<0} " & Tagged & vbCr, Text(app))
     End Sub
 
     <Fact> Public Sub ProtectionOn_KeysOffTagsPass_BackspaceDoneByAddin()
