@@ -964,20 +964,17 @@ ErrorHandler:
     Public Sub NextSegmentNoGetForReview()
         markForReview = True
         NextSegmentNoGet()
-        markForReview = False
     End Sub
 
     Public Sub NextSegmentNoSaveForReview()
         'Close Segment and invoke getResult
         markForReview = True
         NextSegmentNoSave()
-        markForReview = False
     End Sub
 
     Public Sub NextSegmentNosaveNoGetForReview()
         markForReview = True
         NextSegmentNoSaveNoGet()
-        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentForReview()
@@ -990,20 +987,17 @@ ErrorHandler:
     Public Sub PreviousSegmentNoGetForReview()
         markForReview = True
         PreviousSegmentNoGet()
-        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentNoSaveForReview()
         'Close Segment and invoke getResult
         markForReview = True
         PreviousSegmentNoSave()
-        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentNosaveNoGetForReview()
         markForReview = True
         PreviousSegmentNoSaveNoGet()
-        markForReview = False
     End Sub
 
     Public Sub GetTranslation()
