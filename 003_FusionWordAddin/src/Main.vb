@@ -726,12 +726,14 @@ ErrorHandler:
         'Close Segment and invoke getResult
         markForReview = True
         CloseSegment()
+        markForReview = False
     End Sub
 
     Public Sub CloseSegmentNoSaveForReview()
         'Close Segment without invoking GetResult
         markForReview = True
         CloseSegmentNoSave()
+        markForReview = False
     End Sub
 
     Public Sub OpenSegment()
@@ -956,6 +958,7 @@ ErrorHandler:
         'Close Segment and invoke getResult
         markForReview = True
         NextSegment()
+        markForReview = False
     End Sub
 
     Public Sub NextSegmentNoGetForReview()
@@ -978,6 +981,7 @@ ErrorHandler:
         'Close Segment and invoke getResult
         markForReview = True
         PreviousSegment()
+        markForReview = False
     End Sub
 
     Public Sub PreviousSegmentNoGetForReview()
