@@ -41,10 +41,12 @@ Partial Public Class Server
         ' the memory's match (exact or fuzzy) of each text that has one.
         Dim sources As String() = If(openType = 1, ChartLines(source), {source})
         Dim targets As String() = If(openType = 1, ChartLines(target), {If(target, "")})
-        For i As Integer = 0 To Math.Min(sources.Length, targets.Length) - 1
-            Dim score As Integer, found As String = Lookup(sources(i), score)
-            If getMatch AndAlso score > 0 Then targets(i) = found
-        Next
+        If getMatch Then
+            For i As Integer = 0 To Math.Min(sources.Length, targets.Length) - 1
+                Dim score As Integer, found As String = Lookup(sources(i), score)
+                If score > 0 Then targets(i) = found
+            Next
+        End If
         OpenTarget = String.Join(vbLf, targets)
     End Sub
 
