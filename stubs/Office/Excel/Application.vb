@@ -117,6 +117,8 @@ Friend Module Lookup
                                Optional ByVal missing As String = "Subscript out of range: ") As T
         If Not TypeOf Index Is String Then Return items(CInt(Index) - 1)
         Dim found = items.FirstOrDefault(Function(x) String.Equals(name(x), CStr(Index), StringComparison.OrdinalIgnoreCase))
+        ' A missing sheet, book or window is Excel's error 9 (subscript out of range).
+        If found Is Nothing AndAlso missing.StartsWith("Subscript") Then Throw New IndexOutOfRangeException(missing & CStr(Index))
         If found Is Nothing Then Throw New ArgumentException(missing & CStr(Index))
         Return found
     End Function

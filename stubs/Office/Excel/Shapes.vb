@@ -432,10 +432,15 @@ Public Class Comment
         End Get
     End Property
 
-    ''' <summary>Returns the text; with NewText, first writes it over the text from Start on.</summary>
+    ''' <summary>Returns the text; with NewText, first writes it: without Start it replaces the
+    ''' whole text, with Start it overwrites as many characters from Start on as it has.</summary>
     Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing) As String
         Dim box = Shape_.Box.Txt
-        If NewText IsNot Nothing Then box.TextValue = box.TextValue.Substring(0, Math.Min(CInt(Start) - 1, box.TextValue.Length)) & CStr(NewText)
+        If NewText IsNot Nothing AndAlso Start Is Nothing Then box.SetText(CStr(NewText))
+        If NewText IsNot Nothing AndAlso Start IsNot Nothing Then
+            Dim at As Integer = Math.Min(CInt(Start) - 1, box.TextValue.Length)
+            box.TextValue = box.TextValue.Substring(0, at) & CStr(NewText) & box.TextValue.Substring(Math.Min(at + CStr(NewText).Length, box.TextValue.Length))
+        End If
         Return box.TextValue
     End Function
 End Class
