@@ -147,22 +147,26 @@ OpenRetry:
         End If
 
         SetBusy()
-        fusBook.Activate()
+        Try
+            fusBook.Activate()
 
-        'check the mapping hidden sheet's address cell
-        address = fusBook.Sheets(FusionRefSheet).Range("A1").value
+            'check the mapping hidden sheet's address cell
+            address = fusBook.Sheets(FusionRefSheet).Range("A1").value
 
-        ' An empty A1 on the reference sheet means nothing is open.
-        If address <> "" Then
-            DoCloseCell()
-        Else
-            If Manual Then
-                'user closed workbook or range is cleared - return with no action
-                MsgBox("No chart/cell is currently open.")
+            ' An empty A1 on the reference sheet means nothing is open.
+            If address <> "" Then
+                DoCloseCell()
+            Else
+                If Manual Then
+                    'user closed workbook or range is cleared - return with no action
+                    MsgBox("No chart/cell is currently open.")
+                End If
             End If
-        End If
 
-        SetReady()
+        Finally
+            ' The ready state is restored even when closing fails.
+            SetReady()
+        End Try
 
     End Sub
 

@@ -122,8 +122,9 @@ Partial Public Module Main
             AddMappingInfo(mapStr)
         Finally
             Util.ReleaseSheet()
+            ' The ready state is restored even when the sheet or chart is no longer there.
+            SetReady()
         End Try
-        SetReady()
         CloseChart(False)
     End Sub
 
@@ -140,17 +141,21 @@ Partial Public Module Main
         End If
         If IsBusy() Then Exit Sub
         SetBusy()
-        fusBook.Activate()
+        Try
+            fusBook.Activate()
 
-        ' An empty A1 means nothing is open.
-        address = fusBook.Sheets(FusionRefSheet).Range("A1").value()
+            ' An empty A1 means nothing is open.
+            address = fusBook.Sheets(FusionRefSheet).Range("A1").value()
 
-        If (address <> "") Then
-            DoCloseTBox()
-        ElseIf Manual Then
-            MsgBox("No chart/cell/TextBox is currently open.")
-        End If
-        SetReady()
+            If (address <> "") Then
+                DoCloseTBox()
+            ElseIf Manual Then
+                MsgBox("No chart/cell/TextBox is currently open.")
+            End If
+        Finally
+            ' The ready state is restored even when closing fails.
+            SetReady()
+        End Try
     End Sub
 
     Public Sub DoCloseTBox()

@@ -296,6 +296,9 @@ Partial Public Module Main
             If oriBook Is Nothing Then
                 oriBook = CurApp.Workbooks.Open(rc)
             End If
+            ' The handler covers finding and opening the books only; a failure while the pair is
+            ' shown is raised as it is.
+            On Error GoTo 0
             ' docsSet is set only after both books of the pair are held.
             docsSet = True
             DisplayBookPair(True)
@@ -312,6 +315,9 @@ Partial Public Module Main
                 fusBook = CurApp.Workbooks.Open(pairName)
                 
             End If
+            ' As above; here a failure while the pair is shown must not make a new copy over the
+            ' one just opened.
+            On Error GoTo 0
             docsSet = True
             DisplayBookPair(True)
             Exit Sub
@@ -508,25 +514,31 @@ Err2:
 
         Main.SetBusy()
 
-        SetCell()
         GetCurSheet()
 
         Try
             fusBook.Activate()
-            sheet = fusBook.Sheets(FusionRefSheet)
-            GetCurCell()
+            ' A copy without reference sheets (error 9) gets them here; any other error is raised
+            ' again by the second lookup.
             Try
+                sheet = fusBook.Sheets(FusionRefSheet)
+            Catch
                 If Err.Number = 9 Then
                     CreateRefSheets()
                 End If
-
+                sheet = fusBook.Sheets(FusionRefSheet)
+            End Try
+            GetCurCell()
+            Try
                 ' A non-empty A1 on the reference sheet marks a cell that is still open. Only one
-                ' cell may be open at a time.
+                ' cell may be open at a time. SetCell comes after this check, so a refused open
+                ' keeps the open element's type in C2.
                 If (sheet.Range("A1").Value <> "") Then
                     MsgBox(msgAnotherCellOpen, MsgBoxStyle.Exclamation, titleFusionExclamation)
                     SetReady()
                     Exit Sub
                 End If
+                SetCell()
                 ' Validity is judged on the same address in the same-named sheet of the original
                 ' book. Both books must therefore share sheet names.
                 oriObj = oriBook.Sheets(CurSheet.Name)
