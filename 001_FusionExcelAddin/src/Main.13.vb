@@ -35,7 +35,7 @@ Partial Public Module Main
             End If
         End If
         ' Screen updating is off while the books are switched, so the jumps are not shown. It is
-        ' turned back on at the end.
+        ' turned back on in the Finally below, even when a lookup raises.
         CurApp.ScreenUpdating = False
         SyncDocs = True
         ' First check if the open sheet is still present in the fusion document
@@ -71,10 +71,10 @@ Partial Public Module Main
             ReleaseCell()
             ReleaseSel()
             ReleaseSheet()
+            ' Ends with the translation workbook active again.
+            fusBook.Activate()
+            CurApp.ScreenUpdating = True
         End Try
-        ' Ends with the translation workbook active again.
-        fusBook.Activate()
-        CurApp.ScreenUpdating = True
     End Function
     Public Sub Companion()
         If IsFusionRunning() = False Then Exit Sub
@@ -164,7 +164,10 @@ Partial Public Module Main
                     oriBook.Activate()
                     strFileName = oriBook.FullName
                 End If
-            Else
+            End If
+            ' With no pair, or with a book outside the pair active, no name was taken above: the
+            ' active book is pretranslated as an unpaired book.
+            If strFileName = "" Then
                 If IsFileFusion(CurBook.Name) Then
                     MsgBox(msgProcessFusionFile, MsgBoxStyle.OkOnly, titleFusionExclamation)
                     Exit Sub

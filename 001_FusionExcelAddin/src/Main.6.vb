@@ -83,6 +83,9 @@ Partial Public Module Main
             If Not (tBox Is Nothing) Then
                 ' Clear the old text so the new text is not added to it.
                 tBox.Text = "" 'get rid of any text
+            ElseIf Not (cmt Is Nothing) Then
+                ' Text without a start position replaces the whole comment.
+                cmt.Text("")
             End If
 
             setSizeArrays() ' Set the HTMLSizes and FONTSizes Arrays

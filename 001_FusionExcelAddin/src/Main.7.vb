@@ -326,6 +326,9 @@ Partial Public Module Main
 						Next comF
 
 						txtLenO = Len(comO.Text)
+						' The target comment is emptied first (no start position), so none of its
+						' old text is left after the source text.
+						comF.Text("")
 						'copy old comment to new
 						For i = 1 To txtLenO Step 254
 							' Writes at most 254 characters per call at the matching start, so a
@@ -351,10 +354,10 @@ Partial Public Module Main
 			If workSheetO IsNot Nothing Then ReleaseObject(workSheetO)
 			If workSheetF IsNot Nothing Then ReleaseObject(workSheetF)
 			If chartSheetF IsNot Nothing Then ReleaseObject(chartSheetF)
+			' Screen updating comes back on even when the restore fails.
+			fusBook.Activate()
+			Util.CurApp.ScreenUpdating = True
 		End Try
-
-		fusBook.Activate()
-		Util.CurApp.ScreenUpdating = True
 	End Sub
 
 End Module
