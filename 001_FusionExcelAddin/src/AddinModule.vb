@@ -703,11 +703,11 @@ Public Class AddinModule
         End Get
     End Property
     ''' <summary>
-    ''' Drops the stored book pair when the active workbook's name matches either book of the pair.
+    ''' Drops the stored book pair when the closing workbook's name matches either book of the pair.
     ''' The comparison ignores case.
     ''' </summary>
     Private Sub adxExcelEvents_WorkbookBeforeClose(ByVal sender As Object, ByVal e As AddinExpress.MSO.ADXHostBeforeActionEventArgs) Handles adxExcelEvents.WorkbookBeforeClose
-        Dim wb As Workbook = CurApp.ActiveWorkbook
+        Dim wb As Workbook = e.HostObject
         Try
             ' Both books must be non-null, because their names are read below.
             If isSet() AndAlso fusBook IsNot Nothing AndAlso oriBook IsNot Nothing Then
@@ -727,7 +727,7 @@ Public Class AddinModule
 
         Catch
         Finally
-            ' The active workbook reference is released even when the comparison throws.
+            ' The closing workbook reference is released even when the comparison throws.
             If wb IsNot Nothing Then
                 ReleaseObject(wb)
             End If

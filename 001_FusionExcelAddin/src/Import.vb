@@ -21,6 +21,8 @@ Public Module Import
         Dim row As Long, startColumn As Integer, finalColumn As Integer, finalRow As Long, str_item As String
         Dim myStreamWriter As StreamWriter, shapeObj As Excel.Shape, localMax As Integer
         Dim startRow As Long, lastColumn As Integer, lastRow As Integer
+        ' oriBook is borrowed for the export; the pair's original is put back at the end.
+        Dim pairBook As Excel.Workbook = oriBook
 
         Try
             success = False
@@ -34,9 +36,10 @@ Public Module Import
             ' Encoding.Unicode writes UTF-16 little-endian with a byte order mark; False
             ' overwrites any existing file.
             myStreamWriter = New System.IO.StreamWriter(targetFileName, False, System.Text.Encoding.Unicode)
+            ' Activated first, so the current sheet taken next is the source book's own.
+            oriBook.Activate()
             GetCurSheet()
             Try
-                oriBook.Activate()
                 ' Remembered so the Finally block can select this sheet again after the export.
                 current_sheet_name = CurSheet.Name
                 For Each sourceSheet In oriBook.Worksheets
@@ -165,6 +168,7 @@ Public Module Import
             'close the book if opened fusion only
             If readOnly_ Then oriBook.Close(False)
             ReleaseObject(oriBook)
+            oriBook = pairBook
         End Try
         Return success
     End Function
