@@ -41,11 +41,11 @@ Partial Public Module Main
             Return "Logical"
         ElseIf CurApp.WorksheetFunction.IsErr(curVal) Then
             Return "Error"
-        ElseIf IsDate(curVal) Then
+        ElseIf IsDate(curVal.Value) Then
             Return "Date"
         ElseIf InStr(1, curVal.Text, ":") <> 0 Then
             Return "Time"
-        ElseIf IsNumeric(curVal) Then
+        ElseIf IsNumeric(curVal.Value) Then
             Return "Value"
         Else
             Return "Blank"
@@ -141,12 +141,14 @@ Partial Public Module Main
         Dim expSegRef As String = "{" + sheetName + "," + address + "," + CStr(openType) + ";"
         Dim oriExp As String = fusBook.Sheets(FusionRefSheet).Range("A4").Text
         Dim i As Integer = InStr(1, oriExp, expSegRef, vbTextCompare)
-        ' Drops the old segment for this key, up to its first "}". With "X{Sheet1,$B$2,0;a}Y", i =
+        ' Drops each old segment for this key, up to its first "}". With "X{Sheet1,$B$2,0;a}Y", i =
         ' 2 and j = 18, which leaves "XY". The match ignores case.
-        If i > 0 Then
+        Do While i > 0
             Dim j As Integer = InStr(i, oriExp, "}", vbTextCompare)
+            If j = 0 Then Exit Do
             oriExp = Left(oriExp, i - 1) & Right(oriExp, Len(oriExp) - j)
-        End If
+            i = InStr(i, oriExp, expSegRef, vbTextCompare)
+        Loop
         ' "{}" only clears the segment. Otherwise every "{" is prefixed with the key.
         If (StrComp(expSegs, "{}", vbTextCompare) = 0) Then
             expSegs = ""
@@ -168,8 +170,9 @@ Partial Public Module Main
                     Dim txtBox As Excel.Shape
                     txtBox = fusBook.Sheets(shtName).Shapes(address + ChartMapping)
                     ' Val reads "11.0" as 11. Older versions are written in 254-character pieces,
-                    ' so 600 characters start at 1, 255 and 509.
+                    ' so 600 characters start at 1, 255 and 509, after the old text is cleared.
                     If Val(CurApp.Version) < 12 Then
+                        txtBox.TextFrame.Characters().text = ""
                         For i As Integer = 1 To Len(mapStr) Step 254
                             txtBox.TextFrame.Characters(i, 254).text = Mid(mapStr, i, 254)
                         Next
@@ -196,6 +199,7 @@ Partial Public Module Main
                 ' Shape names are the address plus a suffix, for example "$B$2_TBoxMapping".
                 txtBox = fusBook.Sheets(shtName).Shapes(address + TBoxMapping)
                 If Val(CurApp.Version) < 12 Then
+                    txtBox.TextFrame.Characters().text = ""
                     For i As Integer = 1 To Len(mapStr) Step 254
                         txtBox.TextFrame.Characters(i, 254).text = Mid(mapStr, i, 254)
                     Next
@@ -208,6 +212,7 @@ Partial Public Module Main
                 txtBox = fusBook.Sheets(shtName).Shapes(address + CommentMapping)
 
                 If Val(CurApp.Version) < 12 Then
+                    txtBox.TextFrame.Characters().text = ""
                     For i As Integer = 1 To Len(mapStr) Step 254
                         txtBox.TextFrame.Characters(i, 254).text = Mid(mapStr, i, 254)
                     Next
