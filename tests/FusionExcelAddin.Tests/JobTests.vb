@@ -214,6 +214,8 @@ Public Class JobTests
         secret.Range("A1").Value = "Text on a hidden sheet"
         secret.Visible = XlSheetVisibility.xlSheetHidden
         Dim txt As String = IO.Path.ChangeExtension(Book, ".txt")
+        Run("new " & IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx"))
+        CType(Side.App.ActiveSheet, Worksheet).Name = "Other"
         Assert.True(Fusion.Server.SaveAsText(Book, txt, False))
         Assert.Equal({&HFF, &HFE}, IO.File.ReadAllBytes(txt).Take(2).Select(Function(b) CInt(b)))
         Assert.Equal({"Hello world", "Second column", "Text box words"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
@@ -221,9 +223,120 @@ Public Class JobTests
         Assert.Equal({"Hello world", "Second column", "Good morning", "Text box words", "Text on a hidden sheet"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
     End Sub
 
-    <Fact> Public Sub X20_ClosingABookDropsThePair()
+    <Fact> Public Sub X02_OpenCellInACopyWithoutReferenceSheets()
+        XL.Start(False, "set A1 Hello world")
+        Dim copy As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_(Fusion).xlsx")
+        Run("new " & copy)
+        Run("set A1 Bonjour")
+        Run("save")
+        Run("close book_(Fusion).xlsx")
+        Kit.NextFile = Book
+        Record.Exception(Function() Addin.PressShortcut("Alt+P"))
+        Assert.Contains("Bonjour", IO.File.ReadAllText(copy))
+        Run("select A1")
+        Assert.True(Addin.PressShortcut("Alt+Home"))
+        Assert.Equal({"OpenCell(Hello world|Bonjour||book.xlsx|0)"}, Calls("OpenCell"))
+        Assert.Equal("$A$1", Ref("A1"))
+    End Sub
+
+    <Fact> Public Sub X06_CloseChartAfterARefusedCellOpen()
+        StartPair("add chart D5 Sales|North|South")
+        Run("select chart Chart 1")
+        Addin.PressShortcut("Alt+Home")
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Assert.Contains(Kit.Shown, Function(s) s.StartsWith("Another cell is already open."))
+        Fusion.Server.Translate("Ventes" & vbLf & "Nord" & vbLf & "Sud")
+        Assert.Equal("TU1", CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet).Shapes.Item("Chart 1_ChartMapping").TextFrame.Characters().Text)
+        Assert.Equal(2, CInt(CType(Fus().ChartObjects(1), ChartObject).Interior.ColorIndex))
+    End Sub
+
+    <Fact> Public Sub X07_CommentTranslatedAndRestoredKeepsNoOldText()
+        StartPair("add comment B3 A comment here")
+        Run("select shape Comment 1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Translate("Un")
+        Assert.Equal("Un", Fus().Range("B3").Comment.Text())
+        Run("select shape Comment 1")
+        Addin.PressShortcut("Alt+Home")
+        Fus().Range("B3").Comment.Text("A comment longer than its source")
+        Assert.True(Addin.PressShortcut("Alt+Delete"))
+        Assert.Equal("A comment here", Fus().Range("B3").Comment.Text())
+    End Sub
+
+    <Fact> Public Sub X08_FailedCloseLeavesTheAddinReady()
+        StartPair("add chart D5 Sales|North|South", "add textbox F1 Text box words")
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Running = False
+        Dim sheet As Worksheet = Ori()
+        sheet.Name = "Renamed"
+        Assert.ThrowsAny(Of Exception)(Function() Addin.PressShortcut("Alt+End"))
+        sheet.Name = "Sheet1"
+        Addin.PressShortcut("Alt+End")
+        Assert.Equal("$A$1", Ref("D1"))
+        Fusion.Server.Running = True
+        Run("select chart Chart 1")
+        Addin.PressShortcut("Alt+Home")
+        sheet = Fus()
+        sheet.Name = "Renamed"
+        Assert.ThrowsAny(Of Exception)(Sub() Fusion.Server.Translate("Ventes"))
+        sheet.Name = "Sheet1"
+        Fusion.Server.Running = False
+        Addin.PressShortcut("Alt+End")
+        Assert.Equal("Chart 1", Ref("D1"))
+        Fusion.Server.Running = True
+        Run("select shape TextBox 2")
+        Addin.PressShortcut("Alt+Home")
+        Fusion.Server.Running = False
+        sheet = Ori()
+        sheet.Name = "Renamed"
+        Assert.ThrowsAny(Of Exception)(Function() Addin.PressShortcut("Alt+End"))
+        sheet.Name = "Sheet1"
+        Addin.PressShortcut("Alt+End")
+        Assert.Equal("TextBox 2", Ref("D1"))
+    End Sub
+
+    <Fact> Public Sub X10_FailedOpenOrRestoreTurnsScreenUpdatingBackOn()
         StartPair()
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Ori().Name = "Renamed"
+        Assert.ThrowsAny(Of Exception)(Function() Addin.PressShortcut("Alt+Home"))
+        Assert.True(Side.App.ScreenUpdating)
+        Assert.ThrowsAny(Of Exception)(Function() Addin.PressShortcut("Alt+Delete"))
+        Assert.True(Side.App.ScreenUpdating)
+    End Sub
+
+    <Fact> Public Sub X12_PretranslateTheActiveBookBesideAPair()
+        StartPair()
+        Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")
+        Run("new " & other)
+        Run("set A1 Other text")
+        Run("save")
+        Assert.True(Addin.Click("Pretranslate"))
+        Assert.Equal({"PreTranslateXL(" & other & ")"}, Calls("PreTranslateXL"))
+    End Sub
+
+    <Fact> Public Sub X19_SaveAsTextOfAnotherBookKeepsThePair()
+        StartPair()
+        Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")
+        Run("new " & other)
+        Run("set A1 Other text")
+        Run("save")
+        Assert.True(Fusion.Server.SaveAsText(other, IO.Path.ChangeExtension(other, ".txt"), False))
+        Run("activate book_(Fusion).xlsx")
+        Run("select A1")
+        Addin.PressShortcut("Alt+Home")
+        Assert.Equal({"OpenCell(Hello world|Hello world||book.xlsx|0)"}, Calls("OpenCell"))
+    End Sub
+
+    <Fact> Public Sub X20_ClosingABookDropsThePair()
+
+        StartPair()
+        Run("new " & IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx"))
         Run("close book.xlsx")
+        Run("activate book_(Fusion).xlsx")
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
         Assert.Empty(Calls("OpenCell"))
