@@ -276,13 +276,14 @@ Public Module Tools
                 ' Translate Chartsheets
                 Dim bSheetWasHidden1 As Boolean
                 ' Chart sheets come after all worksheets. The fusion copy is activated first so
-                ' the original ends up active. Only xlSheetHidden chart sheets are revealed, and
-                ' only while skipHidden is off.
+                ' the original ends up active. Only xlSheetHidden chart sheets are revealed, in
+                ' both books, and only while skipHidden is off.
                 For Each ochartsheet As Microsoft.Office.Interop.Excel.Chart In oriBook.Charts
                     bSheetWasHidden1 = False
                     If Not skipHidden And ochartsheet.Visible = XlSheetVisibility.xlSheetHidden Then
                         bSheetWasHidden1 = True
                         ochartsheet.Visible = True
+                        fusBook.Charts(ochartsheet.Name).Visible = True
                     End If
 
                     If ochartsheet.Visible = XlSheetVisibility.xlSheetVisible Then
@@ -297,7 +298,10 @@ Public Module Tools
                         End If
                     End If
 
-                    If bSheetWasHidden1 Then ochartsheet.Visible = XlSheetVisibility.xlSheetHidden
+                    If bSheetWasHidden1 Then
+                        ochartsheet.Visible = XlSheetVisibility.xlSheetHidden
+                        fusBook.Charts(ochartsheet.Name).Visible = XlSheetVisibility.xlSheetHidden
+                    End If
                 Next
 
                 ' Select first visible sheet in Original book
@@ -413,9 +417,10 @@ Public Module Tools
                         osheet.Visible = True
                     End If
 
-                    ' The sheet is activated before its scroll position is read, so the saved
-                    ' position belongs to this sheet.
-                    osheet.Activate()
+                    ' A visible sheet is activated before its scroll position is read, so the saved
+                    ' position belongs to this sheet. A hidden sheet cannot be activated; it is
+                    ' skipped below.
+                    If osheet.Visible = XlSheetVisibility.xlSheetVisible Then osheet.Activate()
 
                     Dim iOriSheetRowTop As Integer = oriBook.Windows(1).ScrollRow
                     Dim iOriSheetColTop As Integer = oriBook.Windows(1).ScrollColumn
@@ -539,20 +544,33 @@ Public Module Tools
 
                 ' Translate Chartsheets
                 For Each ochartsheet As Microsoft.Office.Interop.Excel.Chart In oriBook.Charts
-                    ochartsheet.Select()
+                    ' As with worksheets, a hidden chart sheet is revealed while skipHidden is off,
+                    ' since a hidden sheet cannot be selected.
+                    Dim bChartWasHidden As Boolean = False
+                    If Not skipHidden And ochartsheet.Visible = XlSheetVisibility.xlSheetHidden Then
+                        bChartWasHidden = True
+                        ochartsheet.Visible = True
+                    End If
 
-                    ' Here hidden chart sheets are not revealed. They are processed as they stand
-                    ' whenever skipHidden is off.
-                    If skipHidden = False Or ochartsheet.Visible = XlSheetVisibility.xlSheetVisible Then
+                    If ochartsheet.Visible = XlSheetVisibility.xlSheetVisible Then
+                        ochartsheet.Select()
                         fusBook.Charts(ochartsheet.Name).Activate()
                         OpenChartProcess(current, Total)
                         If isCancel Then
                             Exit Sub
                         End If
                     End If
+                    If bChartWasHidden Then ochartsheet.Visible = XlSheetVisibility.xlSheetHidden
                 Next ochartsheet
 
-                oriBook.Sheets(1).Activate()
+                ' The first visible sheet is activated. The reference sheet added above is very
+                ' hidden and cannot be.
+                For iSheetNum As Integer = 1 To oriBook.Sheets.Count
+                    If oriBook.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
+                        oriBook.Sheets(iSheetNum).Activate()
+                        Exit For
+                    End If
+                Next
 
                 Server.FusionServer.ProcessComplete(1, True, 0, "")
 
@@ -799,9 +817,17 @@ Public Module Tools
                 ' Translate Chartsheets
                 openType = 1
                 For Each ochartsheet As Microsoft.Office.Interop.Excel.Chart In oriBook.Charts
-                    ochartsheet.Select()
+                    ' As with worksheets, a hidden chart sheet is revealed in both books while
+                    ' skipHidden is off, since a hidden sheet cannot be selected.
+                    Dim bChartWasHidden As Boolean = False
+                    If Not skipHidden And ochartsheet.Visible = XlSheetVisibility.xlSheetHidden Then
+                        bChartWasHidden = True
+                        ochartsheet.Visible = True
+                        fusBook.Charts(ochartsheet.Name).Visible = True
+                    End If
 
-                    If skipHidden = False Or ochartsheet.Visible = XlSheetVisibility.xlSheetVisible Then
+                    If ochartsheet.Visible = XlSheetVisibility.xlSheetVisible Then
+                        ochartsheet.Select()
                         fusBook.Charts(ochartsheet.Name).Activate()
                         oriBook.Charts(ochartsheet.Name).Activate()
                         CleanupChart(current, Total)
@@ -809,11 +835,27 @@ Public Module Tools
                             Exit Sub
                         End If
                     End If
+                    If bChartWasHidden Then
+                        ochartsheet.Visible = XlSheetVisibility.xlSheetHidden
+                        fusBook.Charts(ochartsheet.Name).Visible = XlSheetVisibility.xlSheetHidden
+                    End If
                 Next ochartsheet
 
 
-                oriBook.Sheets(1).Activate()
-                fusBook.Sheets(1).Activate()
+                ' The first visible sheet of each book is activated. The reference sheets are very
+                ' hidden and cannot be.
+                For iSheetNum As Integer = 1 To oriBook.Sheets.Count
+                    If oriBook.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
+                        oriBook.Sheets(iSheetNum).Activate()
+                        Exit For
+                    End If
+                Next
+                For iSheetNum As Integer = 1 To fusBook.Sheets.Count
+                    If fusBook.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
+                        fusBook.Sheets(iSheetNum).Activate()
+                        Exit For
+                    End If
+                Next
 
                 ' Reference sheets are removed before success is reported.
                 CleanupManual()

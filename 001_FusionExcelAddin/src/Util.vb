@@ -1209,21 +1209,21 @@ LStr:
 
     Public Sub CreateRefSheets()
         Dim i As Integer
-        Dim sheet As Worksheet
+        Dim sheet As Object
         Dim chSheet As Chart
         Dim refSheet As Worksheet
         Dim chRefSheet As Chart
         Dim curShape As Shape
         Dim refObj As Shape
-        Dim origSheet As Integer
+        Dim origSheet As Object
         Dim refFormatStr As String
         GetCurSheet()
         CurApp.ScreenUpdating = False
         Try
             If Not fusBook.ActiveSheet Is Nothing Then
-                origSheet = fusBook.ActiveSheet.index
+                origSheet = fusBook.ActiveSheet
             Else
-                origSheet = -1
+                origSheet = Nothing
             End If
 
             ' The counter is shared by worksheets and chart sheets, so every companion name is
@@ -1284,9 +1284,10 @@ LStr:
             refSheet.Name = "FusionRefSheet"
             refSheet.Visible = XlSheetVisibility.xlSheetVeryHidden
             refSheet.Range("B3").Value = refFormatStr
-            ' Sheets.Add activates each new sheet, so the sheet at the saved index is activated
-            ' again here. -1 means no sheet was active.
-            If origSheet <> -1 Then fusBook.Worksheets(origSheet).Activate()
+            ' Sheets.Add activates each new sheet, so the sheet that was active is activated again
+            ' here. It is kept itself, since the inserted sheets move the indexes. Nothing means no
+            ' sheet was active.
+            If Not origSheet Is Nothing Then origSheet.Activate()
         Finally
             CurApp.ScreenUpdating = True
             ReleaseSheet()

@@ -125,4 +125,29 @@ Public Class RuleTests
         Assert.Empty(Calls("OpenCell"))
     End Sub
 
+    <Fact> Public Sub BatchJobsSkipOrRevealHiddenSheets()
+        XL.Start(False, "set A1 Hello world")
+        Dim hidden As Worksheet = CType(Wb("book.xlsx").Worksheets.Add(After:=Ori()), Worksheet)
+        hidden.Range("A1").Value = "Hidden words"
+        hidden.Visible = XlSheetVisibility.xlSheetHidden
+        Dim sheet As Chart = CType(Wb("book.xlsx").Charts.Add(After:=hidden), Chart)
+        sheet.HasTitle = True
+        sheet.ChartTitle.Text = "Hidden chart"
+        sheet.Visible = XlSheetVisibility.xlSheetHidden
+        Run("save")
+        Fusion.Server.SkipHidden = True
+        Addin.Click("Analyse")
+        Assert.Equal({"ProcessCell(Hello world|0|1)"}, Calls("ProcessCell"))
+        Fusion.Server.SkipHidden = False
+        Fusion.Server.Store("Hidden chart", "Graphique")
+        Addin.Click("Pretranslate")
+        Dim copy As Chart = CType(Wb("book_(Fusion).xlsx").Charts("Chart1"), Chart)
+        Assert.Equal("Graphique", copy.ChartTitle.Text)
+        Assert.Equal(XlSheetVisibility.xlSheetHidden, copy.Visible)
+        Run("activate book.xlsx")
+        Addin.Click("Cleanup")
+        Assert.Equal({"ProcessComplete(1|True|0|)", "ProcessComplete(2|True|0|)", "ProcessComplete(3|True|0|)"}, Calls("ProcessComplete"))
+        Assert.Contains("CleanupCell(""Hidden chart""", Calls("CleanupCell").Last())
+    End Sub
+
 End Class

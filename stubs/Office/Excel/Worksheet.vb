@@ -182,11 +182,12 @@ Public Class Worksheet
         Return Shapes.Item(Index).DrawingObject
     End Function
 
-    ''' <summary>Makes this the active sheet of its book, and the book active; a hidden sheet stays
-    ''' in the background.</summary>
+    ''' <summary>Makes this the active sheet of its book, and the book active; a hidden sheet
+    ''' cannot be activated (nor selected), as in Excel.</summary>
     Public Overridable Sub Activate()
+        If vis <> XlSheetVisibility.xlSheetVisible Then Throw New InvalidOperationException("Activate method of Worksheet class failed.")
         Book.Activate()
-        If vis = XlSheetVisibility.xlSheetVisible Then Book.ActSheet = Me
+        Book.ActSheet = Me
     End Sub
 
     Public Sub [Select]()
