@@ -78,7 +78,8 @@ Public Module Util
         End If
     End Sub
 
-    Public CurSheet As Worksheet
+    ' A chart sheet is no Worksheet, so the active sheet is held as an Object.
+    Public CurSheet As Object
     Private SheetCtr As Integer = 0
     Public Sub GetCurSheet()
         Try
@@ -316,6 +317,7 @@ Public Module Util
 
     Public Sub GetChartTitle(ByVal wBook As Workbook, ByVal sName As String, ByVal cName As String)
         Dim ch As Chart
+        chartTitle = ""
         ' An empty sheet name means a chart sheet, found in wBook.Charts. Otherwise the chart is
         ' an embedded ChartObject on the named sheet.
         If sName <> "" Then
@@ -325,7 +327,7 @@ Public Module Util
         End If
 
         ' Errors from the lookup above reach the caller; later errors are ignored. chartTitle is
-        ' assigned only when the chart has a title.
+        ' assigned only when the chart has a title, and stays "" otherwise.
         On Error Resume Next
         If ch.HasTitle Then
             chartTitle = ch.ChartTitle.Text
@@ -682,8 +684,8 @@ L0:
         Try
             Select Case TypeName(CurSheet)
                 Case "Chart"
-                    If CType(CurSheet, Worksheet).Visible = XlSheetVisibility.xlSheetHidden Or _
-                        CType(CurSheet, Worksheet).Visible = XlSheetVisibility.xlSheetVeryHidden Then
+                    If CType(CurSheet, Chart).Visible = XlSheetVisibility.xlSheetHidden Or _
+                        CType(CurSheet, Chart).Visible = XlSheetVisibility.xlSheetVeryHidden Then
                         CheckHiddenSelection = True
                     End If
                 Case "Worksheet"

@@ -150,4 +150,34 @@ Public Class RuleTests
         Assert.Contains("CleanupCell(""Hidden chart""", Calls("CleanupCell").Last())
     End Sub
 
+    <Fact> Public Sub ChartWithoutTitleAfterATitledOne()
+        XL.Start(False, "add chart D5 Sales|North", "add chart D15 Plan|South")
+        CType(Ori().ChartObjects(2), ChartObject).Chart.HasTitle = False
+        Run("save")
+        Kit.NextFile = Book
+        Addin.PressShortcut("Alt+P")
+        Addin.Click("Word Count")
+        Assert.Contains("SetCountWord(Words in charts|3|1)", Calls("SetCountWord"))
+        Run("select chart Chart 2")
+        Addin.Click("Open Selection")
+        Assert.StartsWith("OpenCell(""""" & vbLf, Calls("OpenCell").Single())
+    End Sub
+
+    <Fact> Public Sub ClearMappingOfTextBoxAndComment()
+        XL.Start(True, "add textbox D1 Text box words", "add comment B3 A comment here")
+        Dim companion As Worksheet = CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet)
+        For Each name In {"TextBox 1", "Comment 2"}
+            Run("select shape " & name)
+            Addin.Click("Open Selection")
+            Fusion.Server.Translate("Traduit")
+        Next
+        Assert.NotEqual("", Shape(companion, "Comment 2_CommentMapping").Text)
+        For Each name In {"TextBox 1", "Comment 2"}
+            Run("select shape " & name)
+            Addin.Click("Clear Mapping Info")
+        Next
+        Assert.Equal("", Shape(companion, "TextBox 1_TBoxMapping").Text)
+        Assert.Equal("", Shape(companion, "Comment 2_CommentMapping").Text)
+    End Sub
+
 End Class
