@@ -857,9 +857,9 @@ Public Module Tools
                     End If
                 Next
 
-                ' Reference sheets are removed before success is reported.
+                ' Reference sheets are removed here; success is reported once the book is saved
+                ' below.
                 CleanupManual()
-                Server.FusionServer.ProcessComplete(3, True, 0, "")
 
             Catch ex As Exception
 
@@ -875,11 +875,14 @@ Public Module Tools
             Try
                 Try
                     ' This saves under SaveAsFileName in the book's current format, with no
-                    ' passwords, no read-only prompt and no backup. Any error is swallowed, so a
-                    ' failed save still lets the book close and the ready state reset.
+                    ' passwords, no read-only prompt and no backup. A failed save is reported and
+                    ' the book is left open, so the cleaned book is not lost; the Finally blocks
+                    ' still reset the ready state.
                     fusBookfromOri.SaveAs(SaveAsFileName, fusBookfromOri.FileFormat, "", "", False, False, XlSaveAsAccessMode.xlNoChange)
-
-                Catch
+                    Server.FusionServer.ProcessComplete(3, True, 0, "")
+                Catch ex As Exception
+                    Server.FusionServer.ProcessComplete(3, False, 123459, ex.Message)
+                    Return
                 End Try
 
                 ' The fusion book is closed only when this routine opened the original. It is

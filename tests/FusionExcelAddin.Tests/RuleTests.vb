@@ -180,4 +180,12 @@ Public Class RuleTests
         Assert.Equal("", Shape(companion, "Comment 2_CommentMapping").Text)
     End Sub
 
+    <Fact> Public Sub CleanupReportsAFailedSave()
+        XL.Start(True, "set A1 Hello world")
+        IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_clean.xlsx"))
+        Run("activate book.xlsx")
+        Addin.Click("Cleanup")
+        Assert.StartsWith("ProcessComplete(3|False|123459|", Calls("ProcessComplete").Single())
+    End Sub
+
 End Class
