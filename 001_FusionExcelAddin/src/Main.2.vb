@@ -72,8 +72,8 @@ Try
             mappingStr = ""
         End If
 
-        ' A hidden row or column is unhidden before the copy and hidden again after the tool call
-        ' returns.
+        ' A hidden row or column is unhidden before the copy and hidden again in Finally, also
+        ' when the tool call fails.
         If CheckHiddenRange(objRange) Then
 
             row = objRange.Row
@@ -156,14 +156,13 @@ Try
             Loop
         End If
 
+Finally
         If hidrow = True Then
             oriBook.Sheets(sheetName).Rows(row).Hidden = True
         End If
         If hidcol = True Then
             oriBook.Sheets(sheetName).Columns(col).Hidden = True
         End If
-
-Finally
         ReleaseSheet()
             ReleaseObject(objRange)
         End Try

@@ -94,10 +94,10 @@ Partial Public Module Main
                     Try
                         FusionServer.OpenCell(sourceChart, transChart, mappingStr, oriBook.Name, openType, flag, True,
                                               GetActiveWindow())
-                        ' This sits inside the retry block, so a failure here also repeats
-                        ' OpenCell.
-                        HighlightCharts(sheetName)
+                        ' The retry is stopped before highlighting, so a failure there does not
+                        ' send OpenCell again.
                         mustRetry = False
+                        HighlightCharts(sheetName)
                     Catch ex As Exception
                         nbTrials += 1
                         If nbTrials = 4 Then

@@ -93,7 +93,7 @@ Partial Public Module Main
                 Try
                     If chart.ChartType = Excel.XlChartType.xl3DArea Or chart.ChartType = Excel.XlChartType.xl3DAreaStacked Or chart.ChartType = Excel.XlChartType.xl3DAreaStacked100 Or chart.ChartType = Excel.XlChartType.xl3DBarClustered Or chart.ChartType = Excel.XlChartType.xl3DBarStacked Or chart.ChartType = Excel.XlChartType.xl3DBarStacked100 Or chart.ChartType = Excel.XlChartType.xl3DColumn Or chart.ChartType = Excel.XlChartType.xl3DColumnClustered Or chart.ChartType = Excel.XlChartType.xl3DColumnStacked Or chart.ChartType = Excel.XlChartType.xl3DColumnStacked100 Or chart.ChartType = Excel.XlChartType.xl3DLine Or chart.ChartType = Excel.XlChartType.xl3DPie Or chart.ChartType = Excel.XlChartType.xl3DPieExploded Then
                         If chart.HasAxis(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlSecondary) Then
-                            chart.Axes(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resTerr(6)
+                            chart.Axes(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resTerr(6)
                         End If
                     End If
                 Catch sysExcep As Exception

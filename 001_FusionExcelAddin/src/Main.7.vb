@@ -254,7 +254,7 @@ Partial Public Module Main
 									(.ChartType = XlChartType.xl3DColumnStacked100) Or (.ChartType = XlChartType.xl3DLine) Or
 									(.ChartType = XlChartType.xl3DPie) Or (.ChartType = XlChartType.xl3DPieExploded)) Then
 										If (.HasAxis(XlAxisType.xlSeriesAxis, XlAxisGroup.xlSecondary)) Then
-											.Axes(XlAxisType.xlSeriesAxis, XlAxisGroup.xlPrimary).AxisTitle.Characters.Text = Mid(predLines(6), 2, Len(predLines(6)) - 2)
+											.Axes(XlAxisType.xlSeriesAxis, XlAxisGroup.xlSecondary).AxisTitle.Characters.Text = Mid(predLines(6), 2, Len(predLines(6)) - 2)
 										End If
 									End If
 								Catch ex As Exception

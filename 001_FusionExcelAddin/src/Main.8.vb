@@ -141,7 +141,10 @@ Partial Public Module Main
                         ' that SkipCell does not skip.
                         While Not dirty
                             If nextCell1.Row < usedBottom Then
-                                nextCell1 = CurSheet.Cells(nextCell1.Row + 1, nextCell1.Column)
+                                ' The cell passed over is released before the one below is kept.
+                                Dim below As Excel.Range = CurSheet.Cells(nextCell1.Row + 1, nextCell1.Column)
+                                ReleaseObject(nextCell1)
+                                nextCell1 = below
                                 If Not SkipCell(nextCell1, True) Then
                                     dirty = True
                                     currentRow = nextCell1.Row

@@ -94,8 +94,10 @@ Partial Module Main
                     fusBook.Sheets(sheetName).Activate()
                     CurSheet = CType(fusBook.ActiveSheet, Worksheet)
                     ' The translated box is found by the original box's name on the same-named
-                    ' sheet.
-                    curTBox = CType(CurSheet.Shapes.Item(tBoxName).DrawingObject, Excel.TextBox)
+                    ' sheet. The original box is released once the translated one is found.
+                    Dim fusTBox As Excel.TextBox = CType(CurSheet.Shapes.Item(tBoxName).DrawingObject, Excel.TextBox)
+                    ReleaseObject(curTBox)
+                    curTBox = fusTBox
                     For i = 1 To curTBox.Characters().Count() Step 250
                         enTBox &= curTBox.Characters(i, 250).Text()
                     Next
@@ -244,7 +246,7 @@ Partial Module Main
                 If (StrComp(Right$(FusionBook.FullName, Len(FusionSuffix) + Len(ext)), FusionSuffix & ext, vbTextCompare) = 0) Then
                     ' For example, "C:\Docs\Report_(Fusion).xlsx" gives "C:\Docs\Report.xlsx".
                     ' Only Fusion books whose original is also open count as a pair.
-                    generateStr = Replace(FusionBook.FullName, FusionSuffix & ext, ext)
+                    generateStr = Replace(FusionBook.FullName, FusionSuffix & ext, ext, , 1, CompareMethod.Text)
                     ori = GetWorkbook(generateStr)
                     'check if the pair workbook is also opened
                     If Not (ori Is Nothing) Then

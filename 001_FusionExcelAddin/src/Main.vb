@@ -365,9 +365,9 @@ Err2:
         Try
             For Each sht In tbook.Worksheets
                 ' A sheet already using the reserved name, in any case, stops the copy from being
-                ' made. Any other exception in this Try block ends in the same message.
+                ' made. Any other exception in this Try block shows its own message.
                 If StrComp(sht.Name, FusionRefSheet, vbTextCompare) = 0 Then
-                    Throw New Exception()
+                    Throw New Exception(msgErrorRefSheetExists)
                 End If
             Next sht
 
@@ -395,8 +395,8 @@ Err2:
             CreateRefSheets()
             fusBook.Save()
             DisplayBookPair(True)
-        Catch
-            MsgBox(msgErrorRefSheetExists)
+        Catch ex As Exception
+            MsgBox(ex.Message)
         Finally
             ReleaseObject(tbook)
         End Try

@@ -339,7 +339,7 @@ Public Module Util
         Dim ch As Chart
         chartAxes = Nothing
         ' Six slots, 0 to 5: primary category, primary value, series axis, secondary category,
-        ' secondary value, and again the primary series axis. WordCount loops 0 To 5 over them.
+        ' secondary value, and secondary series axis. WordCount loops 0 To 5 over them.
         ReDim chartAxes(5)
         If sName <> "" Then
             ch = wBook.Sheets(sName).ChartObjects(cName).chart
@@ -410,7 +410,7 @@ Public Module Util
                 .ChartType = XlChartType.xl3DPieExploded Then
                 Try
                     chartAxes(5) = .Axes(Microsoft.Office.Interop.Excel.XlAxisType.xlSeriesAxis, _
-                                         Microsoft.Office.Interop.Excel.XlAxisGroup.xlPrimary).AxisTitle.Text
+                                         Microsoft.Office.Interop.Excel.XlAxisGroup.xlSecondary).AxisTitle.Text
                 Catch
                     chartAxes(5) = ""
                 End Try
@@ -663,10 +663,11 @@ L0:
     End Function
 
     Public Sub GetSkipHidden()
-        On Error Resume Next
+        On Error GoTo Failed
         FusionServer = GetFusionServerNoCreate()
         FusionServer.isExcelSkipHidden(skipHidden)
         Exit Sub
+Failed:
         HandleError()
     End Sub
 
@@ -1127,6 +1128,10 @@ LStr:
             If StrComp(Right(mText, 1), " ", vbTextCompare) <> 0 And StrComp(Right(mText, 1), vbLf, vbTextCompare) <> 0 Then
                 NbrOfWordsInString = NbrOfWordsInString + 1
             End If
+            ' A leading separator follows no word, so it is not counted.
+            If StrComp(Left(mText, 1), " ", vbTextCompare) = 0 Or StrComp(Left(mText, 1), vbLf, vbTextCompare) = 0 Then
+                NbrOfWordsInString = NbrOfWordsInString - 1
+            End If
         End If
     End Function
     ''' <summary>
@@ -1328,8 +1333,9 @@ LStr:
         refFormatStr = fusBook.Worksheets("FusionRefSheet").Range("B3").value
 
         ' Matching is case-insensitive and returns "" when the name is absent. Example: "sheet1"
-        ' against "Sheet1/FusionRefSheet1" LF returns "FusionRefSheet1".
-        chkPos = InStr(1, refFormatStr, shName, vbTextCompare)
+        ' against "Sheet1/FusionRefSheet1" LF returns "FusionRefSheet1". Only a whole entry name
+        ' matches, from a line start to its "/", so "Sheet1" never finds "MySheet1/...".
+        chkPos = InStr(1, vbLf & refFormatStr, vbLf & shName & "/", vbTextCompare)
         If chkPos = 0 Then
             GetRefSheet = ""
             Exit Function
@@ -1345,21 +1351,26 @@ LStr:
         Dim stPos As Integer
         refFormatStr = fusBook.Worksheets("FusionRefSheet").Range("B3").Text
 
-        chkPos = InStr(1, refFormatStr, shName, vbTextCompare)
+        ' The entry is matched as in GetRefSheet, and the edited map is written back to B3.
+        chkPos = InStr(1, vbLf & refFormatStr, vbLf & shName & "/", vbTextCompare)
         If chkPos = 0 Then
             If newRefName <> "" Then
                 refFormatStr = refFormatStr & newShName & "/" & newRefName & vbLf
+                fusBook.Worksheets("FusionRefSheet").Range("B3").Value = refFormatStr
             End If
             Exit Sub
         End If
-        ' An entry spans from the sheet name through its closing line feed, inclusive.
+        ' An entry spans from the sheet name through its closing line feed, inclusive. Replace
+        ' returns the text from its start position on, so the entries before it are put back in
+        ' front.
         stPos = InStr(chkPos + 1, refFormatStr, vbLf, vbTextCompare)
 
         If newRefName = "" Then
-            refFormatStr = Replace(refFormatStr, Mid(refFormatStr, chkPos, stPos - chkPos + 1), "", chkPos - 1, 1, vbTextCompare)
+            refFormatStr = Left(refFormatStr, chkPos - 1) & Replace(refFormatStr, Mid(refFormatStr, chkPos, stPos - chkPos + 1), "", chkPos, 1, vbTextCompare)
         Else
-            refFormatStr = Replace(refFormatStr, Mid(refFormatStr, chkPos, stPos - chkPos + 1), newShName & "/" & newRefName & vbLf, chkPos - 1, 1, vbTextCompare)
+            refFormatStr = Left(refFormatStr, chkPos - 1) & Replace(refFormatStr, Mid(refFormatStr, chkPos, stPos - chkPos + 1), newShName & "/" & newRefName & vbLf, chkPos, 1, vbTextCompare)
         End If
+        fusBook.Worksheets("FusionRefSheet").Range("B3").Value = refFormatStr
     End Sub
     Public Sub ClearMappingInfo()
 
