@@ -125,4 +125,67 @@ Public Class RuleTests
         Assert.Empty(Calls("OpenCell"))
     End Sub
 
+    <Fact> Public Sub BatchJobsSkipOrRevealHiddenSheets()
+        XL.Start(False, "set A1 Hello world")
+        Dim hidden As Worksheet = CType(Wb("book.xlsx").Worksheets.Add(After:=Ori()), Worksheet)
+        hidden.Range("A1").Value = "Hidden words"
+        hidden.Visible = XlSheetVisibility.xlSheetHidden
+        Dim sheet As Chart = CType(Wb("book.xlsx").Charts.Add(After:=hidden), Chart)
+        sheet.HasTitle = True
+        sheet.ChartTitle.Text = "Hidden chart"
+        sheet.Visible = XlSheetVisibility.xlSheetHidden
+        Run("save")
+        Fusion.Server.SkipHidden = True
+        Addin.Click("Analyse")
+        Assert.Equal({"ProcessCell(Hello world|0|1)"}, Calls("ProcessCell"))
+        Fusion.Server.SkipHidden = False
+        Fusion.Server.Store("Hidden chart", "Graphique")
+        Addin.Click("Pretranslate")
+        Dim copy As Chart = CType(Wb("book_(Fusion).xlsx").Charts("Chart1"), Chart)
+        Assert.Equal("Graphique", copy.ChartTitle.Text)
+        Assert.Equal(XlSheetVisibility.xlSheetHidden, copy.Visible)
+        Run("activate book.xlsx")
+        Addin.Click("Cleanup")
+        Assert.Equal({"ProcessComplete(1|True|0|)", "ProcessComplete(2|True|0|)", "ProcessComplete(3|True|0|)"}, Calls("ProcessComplete"))
+        Assert.Contains("CleanupCell(""Hidden chart""", Calls("CleanupCell").Last())
+    End Sub
+
+    <Fact> Public Sub ChartWithoutTitleAfterATitledOne()
+        XL.Start(False, "add chart D5 Sales|North", "add chart D15 Plan|South")
+        CType(Ori().ChartObjects(2), ChartObject).Chart.HasTitle = False
+        Run("save")
+        Kit.NextFile = Book
+        Addin.PressShortcut("Alt+P")
+        Addin.Click("Word Count")
+        Assert.Contains("SetCountWord(Words in charts|3|1)", Calls("SetCountWord"))
+        Run("select chart Chart 2")
+        Addin.Click("Open Selection")
+        Assert.StartsWith("OpenCell(""""" & vbLf, Calls("OpenCell").Single())
+    End Sub
+
+    <Fact> Public Sub ClearMappingOfTextBoxAndComment()
+        XL.Start(True, "add textbox D1 Text box words", "add comment B3 A comment here")
+        Dim companion As Worksheet = CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet)
+        For Each name In {"TextBox 1", "Comment 2"}
+            Run("select shape " & name)
+            Addin.Click("Open Selection")
+            Fusion.Server.Translate("Traduit")
+        Next
+        Assert.NotEqual("", Shape(companion, "Comment 2_CommentMapping").Text)
+        For Each name In {"TextBox 1", "Comment 2"}
+            Run("select shape " & name)
+            Addin.Click("Clear Mapping Info")
+        Next
+        Assert.Equal("", Shape(companion, "TextBox 1_TBoxMapping").Text)
+        Assert.Equal("", Shape(companion, "Comment 2_CommentMapping").Text)
+    End Sub
+
+    <Fact> Public Sub CleanupReportsAFailedSave()
+        XL.Start(True, "set A1 Hello world")
+        IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_clean.xlsx"))
+        Run("activate book.xlsx")
+        Addin.Click("Cleanup")
+        Assert.StartsWith("ProcessComplete(3|False|123459|", Calls("ProcessComplete").Single())
+    End Sub
+
 End Class
