@@ -353,8 +353,8 @@ Partial Public Module Main
             If Score = 100 Then targetColor = Server.FusionServer.GetColorOption("ttTargetSegment100Match")
             If Score > 0 And Score < 100 Then targetColor = Server.FusionServer.GetColorOption("ttTargetSegmentFuzzyMatch")
 
-            If sourceColor <> -1 Then bmSource.Range.Font.Color = &HFF000000
-            If targetColor <> -1 Then bmTarget.Range.Font.Color = &HFF000000
+            If sourceColor <> -1 Then bmSource.Range.Font.Color = sourceColor
+            If targetColor <> -1 Then bmTarget.Range.Font.Color = targetColor
 
             sourceColor = Server.FusionServer.GetColorOption("boxSourceSegment")
             If Score = 0 Then targetColor = Server.FusionServer.GetColorOption("boxTargetSegmentNoMatch")
@@ -1426,6 +1426,8 @@ ErrorHandler:
                                 Catch
                                     'This catches the case where two bookmarks have the same name and position.
                                 End Try
+                                ' bkmk is deleted now; the new one already stands in the target.
+                                Continue For
 
                             Else
                                 bkmk.End = Min(bkmk.End + (bkmkTarget.Start - bkmkSource.Start), bkmkTarget.End)
@@ -1475,6 +1477,9 @@ ErrorHandler:
                             newBkmk = CurDocument.Bookmarks.Add(bName, bkmkTarget.Range)
                             newBkmk.Start = Min(pos - (bkmkTarget.Start - bkmkSource.Start), bkmkSource.End)
                             newBkmk.End = newBkmk.Start
+                            ' bkmk is deleted now; the new one already stands in the source.
+                            isDeleteBkmk = False
+                            Continue For
 
                         Else
                             bkmk.Start = Min(bkmk.Start - (bkmkTarget.Start - bkmkSource.Start), bkmkSource.End)

@@ -177,7 +177,7 @@ DelimCheckErrors:
                 St = Right(St, Len(St) - 1)
                 If Left(St, 1) = "1" Then DelimExceptNumber(i) = True Else DelimExceptNumber(i) = False
 
-                St = Right(St, Len(St) - 1)
+                St = Right(St, Len(St) - 2)
                 St = Left(St, Len(St) - 1)
                 St = Replace(St, vbCr, "", , , vbTextCompare)
                 DelimiterExtendChars(i) = St
@@ -883,7 +883,7 @@ EndOfEndPosFiguring:
                                 footNoteRange.Paste()
                             Else
                                 Dim i As Integer
-                                i = footNoteRange.Footnotes.Item(1).Reference.Text
+                                i = ObjectNo
                                 CurApp.Application.StatusBar = "Could not find the proper placement for footnote #" & i & ".  Footnote will be placed at the end of source segment."
                                 tmpRange = SourceClone.Duplicate
                                 tmpRange.Collapse(wdCollapseEnd)

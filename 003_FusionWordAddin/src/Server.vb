@@ -16,11 +16,14 @@ Public Module Server
     Public Function GetFusionServerNoCreate()
         ' check to see if Fusion is running
         On Error Resume Next
+        ' A failed lookup must not leave the server found last time.
+        FusionServer = Nothing
         ' With the path omitted, GetObject only attaches to an instance that is already running.
-        ' When there is none, an error (429, or 5) is raised and swallowed here; FusionServer may
-        ' still hold the object of an earlier call then.
+        ' When there is none, error 429 is raised and swallowed here, and no server is made. Any
+        ' other error means the running instance could not be looked up this way; the path form
+        ' is tried then.
         FusionServer = GetObject(, FusionServerName)
-        If FusionServer Is Nothing Or Err.Number <> 0 Then
+        If FusionServer Is Nothing And Err.Number <> 429 Then
             Err.Clear()
             FusionServer = GetObject("", FusionServerName)
         End If

@@ -57,6 +57,17 @@ Public Class EditTests
         m.PressShortcut("Alt+Del")
         Assert.Equal(7, d.Footnotes(1).Reference.Start)
         Assert.Equal(P1.Insert(7, ChrW(2)) & vbCr, Text(app))
+        ' A target tag with no source tag of its number puts the footnote at the source's end.
+        app.Selection.SetRange(0, 0)
+        m.PressShortcut("Alt+Home")
+        For Each t In {"{1>", "<1}"}
+            Dim tag = d.Bookmarks.Item("otTarget").Range
+            tag.Find.Execute(FindText:=t)
+            tag.Text = t.Replace("1", "2")
+        Next
+        Assert.True(m.PressShortcut("Alt+Del"))
+        Assert.Equal(P1.Insert(23, ChrW(2)) & vbCr, Text(app))
+        Assert.Equal(23, d.Footnotes(1).Reference.Start)
     End Sub
 
     <Fact> Public Sub W11_CopySource_FillsTheTarget()

@@ -37,11 +37,16 @@ Public Class SegmentTests
     <Fact> Public Sub W1_OpenNoGet_PutsTagsAndBookmarks()
         Dim m = StartWord(app, 0, P1, P2)
         Fusion.Server.Store(Cat, "Le chat.")
+        Fusion.Server.Colors("ttSourceSegment") = &H123456
+        Fusion.Server.Colors("ttTargetSegmentNoMatch") = &H654321
         Assert.True(m.PressShortcut("Ctrl+Alt+Home"))
         Assert.StartsWith("{0>" & vbCr & Cat & vbCr & "<}0{>" & vbCr & vbCr & "<0}" & vbCr & " It was", Text(app))
         Assert.Equal(Cat & "|", Opened(app))
         Assert.True(app.ActiveDocument.Bookmarks.Exists("otTU"))
         Assert.Contains("OpenSegment(" & Cat & "|False)", Fusion.Server.Received)
+        ' The profile's text colours go to source and target.
+        Assert.Equal(&H123456, app.ActiveDocument.Bookmarks.Item("otSource").Range.Font.Color)
+        Assert.Equal(&H654321, app.ActiveDocument.Bookmarks.Item("otTarget").Range.Font.Color)
     End Sub
 
     <Fact> Public Sub W2_OpenAndGet_WritesFusionsTranslation()
@@ -110,13 +115,27 @@ Public Class SegmentTests
     End Sub
 
     <Fact> Public Sub Segments_FollowDelimitersAbbreviationsAndExceptions()
-        Dim m = StartWord(app, 0, "Mr. Smith came home. He was tired, e.g. very tired! Done? Yes.", "Number 12 follows. 3.")
-        For i = 1 To 5
+        Dim m = StartWord(app, 0, "Mr. Smith came home. He was tired, e.g. very tired! Done? Yes.", "Number 12 follows. Use v.0 now. 3.")
+        For i = 1 To 6
             m.PressShortcut("Ctrl+Alt+Down")
         Next
         Dim opened = Fusion.Server.Received.Where(Function(c) c.StartsWith("OpenSegment(")).ToList()
         Assert.Equal({"OpenSegment(Mr. Smith came home.|False)", "OpenSegment(He was tired, e.g. very tired!|False)",
-                      "OpenSegment(Done?|False)", "OpenSegment(Yes.|False)", "OpenSegment(Number 12 follows.|False)"}, opened)
+                      "OpenSegment(Done?|False)", "OpenSegment(Yes.|False)", "OpenSegment(Number 12 follows.|False)",
+                      "OpenSegment(Use v.0 now.|False)"}, opened)
+    End Sub
+
+    <Fact> Public Sub FusionNotRunning_IsReportedAndNothingOpens()
+        Dim m = StartWord(app, 0, P1, P2)
+        m.PressShortcut("Ctrl+Alt+Home")
+        m.PressShortcut("Shift+Alt+End")
+        Fusion.Server.Running = False
+        Fusion.Server.Received.Clear()
+        app.Selection.SetRange(0, 0)
+        m.PressShortcut("Ctrl+Alt+Down")
+        Assert.Contains("Fusion can be launched from the Windows Start Menu", Kit.Shown(0))
+        Assert.Empty(Fusion.Server.Received)
+        Assert.False(app.ActiveDocument.Bookmarks.Exists("otTU"))
     End Sub
 
     <Fact> Public Sub DamagedTags_AreReportedAndTheSegmentStaysOpen()
