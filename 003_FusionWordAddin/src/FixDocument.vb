@@ -165,6 +165,7 @@ Public Module FixDocument
                   Main.DoCloseSegmentAndCollapse(True, False)
                 End If
                 anEndSegment.Select()
+                ReleaseObject(anEndSegment)
                 startPosition = CurSelection.Start
                 ' Stepping one character past the match start makes the next search begin after
                 ' this segment. If Start cannot move, the story is exhausted and the loop stops

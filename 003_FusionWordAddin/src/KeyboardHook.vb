@@ -58,7 +58,7 @@ Module KeyboardHook
    End Sub
    '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
    '             Encapsulated Methods .. /.. Delegates ..
-   Function KeyHandler(ByVal lCode As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
+   Function KeyHandler(ByVal lCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
       Dim keyState As Integer = 0
       Try
          ' Negative codes must go straight on to the next hook. HC_NOREMOVE means the message was
@@ -69,6 +69,9 @@ Module KeyboardHook
          Else
             ' Check the Previous State of the Key.. & TransitionState
             If (lParam And FLAG_PREVIOUSSTATE) = 0 And (lParam And FLAG_TRANSITIONSTATE) = 0 Then
+               keyState = CallNextHookEx(HookHandle, lCode, wParam, lParam)
+            Else
+               ' Key releases and auto-repeats go on to the next hook too.
                keyState = CallNextHookEx(HookHandle, lCode, wParam, lParam)
             End If
          End If
@@ -99,7 +102,7 @@ Module KeyboardHook
          isKeyDown = False
       End If
    End Function
-   Friend Delegate Function KeyboardProcDelegate(ByVal nCode As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
+   Friend Delegate Function KeyboardProcDelegate(ByVal nCode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
    Public Sub StartShortcuts()
       SetHook()
    End Sub

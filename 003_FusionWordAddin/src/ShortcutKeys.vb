@@ -40,8 +40,9 @@ Public Module ShortcutKeys
         Next
 
         ' scan through every template, see if any keybindings make a confliciting loop
+        ' CustomizationContext is set back after the scan.
+        Dim SaveContext As Object = CurApp.CustomizationContext
         For Each aTemplate In CurApp.Templates
-            ' After the loop, CustomizationContext is left set to the last template.
             CurApp.CustomizationContext = aTemplate
             For Each aBinding In CurApp.KeyBindings
                 ' check the key bindings for every template
@@ -62,6 +63,7 @@ Public Module ShortcutKeys
             Next
 nextTemplate:
         Next
+        CurApp.CustomizationContext = SaveContext
         ' save the template list to the list
         SaveTemplateList()
     End Sub
@@ -143,6 +145,7 @@ nextTemplate:
             ShortcutKeyCount += 1
         Next
 
+        Dim SaveContext As Object = CurApp.CustomizationContext
         For Each aTemplate In CurApp.Templates
             ' Restored below, so clearing bindings does not leave the template marked as modified.
             Dim SaveState As Boolean = aTemplate.Saved
@@ -163,6 +166,7 @@ nextTemplate:
 nextTemplate:
             aTemplate.Saved = SaveState
         Next
+        CurApp.CustomizationContext = SaveContext
 
     End Sub
 

@@ -40,6 +40,8 @@ Public Module Styles
             TagStyleName = "fusionSegment"
             ExpTagStyleName = "fusionTerm"
         End If
+        TagStyle = TagStyleName
+        ExpTagStyle = ExpTagStyleName
         ' The guarded and for-review names are the same for every TagStyleType.
         TagStyleGuardedName = "fusionSegmentGuarded"
         TagStyleForReviewName = "fusionSegmentForReview"

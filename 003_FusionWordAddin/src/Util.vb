@@ -735,9 +735,9 @@ ohoh:
         Last = Len(aString)
         CleanedStr = ""
         For X = 1 To Last
-            AscCode = Asc(Mid(aString, X, 1))
+            AscCode = AscW(Mid(aString, X, 1))
             If AscCode > 31 Then
-                CleanedStr = CleanedStr & Chr(AscCode)
+                CleanedStr = CleanedStr & ChrW(AscCode)
             End If
         Next X
 
@@ -899,7 +899,7 @@ ErrorHandler:
     End Sub
 
     Public Sub SaveSelection()
-        If SelectionStackCount = 16 Then
+        If SelectionStackCount = 15 Then
             Err.Raise("Selection Stack Error")
         End If
         SelectionStackCount = SelectionStackCount + 1
@@ -1488,14 +1488,14 @@ ErrorHandler:
                 Select Case aStory.StoryType
                     Case Word.WdStoryType.wdFirstPageHeaderStory, Word.WdStoryType.wdFirstPageFooterStory
                         Result = (aSection.PageSetup.DifferentFirstPageHeaderFooter = True) And _
-                                 (Not aSection.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).LinkToPrevious Or aSection.Index = 1) And _
+                                 (Not If(aStory.StoryType = Word.WdStoryType.wdFirstPageHeaderStory, aSection.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage), aSection.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage)).LinkToPrevious Or aSection.Index = 1) And _
                                  PageCount > 0
                     Case Word.WdStoryType.wdEvenPagesHeaderStory, Word.WdStoryType.wdEvenPagesFooterStory
                         Result = (aSection.PageSetup.OddAndEvenPagesHeaderFooter = True) And _
-                                 (Not aSection.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious Or aSection.Index = 1) And _
+                                 (Not If(aStory.StoryType = Word.WdStoryType.wdEvenPagesHeaderStory, aSection.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages), aSection.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages)).LinkToPrevious Or aSection.Index = 1) And _
                                  ((OddStart And PageCount > 1) Or (Not OddStart And (aSection.PageSetup.DifferentFirstPageHeaderFooter = False Or PageCount > 2)))
                     Case Word.WdStoryType.wdPrimaryHeaderStory, Word.WdStoryType.wdPrimaryFooterStory
-                        Result = (Not aSection.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).LinkToPrevious Or aSection.Index = 1) And _
+                        Result = (Not If(aStory.StoryType = Word.WdStoryType.wdPrimaryHeaderStory, aSection.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary), aSection.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary)).LinkToPrevious Or aSection.Index = 1) And _
                                  ((OddStart And (aSection.PageSetup.DifferentFirstPageHeaderFooter = False And PageCount > 0)) Or _
                                   (aSection.PageSetup.OddAndEvenPagesHeaderFooter = False And PageCount > 1) Or _
                                   PageCount > 2 Or _
