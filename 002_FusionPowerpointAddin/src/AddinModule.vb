@@ -359,33 +359,27 @@ Public Class AddinModule
 
     Private Sub adxPowerPointEvents_PresentationClose(ByVal sender As Object, ByVal hostObj As Object) Handles adxPowerPointEvents.PresentationClose
         ' The handler acts only while a source and target pair is set and both references are
-        ' held. The closing presentation is identified through CurApp.ActivePresentation, not
-        ' through hostObj.
+        ' held. The closing presentation is hostObj, whichever presentation is active; the event
+        ' owns that reference, so it is not released here.
         If isSet AndAlso Not sourcePP Is Nothing AndAlso Not targetPP Is Nothing AndAlso Not sender Is Nothing Then
-            Dim activePP As Microsoft.Office.Interop.PowerPoint.Presentation = CurApp.ActivePresentation
-            If Not activePP Is Nothing Then
-                Try
-                    ' CompareMethod.Text makes the match case-insensitive, so "C:\Deck.pptx" and
-                    ' "c:\deck.pptx" count as the same file. Only the first matching branch runs.
-                    ' If source and target share a full name, only sourcePP is released.
-                    If StrComp(activePP.FullName, sourcePP.FullName, CompareMethod.Text) = 0 Then
-                        ' Closing either half clears isSet, so the pair counts as unset even
-                        ' though the other reference is still held.
-                        isSet = False
-                        ' Releasing the wrapper and then setting the field to Nothing keeps later
-                        ' code from calling through a released COM object.
-                        ReleaseObject(sourcePP)
-                        sourcePP = Nothing
-                    ElseIf (StrComp(activePP.FullName, targetPP.FullName, CompareMethod.Text) = 0) Then
-                        isSet = False
-                        ReleaseObject(targetPP)
-                        targetPP = Nothing
-                    End If
-                Finally
-                    ' activePP is a new reference taken in this handler. Releasing it in Finally
-                    ' frees it even when reading FullName throws.
-                    ReleaseObject(activePP)
-                End Try
+            Dim closingPP As Microsoft.Office.Interop.PowerPoint.Presentation = hostObj
+            If Not closingPP Is Nothing Then
+                ' CompareMethod.Text makes the match case-insensitive, so "C:\Deck.pptx" and
+                ' "c:\deck.pptx" count as the same file. Only the first matching branch runs.
+                ' If source and target share a full name, only sourcePP is released.
+                If StrComp(closingPP.FullName, sourcePP.FullName, CompareMethod.Text) = 0 Then
+                    ' Closing either half clears isSet, so the pair counts as unset even
+                    ' though the other reference is still held.
+                    isSet = False
+                    ' Releasing the wrapper and then setting the field to Nothing keeps later
+                    ' code from calling through a released COM object.
+                    ReleaseObject(sourcePP)
+                    sourcePP = Nothing
+                ElseIf (StrComp(closingPP.FullName, targetPP.FullName, CompareMethod.Text) = 0) Then
+                    isSet = False
+                    ReleaseObject(targetPP)
+                    targetPP = Nothing
+                End If
             End If
         End If
     End Sub

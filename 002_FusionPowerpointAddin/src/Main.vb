@@ -651,15 +651,15 @@ findSegment:
             sentenceRng = GetSentence(tableTextRng, curSenIdx)
 
             ' Steps forward until a sentence passes isSegmentValid. After the last sentence the
-            ' caret goes to the end of the text and the search restarts at findSegment, where the
-            ' sentence index now exceeds the count.
+            ' caret goes past the end of the text and the search restarts at findSegment, which
+            ' then moves on past this text.
             Do Until isSegmentValid(sentenceRng.Text)
                 If curSenIdx < nbrSentences Then
                     curSenIdx = curSenIdx + 1
                     sentenceRng = GetSentence(tableTextRng, curSenIdx)
                     tableTextRng.Characters(sentenceRng.Start, 0).Select()
                 Else
-                    tableTextRng.Characters(tableTextRng.Length, 0).Select()
+                    tableTextRng.Characters(tableTextRng.Length + 1, 0).Select()
                     GoTo findSegment
                 End If
             Loop
@@ -1128,8 +1128,8 @@ returnGetShapeType:
                                 ' Show the rest normally and stop search
                                 sourcePP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNotesPage
                                 targetPP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNotesPage
-                                sourcePP.Windows(1).View.GotoSlide(slIdx)
-                                targetPP.Windows(1).View.GotoSlide(slIdx)
+                                sourcePP.Windows(1).View.GotoSlide(slIdx - 1)
+                                targetPP.Windows(1).View.GotoSlide(slIdx - 1)
                                 Call SetNotes()
                                 GoTo returnUnknown
                             Else
@@ -1230,7 +1230,7 @@ returnUnknown:
                 Try
                     ' Nothing was resolved from text, so the selected shape is used, or else the
                     ' slide's first shape.
-                    If curSel.HasChildShapeRange AndAlso (curSel.ShapeRange.Count <> 0) Then
+                    If curSel.Type = PowerPoint.PpSelectionType.ppSelectionShapes AndAlso (curSel.ShapeRange.Count <> 0) Then
                         curShapeRng = curSel.ShapeRange(1)
                         If curShapeRng.Type = MsoShapeType.msoGroup Then curShapeRng = curShapeRng.GroupItems(1)
                     Else
@@ -1820,8 +1820,10 @@ returnGetPrevValidTableShape:
             Exit Sub
         End If
 
-        ' If the source text in the Shape does not comform with the values recorded, we fix it
-        If StrComp(Trim(sourceTextRng.Text), Trim(tempTextRng.Text), CompareMethod.Text) <> 0 Then
+        ' If the source text in the Shape does not comform with the values recorded, we fix it.
+        ' An earlier group than the shape's last is fixed below, where its new sentence count is
+        ' taken, so it is not pasted twice.
+        If lastSenSource >= endSenSource And StrComp(Trim(sourceTextRng.Text), Trim(tempTextRng.Text), CompareMethod.Text) <> 0 Then
             ' The source text inside the segment no longer matches the recorded sentences in the
             ' source presentation. It is pasted over them there, and the range is read again.
             sourceTextRng.Copy()

@@ -519,8 +519,8 @@ exitPos:
             'could be number, but treat as ordinal number, like 1. in "1.Hi"
             If OrdinalNumbers Then
                 ' With ExceptRange off, any number before the delimiter counts as ordinal. With it
-                ' on, only numbers from StartRange to EndRange do: with 1 to 10, "3." does not end
-                ' a sentence and "25." does.
+                ' on, numbers from StartRange to EndRange are excepted and may end the sentence: with
+                ' 1 to 10, "3." can end a sentence and "25." does not.
                 If IsNumeric(spRng.Text) Then
                     If ExceptRange Then
                         testNbr = CLng(spRng.Text)
@@ -535,7 +535,7 @@ exitPos:
         End If
 
         'test4 check next word should not first word after sen dot
-        nextWord = GetNextNonSpaceChar(delRng.Characters(1, delRng.Length))
+        nextWord = GetNextNonSpaceChar(delRng.Characters(2, delRng.Length - 1))
         If Not nextWord Is Nothing Then
             If DelimExceptUpper(delIdx) And Char.IsUpper(nextWord) Then
                 Exit Function
@@ -803,15 +803,18 @@ BadMapping:
                 sNbrstr = "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & groupIsTranslated & ">"
                 tNbrStr = "<" & sStart & "," & sEnd + sGroupDiff & "," & tStart & "," & tEnd + tGroupDiff & "," & isTranslated & ">"
                 tempStr = Replace(tempStr, sNbrstr, tNbrStr, 1, 1, CompareMethod.Text)
+                pos = InStr(1, tempStr, tNbrStr, CompareMethod.Text) + Len(tNbrStr)
 
                 'shift the following groups by the same difference
                 Do While GetGroupsFromMap(temp2Str, i, sStart, sEnd, tStart, tEnd, groupIsTranslated)
                     ' i already points past the resized group, so only the groups after it are
                     ' shifted: by sGroupDiff on the source side and by tGroupDiff on the target
-                    ' side.
+                    ' side. Each is replaced from pos, just past the group shifted before it, so a
+                    ' shifted group is never matched again.
                     sNbrstr = "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & groupIsTranslated & ">"
                     tNbrStr = "<" & sStart + sGroupDiff & "," & sEnd + sGroupDiff & "," & tStart + tGroupDiff & "," & tEnd + tGroupDiff & "," & groupIsTranslated & ">"
-                    tempStr = Replace(tempStr, sNbrstr, tNbrStr, 1, 1, CompareMethod.Text)
+                    tempStr = Left(tempStr, pos - 1) & Replace(tempStr, sNbrstr, tNbrStr, pos, 1, CompareMethod.Text)
+                    pos = InStr(pos, tempStr, tNbrStr, CompareMethod.Text) + Len(tNbrStr)
                 Loop
                 ' i = -1 means GetGroupsFromMap stopped on a malformed group rather than at the
                 ' end of the list, and the tag is then not written.

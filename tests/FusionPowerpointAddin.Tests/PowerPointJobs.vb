@@ -76,6 +76,16 @@ Public Class PowerPointJobs
         Assert.Equal({"OpenSegmentPP(Hello world.|True)"}, Opened())
     End Sub
 
+    <Fact> Public Sub P02_OpenAndGet_StartsAtTheSelectedShape()
+        Host("slide", "1")
+        Host("addbox", "Second box.")
+        Host("save")
+        OpenPair()
+        Host("select", "2")
+        Key("Alt+Home")
+        Assert.Equal({"OpenSegmentPP(Second box.|True)"}, Opened())
+    End Sub
+
     <Fact> Public Sub P03_OpenNoGet_LeavesTheTargetEmpty()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         OpenPair()
@@ -91,6 +101,15 @@ Public Class PowerPointJobs
         Key("Alt+Down")
         Assert.Equal("Un. {0>This is a test.<}0{> <0}", Box())
         Assert.Equal("Un.", Fusion.Server.Memory("Hello world."))
+    End Sub
+
+    <Fact> Public Sub P04_NextSegment_PassesOverAnInvalidLastSentence()
+        Pres("deck.pptx").Slides(1).Shapes(1).TextFrame.TextRange.Text = "Hello world. 2024"
+        Host("save")
+        OpenPair()
+        Key("Alt+Home")
+        Key("Alt+Down")
+        Assert.Equal({"OpenSegmentPP(Hello world.|True)", "OpenSegmentPP(Speaker notes here.|True)"}, Opened())
     End Sub
 
     <Fact> Public Sub P05_PreviousSegment_ClosesAndReopensThePrevious()
@@ -112,6 +131,19 @@ Public Class PowerPointJobs
         Assert.Equal("Salut. This is a test.", Box())
         Assert.Contains("CloseSegment(Hello world.|Salut.|deck.pptx|False)", Fusion.Server.Received)
         Assert.Equal("", Pres().Tags("{FusionTagCurrentSlide}"))
+    End Sub
+
+    <Fact> Public Sub P06_CloseAndSave_ASentenceAddedToTheSource()
+        Pres("deck.pptx").Slides(1).Shapes(1).TextFrame.TextRange.Text = "One here. Two here. Three here."
+        Host("save")
+        OpenPair()
+        Key("Alt+Home")
+        Host("select", "1 4 9")
+        Host("type", "One here. Extra here.")
+        Fusion.Server.CloseOpenSegmentPP("Un ici. Extra ici.")
+        Key("Alt+End")
+        Assert.Equal("One here. Extra here. Two here. Three here.", Box("deck.pptx"))
+        Assert.Equal("{(SlideShape_1,4,4,[<1,2,1,2,100><3,3,3,3,-1><4,4,4,4,-1>])}", Pres().Slides(1).Tags("{FusionTagSlideMappingInfo}"))
     End Sub
 
     <Fact> Public Sub P07_CloseNoSave_SendsNothing()
@@ -307,15 +339,24 @@ Public Class PowerPointJobs
         Assert.Empty(Opened())
     End Sub
 
-    <Fact> Public Sub Segmentation_AbbreviationsOrdinalsAndExtendCharacters()
-        Pres("deck.pptx").Slides(1).Shapes(1).TextFrame.TextRange.Text = "Mr. Smith met Dr. Who, e.g. at home. See item 1. Done! Really? ""Yes."" Then 3.5 percent."
+    <Fact> Public Sub P26_ClosingTheSourceWhileAnotherIsActiveDropsThePair()
+        OpenPair()
+        Host("new", IO.Path.Combine(dir, "other.pptx"))
+        Pres("deck.pptx").Close()
+        Key("Alt+Home")
+        Assert.StartsWith("The target presentation has been closed.", Kit.Shown.Single())
+        Assert.Empty(Opened())
+    End Sub
+
+    <Fact> Public Sub Segmentation_AbbreviationsOrdinalsExtendCharactersAndExceptLower()
+        Pres("deck.pptx").Slides(1).Shapes(1).TextFrame.TextRange.Text = "Mr. Smith met Dr. Who, e.g. at home. See item 1. Done! Really? ""Yes."" Then 3.5 percent. Call me approx. at noon."
         Host("save")
         OpenPair()
         Key("Alt+Home")
-        For i As Integer = 1 To 4
+        For i As Integer = 1 To 5
             Key("Alt+Down")
         Next
-        Assert.Equal({"Mr. Smith met Dr. Who, e.g. at home.", "See item 1. Done!", "Really?", """Yes.""", "Then 3.5 percent."},
+        Assert.Equal({"Mr. Smith met Dr. Who, e.g. at home.", "See item 1. Done!", "Really?", """Yes.""", "Then 3.5 percent.", "Call me approx. at noon."},
                      Opened().Select(Function(c) c.Substring(14, c.Length - 20)))
     End Sub
 
