@@ -52,10 +52,10 @@ Module Import
             ReleaseObject(presentationList)
         End Try
 
-        ' The target file is overwritten and written as UTF-16 (Encoding.Unicode). The writer is
-        ' created outside the Try, so a failure here also reaches the caller.
-        runningSlideText = New StreamWriter(targetFileName, False, Encoding.Unicode)
+        ' The target file is overwritten and written as UTF-16 (Encoding.Unicode). A writer that
+        ' cannot be created fails the export like any other error below.
         Try
+            runningSlideText = New StreamWriter(targetFileName, False, Encoding.Unicode)
             For Each oSlide In sourcePP.Slides
                 For i = 1 To oSlide.Shapes.Count
                     ' The text frame test comes first, so a shape with its own text frame is never
@@ -196,7 +196,7 @@ Module Import
             If closeFlag Then sourcePP.Close()
             canRead = False
         Finally
-            runningSlideText.Close()
+            If Not runningSlideText Is Nothing Then runningSlideText.Close()
             ' The wrapper is released on both the success and failure paths, after any Close
             ' above.
             ReleaseObject(sourcePP)

@@ -234,7 +234,7 @@ Module Tools
                                             Dim mrng = sourcePP.Slides(si).NotesPage(1).Shapes(nshprange).Table.Cell(row, column).Shape.TextFrame.TextRange
                                             Dim prng = t.Cell(row, column).Shape.TextFrame.TextRange
                                             Dim shp = t.Cell(row, column).Shape
-                                            If Asc(CurApp.Version) >= 12 Then
+                                            If Val(CurApp.Version) >= 12 Then
                                                 targetPP.Tags.Add("{FusionTagCurrentRow}", row)
                                                 targetPP.Tags.Add("{FusionTagCurrentColumn}", column)
                                                 ProcessTable = nsh.Shapes(nshprange).Tags("{FusionTagShapeID}")
@@ -915,7 +915,7 @@ CleanupDone:
 
             ' Nothing is saved when reading failed.
             If Not errorReading Then
-                GetFileExtension(ext)
+                ext = GetFileExtension(saveAsFileName)
                 Dim localTPP As PowerPoint.Presentation = CurApp.Presentations(targetPPTX)
                 Try
                     If Val(CurApp.Version) >= 12.0 Then

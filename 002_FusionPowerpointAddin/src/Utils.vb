@@ -456,17 +456,17 @@ L0:
         If Segment.GetSegmentRanges(oStart, oTrans, oFin, textPart, textPart2) Then
             MsgBox(msgNoProblemFound, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Else
-            ' Find returns an empty range when the marker is absent, and that empty range is
-            ' treated as not found.
+            ' Find returns Nothing, or from version 12 an empty range, when the marker is absent,
+            ' and both are treated as not found.
             oStart = oSh.TextFrame.TextRange.Find("{0>")
-            If oStart.Text = "" Then oStart = Nothing
+            If oStart Is Nothing OrElse oStart.Text = "" Then oStart = Nothing
             ' The translation marker embeds the stored score, so it only matches a marker written
             ' with the same score tag.
             findStr = "<}" & targetPP.Tags("{FusionTagTransScore}") & "{>"
             oTrans = oSh.TextFrame.TextRange.Find(findStr, 1)
-            If oTrans.Text = "" Then oTrans = Nothing
+            If oTrans Is Nothing OrElse oTrans.Text = "" Then oTrans = Nothing
             oFin = oSh.TextFrame.TextRange.Find("<0}")
-            If oFin.Text = "" Then oFin = Nothing
+            If oFin Is Nothing OrElse oFin.Text = "" Then oFin = Nothing
 
             If Not (oStart Is Nothing) And Not (oTrans Is Nothing) Then
                 textPart = oSh.TextFrame.TextRange.Characters(oStart.Start + Len("{0>") - 1, oTrans.Start - (oStart.Start + Len("{0>")))
@@ -760,9 +760,9 @@ Finished:
         LastCharsDoubleReturns = False
         If textRng.Length < 2 Then Exit Function
         ' Character code 13 is a paragraph return and 11 is a line break. This checks the
-        ' characters at positions Length-1 and Length-2.
-        If Asc(textRng.Characters(textRng.Length - 1, 1).Text) = 13 Or Asc(textRng.Characters(textRng.Length - 1, 1).Text) = 11 Then
-            If Asc(textRng.Characters(textRng.Length - 2, 1).Text) = 13 Or Asc(textRng.Characters(textRng.Length - 2, 1).Text) = 11 Then
+        ' characters at positions Length and Length-1, the last two.
+        If Asc(textRng.Characters(textRng.Length, 1).Text) = 13 Or Asc(textRng.Characters(textRng.Length, 1).Text) = 11 Then
+            If Asc(textRng.Characters(textRng.Length - 1, 1).Text) = 13 Or Asc(textRng.Characters(textRng.Length - 1, 1).Text) = 11 Then
                 Return True
             End If
         End If
