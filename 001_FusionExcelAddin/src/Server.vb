@@ -10,10 +10,10 @@ Public Module Server
         On Error Resume Next
         ' A failed lookup must not leave the server found last time.
         FusionServer = Nothing
-        ' Errors are suppressed. A failed lookup of the running server leaves an error number
-        ' (429 or another) and falls back to a new instance, so callers must test the result.
+        ' Errors are suppressed, so callers must test the result. Error 429 means no instance is
+        ' running, so none is made; after any other error the running server is looked up by path.
         FusionServer = GetObject(vbNullString, FusionServerName)
-        If FusionServer Is Nothing Or Err.Number <> 0 Then
+        If FusionServer Is Nothing And Err.Number <> 429 Then
             Err.Clear()
             FusionServer = GetObject("", FusionServerName)
         End If

@@ -5,10 +5,12 @@ Module Server
     Public Function GetFusionServerNoCreate() As Object
         ' Errors are swallowed, so callers must check the result for Nothing.
         On Error Resume Next
+        ' A failed lookup must not leave the server found last time.
+        FusionServer = Nothing
         FusionServer = GetObject(, FusionServerName)
-        ' Error 429 means no running instance could be attached, so a second lookup is tried
-        ' before giving up.
-        If FusionServer Is Nothing Or Err.Number = 429 Then
+        ' Error 429 means no instance is running, so none is made. Any other error means the
+        ' running instance could not be looked up this way, so a second lookup is tried.
+        If FusionServer Is Nothing And Err.Number <> 429 Then
             Err.Clear()
             FusionServer = GetObject("", FusionServerName)
             ' ignore any errors

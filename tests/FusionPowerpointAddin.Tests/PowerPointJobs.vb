@@ -416,8 +416,6 @@ Public Class PowerPointJobs
         Key("Alt+Home")
         Assert.StartsWith("The target presentation has been closed.", Kit.Shown.Last())
         Fusion.Server.Running = False
-        ' As in a fresh PowerPoint session, the add-in holds no server from earlier tests.
-        GetType(FusionPowerpointAddin.AddinModule).Assembly.GetType("FusionPowerpointAddin.Server").GetField("FusionServer").SetValue(Nothing, Nothing)
         Kit.NextFile = deck
         Key("Alt+P")
         Assert.StartsWith("Fusion is not runnning!", Kit.Shown.Last())
@@ -429,6 +427,10 @@ Public Class PowerPointJobs
         Key("Alt+Home")
         Key("Alt+Home")
         Assert.Equal("A segment is already open! Please close the segment first.", Kit.Shown.Last())
+        Key("Shift+Alt+End")
+        Fusion.Server.Running = False
+        Key("Alt+Home")
+        Assert.StartsWith("Fusion is not runnning!", Kit.Shown.Last())
         Assert.Single(Opened())
     End Sub
 
