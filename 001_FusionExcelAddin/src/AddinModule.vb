@@ -726,11 +726,7 @@ Public Class AddinModule
             End If
 
         Catch
-        Finally
-            ' The closing workbook reference is released even when the comparison throws.
-            If wb IsNot Nothing Then
-                ReleaseObject(wb)
-            End If
+            ' The closing workbook is the event's own reference, so it is not released here.
         End Try
     End Sub
     ''' <summary>
