@@ -565,12 +565,7 @@ Public Module Tools
 
                 ' The first visible sheet is activated. The reference sheet added above is very
                 ' hidden and cannot be.
-                For iSheetNum As Integer = 1 To oriBook.Sheets.Count
-                    If oriBook.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
-                        oriBook.Sheets(iSheetNum).Activate()
-                        Exit For
-                    End If
-                Next
+                ActivateFirstVisibleSheet(oriBook)
 
                 Server.FusionServer.ProcessComplete(1, True, 0, "")
 
@@ -844,18 +839,8 @@ Public Module Tools
 
                 ' The first visible sheet of each book is activated. The reference sheets are very
                 ' hidden and cannot be.
-                For iSheetNum As Integer = 1 To oriBook.Sheets.Count
-                    If oriBook.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
-                        oriBook.Sheets(iSheetNum).Activate()
-                        Exit For
-                    End If
-                Next
-                For iSheetNum As Integer = 1 To fusBook.Sheets.Count
-                    If fusBook.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
-                        fusBook.Sheets(iSheetNum).Activate()
-                        Exit For
-                    End If
-                Next
+                ActivateFirstVisibleSheet(oriBook)
+                ActivateFirstVisibleSheet(fusBook)
 
                 ' Reference sheets are removed here; success is reported once the book is saved
                 ' below.
@@ -983,4 +968,13 @@ Public Module Tools
         Server.FusionServer.GetExcelCleanUpOptions(oriFileName, SaveAsFileName)
     End Sub
 
+    ''' <summary>Activates the book's first visible sheet; hidden sheets cannot be activated.</summary>
+    Private Sub ActivateFirstVisibleSheet(ByVal book As Object)
+        For iSheetNum As Integer = 1 To book.Sheets.Count
+            If book.Sheets(iSheetNum).Visible = XlSheetVisibility.xlSheetVisible Then
+                book.Sheets(iSheetNum).Activate()
+                Exit For
+            End If
+        Next
+    End Sub
 End Module
