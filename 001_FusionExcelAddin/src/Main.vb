@@ -403,6 +403,8 @@ Err2:
             DisplayBookPair(True)
         Catch ex As Exception
             MsgBox(ex.Message)
+            ' No pair was made, so isSet tells the callers so.
+            docsSet = False
         Finally
             ReleaseObject(tbook)
         End Try

@@ -77,6 +77,8 @@ Public Module Tools
 
             Try
                 OpenBookFusion(oriFileName)
+                ' Without the pair the run ends here; it does not go on with another pair.
+                If Not isSet() Then Throw New Exception("Cannot open the translated copy of " & oriFileName)
                 DisplayBookPair(False)
                 isCancel = False
                 GetSkipHidden()
@@ -331,15 +333,16 @@ Public Module Tools
                 ' If this routine opened the book, the original is closed unsaved and the fusion
                 ' book is saved and closed. Otherwise both stay open and only the fusion book is
                 ' saved.
+                ' A copy that could not be opened is neither saved nor closed.
                 If bNewlyOpened Then
                     oriBook.Close(False)
-                    Dim fusBookfromOri As Workbook = GetWorkbook(fusBook.FullName)
+                    Dim fusBookfromOri As Workbook = If(isSet(), GetWorkbook(fusBook.FullName), Nothing)
                     Try
-                        fusBookfromOri.Close(True)
+                        If Not fusBookfromOri Is Nothing Then fusBookfromOri.Close(True)
                     Finally
                         If Not fusBookfromOri Is Nothing Then ReleaseObject(fusBookfromOri)
                     End Try
-                Else
+                ElseIf isSet() Then
                     ' Save changed char counts, new img count etc
                     fusBook.Save()
                 End If
@@ -631,6 +634,10 @@ Public Module Tools
         End If
 
         OpenBookFusion(oriFileName)
+        If Not isSet() Then
+            Server.FusionServer.ProcessComplete(3, False, 123459, "Cannot open the translated copy of " & oriFileName)
+            Return
+        End If
         DisplayBookPair(False)
 
         isCancel = False

@@ -318,6 +318,22 @@ Public Class JobTests
         Assert.Equal({"PreTranslateXL(" & other & ")"}, Calls("PreTranslateXL"))
     End Sub
 
+    <Fact> Public Sub X12_PretranslateAndCleanupEndWhenTheCopyCannotBeMade()
+        StartPair()
+        Fusion.Server.Store("Hello world", "Bonjour le monde")
+        Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")
+        IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other_(Fusion).xlsx"))
+        Run("new " & other)
+        Run("set A1 Other text")
+        Run("save")
+        Assert.True(Addin.Click("Pretranslate"))
+        Assert.True(Addin.Click("Cleanup"))
+        Assert.Equal("Hello world", Text(Fus(), "A1"))
+        Assert.False(IO.File.Exists(IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other_clean.xlsx")))
+        Assert.Equal({"ProcessComplete(2|False|123453|Cannot open the translated copy of " & other & ")",
+                      "ProcessComplete(3|False|123459|Cannot open the translated copy of " & other & ")"}, Calls("ProcessComplete"))
+    End Sub
+
     <Fact> Public Sub X19_SaveAsTextOfAnotherBookKeepsThePair()
         StartPair()
         Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")

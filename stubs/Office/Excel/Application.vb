@@ -268,13 +268,14 @@ Public Class Workbook
         Storage.Save(Me, FilePath)
     End Sub
 
-    ''' <summary>Writes the book to that file, which becomes its name.</summary>
+    ''' <summary>Writes the book to that file, which becomes its name once written.</summary>
     Public Sub SaveAs(ByVal Filename As Object, Optional ByVal FileFormat As Object = Nothing,
                       Optional ByVal Password As Object = Nothing, Optional ByVal WriteResPassword As Object = Nothing,
                       Optional ByVal ReadOnlyRecommended As Object = Nothing, Optional ByVal CreateBackup As Object = Nothing,
                       Optional ByVal AccessMode As XlSaveAsAccessMode = XlSaveAsAccessMode.xlNoChange)
-        FilePath = IO.Path.GetFullPath(CStr(Filename))
-        Save()
+        Dim full As String = IO.Path.GetFullPath(CStr(Filename))
+        Storage.Save(Me, full)
+        FilePath = full
     End Sub
 
     ''' <summary>Writes a copy to that file; the open book keeps its name.</summary>
