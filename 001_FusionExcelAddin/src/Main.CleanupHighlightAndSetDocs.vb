@@ -148,9 +148,9 @@ Partial Module Main
         Try
             ' Only openType 2 and 3 find a box. Any other value leaves curTBox empty, and nothing
             ' is colored.
-            If openType = 2 Then
+            If openType = TBoxType Then
                 curTBox = CType(CurSheet.DrawingObjects(tBoxName), Excel.TextBox)
-            ElseIf openType = 3 Then
+            ElseIf openType = TCommentType Then
                 curTBox = CType(CurSheet.Shapes.Item(tBoxName).DrawingObject, Excel.TextBox)
             End If
             If curTBox Is Nothing Then
@@ -159,9 +159,9 @@ Partial Module Main
             curTBox.Interior.ColorIndex = 40
             fusBook.Sheets(sheetName).Activate()
             Util.CurSheet = CType(fusBook.ActiveSheet, Worksheet)
-            If openType = 2 Then
+            If openType = TBoxType Then
                 curTBox = CType(CurSheet.DrawingObjects(tBoxName), Excel.TextBox)
-            ElseIf openType = 3 Then
+            ElseIf openType = TCommentType Then
                 curTBox = CType(CurSheet.Shapes.Item(tBoxName).DrawingObject, Excel.TextBox)
             End If
             curTBox.Interior.ColorIndex = 40
@@ -293,18 +293,18 @@ Partial Module Main
     ''' fusBook set and its reference sheet present.
     ''' </summary>
     Public Sub SetCell()
-        openType = 0
-        fusBook.Sheets(FusionRefSheet).Range("C2").value = 0
+        openType = CellType
+        fusBook.Sheets(FusionRefSheet).Range("C2").value = CellType
     End Sub
 
     Public Sub SetChart()
-        openType = 1
-        fusBook.Sheets(FusionRefSheet).Range("C2").value = 1
+        openType = ChartType
+        fusBook.Sheets(FusionRefSheet).Range("C2").value = ChartType
     End Sub
 
     Public Sub SetTBox()
-        openType = 2
-        fusBook.Sheets(FusionRefSheet).Range("C2").value = 2
+        openType = TBoxType
+        fusBook.Sheets(FusionRefSheet).Range("C2").value = TBoxType
     End Sub
 
 End Module

@@ -63,9 +63,9 @@ Partial Public Module Main
             fusBook.Activate()
             ' The open type read from C2 picks the target: 2 is a text box and 3 is a comment. Any
             ' other value exits, but the Finally below still closes the editor.
-            If openType = 2 Then
+            If openType = TBoxType Then
                 tBox = Shts.Shapes.Item(tBoxName).DrawingObject
-            ElseIf openType = 3 Then
+            ElseIf openType = TCommentType Then
                 ' Before version 12 a comment is reached as the shape's text box. From 12 on it is
                 ' found in Comments by shape name.
                 If Val(CurApp.Version) < 12 Then
@@ -433,9 +433,9 @@ Partial Public Module Main
                     tBox.Characters(k, 254).Text = Mid(fullName, k, 254)
                 Next
             Else
-                If openType = 2 Then
+                If openType = TBoxType Then
                     tBox.Text = fullName
-                ElseIf openType = 3 Then
+                ElseIf openType = TCommentType Then
                     For k = 1 To Len(fullName) Step 254
                         ' The comment is built piece by piece, each piece placed at its start
                         ' position k.

@@ -27,7 +27,7 @@ Partial Module Main
         theStr = Util.GetRefSheet(sheetName)
 
         Select Case openType
-            Case 1
+            Case ChartType
                 ' An empty address means the chart sheet itself. Otherwise the text is in a
                 ' mapping shape.
                 If address <> "" Then
@@ -49,10 +49,10 @@ Partial Module Main
 
                     returnStr = theChart.ChartTitle.Text
                 End If
-            Case 0
+            Case CellType
                 ' Text gives the displayed, formatted text rather than the raw value.
                 returnStr = fusBook.Sheets(theStr).Range(address).Text
-            Case 2
+            Case TBoxType
                 theShape = fusBook.Sheets(theStr).Shapes(address + TBoxMapping)
                 If Not theShape Is Nothing Then
                     ' Characters().Text can cut long text short, so it is read 250 characters at a
@@ -64,7 +64,7 @@ Partial Module Main
                 Else
                     returnStr = ""
                 End If
-            Case 3
+            Case TCommentType
                 theShape = fusBook.Sheets(theStr).Shapes(address + CommentMapping)
                 If Not theShape Is Nothing Then
                     For k = 1 To theShape.TextFrame.Characters().Count Step 250
@@ -95,7 +95,7 @@ Partial Module Main
         theStr = Util.GetRefSheet(sheetName)
 
         Select Case openType
-            Case 1
+            Case ChartType
                 If address <> "" Then
                     theShape = fusBook.Sheets(theStr).Shapes(address + ChartMapping)
                     theShape.TextFrame.Characters().Text = ""
@@ -109,12 +109,12 @@ Partial Module Main
                     theChart.ChartTitle.Text = ""
                 End If
 
-            Case 0
+            Case CellType
                 fusBook.Sheets(theStr).Range(address).value = ""
-            Case 2
+            Case TBoxType
                 theShape = fusBook.Sheets(theStr).Shapes(address + TBoxMapping)
                 theShape.TextFrame.Characters().Text = ""
-            Case 3
+            Case TCommentType
                 theShape = fusBook.Sheets(theStr).Shapes(address + CommentMapping)
                 theShape.TextFrame.Characters().Text = ""
         End Select

@@ -106,7 +106,7 @@ Try
 
         ' openCtl is 2 for pre-translation, 1 for analysis and 0 for an interactive open.
         If PreTranslateRunning Then
-            openCtl = 2
+            openCtl = PreTrWB
             ' The tool call is tried up to 4 times, with a 100 ms pause between tries. The fourth
             ' failure is rethrown to the caller.
             Do While trying
@@ -123,7 +123,7 @@ Try
                 End Try
             Loop
         ElseIf AnalyseRunning = True Then
-            openCtl = 1
+            openCtl = AnalyWB
             Do While trying
                 Try
                     FusionServer.ProcessCell(cellText, Translation, mappingStr, openType, openCtl, GetActiveWindow(), cur, tot, LCID, isCancel)
@@ -138,7 +138,7 @@ Try
                 End Try
             Loop
         Else
-            openCtl = 0
+            openCtl = ManTran
             Do While trying
                 Try
                     FusionServer.OpenCell(cellText, transText, mappingStr, oriBook.Name, openType, openCtl, True, GetActiveWindow())

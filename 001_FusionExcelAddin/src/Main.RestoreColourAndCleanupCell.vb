@@ -19,7 +19,7 @@ Partial Public Module Main
         GetCurSheet()
         Try
             Select Case openType
-                Case 0 'cell
+                Case CellType 'cell
                     If address <> "" Then
                         If color < 0 Then
                             'clear the colour on the original sheet and the fusion sheet
@@ -32,7 +32,7 @@ Partial Public Module Main
                     Else
                         ShowInStatusBar("No cell is currently open. Cannot Restore Source!")
                     End If
-                Case 1 'chart
+                Case ChartType 'chart
                     ' A non-empty address names an embedded ChartObject; an empty one means a
                     ' chart sheet named by sheetName.
                     If address <> "" Then
@@ -62,7 +62,7 @@ Partial Public Module Main
                             ShowInStatusBar("No chart is currently open. Cannot Restore Source!")
                         End If
                     End If
-                Case 2, 3 'textbox
+                Case TBoxType, TCommentType 'textbox
                     If address <> "" Then
                         ori_txtbx = oriBook.Sheets(sheetName).Shapes(address).DrawingObject
                         ori_txt_box = fusBook.Sheets(sheetName).Shapes(address).DrawingObject

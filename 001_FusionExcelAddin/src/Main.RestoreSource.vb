@@ -57,12 +57,12 @@ Partial Public Module Main
 		Util.CurApp.ScreenUpdating = False
 
 		Try
-			If (address <> "") Or (openType = 1) And (sheetName <> "") Then
+			If (address <> "") Or (openType = ChartType) And (sheetName <> "") Then
 				'activate the workbook containing the current Fusion reference.
 				oriBook.Activate()
 
 				'activate the worksheet or chart containing the Fusion reference.
-				If ((openType = 1) And (address = "")) Then
+				If ((openType = ChartType) And (address = "")) Then
 					'chart selection
 					OrigChart = CType(oriBook.Charts(sheetName), Chart)
 					FusionChart = CType(fusBook.Charts(sheetName), Chart)
@@ -79,7 +79,7 @@ Partial Public Module Main
 
 				oriBook.Activate() 'moves mouse to point to oriBook while pressing buttons in backgroundColourCheck
 				Select Case openType
-					Case (0)
+					Case CellType
 						'COPY THE RANGE/CELL TO GRAPHICS AREA IN EXCEL GRAPH
 						'open type is range
 						rangeFirst = CStr(chartSheetF.Range("G1").Value)
@@ -140,7 +140,7 @@ Partial Public Module Main
 							End Try
 						End With
 
-					Case (1)
+					Case ChartType
 						'open type is chart
 						If (workSheetO IsNot Nothing) AndAlso (workSheetO.ChartObjects.count > 0) Then
 							OrigChart = CType(workSheetO.ChartObjects(address).Chart, Chart)
@@ -277,7 +277,7 @@ Partial Public Module Main
 							ReleaseObject(FusionChart)
 						End Try
 
-					Case (2)
+					Case TBoxType
 						'open type is text box
 						tbxO = CType(workSheetO.Shapes.Item(address).DrawingObject, TextBox)
 						tbxF = CType(workSheetF.Shapes.Item(address).DrawingObject, TextBox)
@@ -308,7 +308,7 @@ Partial Public Module Main
 							ReleaseObject(tbxF)
 						End Try
 
-					Case (3)
+					Case TCommentType
 						'open type is cell comment
 						Dim txtLenO As Integer
 						For Each comO In workSheetO.Comments

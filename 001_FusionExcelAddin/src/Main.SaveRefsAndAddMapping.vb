@@ -24,8 +24,8 @@ Partial Public Module Main
     Public Sub SetComment()
         ' Also stored in C2, because AddExpSegs and AddMappingInfo read openType back from the
         ' sheet rather than from this variable.
-        openType = 3
-        fusBook.Sheets(FusionRefSheet).Range("C2").value = 3
+        openType = TCommentType
+        fusBook.Sheets(FusionRefSheet).Range("C2").value = TCommentType
     End Sub
 
     Public Function DataType(ByVal cellAddr As Excel.Range)
@@ -164,7 +164,7 @@ Partial Public Module Main
         openType = fusBook.Sheets(FusionRefSheet).Range("C2").value
         Dim shtName As String = GetRefSheet(sheetName)
         Select Case openType
-            Case 1 'chart
+            Case ChartType 'chart
                 If address <> "" Then
                     'this is a special text box
                     Dim txtBox As Excel.Shape
@@ -191,10 +191,10 @@ Partial Public Module Main
 
                     myChart.ChartTitle.Text = mapStr
                 End If
-            Case 0 'cell
+            Case CellType 'cell
                 fusBook.Sheets(shtName).Range(address).value = mapStr
 
-            Case 2 'Special Text Box
+            Case TBoxType 'Special Text Box
                 Dim txtBox As Excel.Shape
                 ' Shape names are the address plus a suffix, for example "$B$2_TBoxMapping".
                 txtBox = fusBook.Sheets(shtName).Shapes(address + TBoxMapping)
@@ -207,7 +207,7 @@ Partial Public Module Main
                 Else
                     txtBox.TextFrame.Characters().text = mapStr
                 End If
-            Case 3 'comment
+            Case TCommentType 'comment
                 Dim txtBox As Excel.Shape
                 txtBox = fusBook.Sheets(shtName).Shapes(address + CommentMapping)
 

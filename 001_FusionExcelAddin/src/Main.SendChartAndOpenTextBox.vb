@@ -57,7 +57,7 @@ Partial Public Module Main
             Dim mustRetry As Boolean = True
             Dim flag As Integer
             If PreTranslateRunning Then
-                flag = 2
+                flag = PreTrWB
                 While mustRetry
                     Try
                         FusionServer.ProcessCell(sourceChart, Translation, mappingStr, openType, flag, GetActiveWindow(),
@@ -73,7 +73,7 @@ Partial Public Module Main
                     End Try
                 End While
             ElseIf AnalyseRunning Then
-                flag = 1
+                flag = AnalyWB
                 While mustRetry
                     Try
                         FusionServer.ProcessCell(sourceChart, Translation, mappingStr, openType, flag, GetActiveWindow(),
@@ -89,7 +89,7 @@ Partial Public Module Main
                     End Try
                 End While
             Else
-                flag = 0
+                flag = ManTran
                 While mustRetry
                     Try
                         FusionServer.OpenCell(sourceChart, transChart, mappingStr, oriBook.Name, openType, flag, True,

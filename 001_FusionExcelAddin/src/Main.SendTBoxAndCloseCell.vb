@@ -34,19 +34,19 @@ Partial Public Module Main
         ' 2 means pre-translate, 1 means analyse and 0 means an interactive open.
         Dim translationType As Integer
         If PreTranslateRunning Then
-            translationType = 2
+            translationType = PreTrWB
 PreTranslateCall:
             On Error GoTo PreTranslateRetry
             'Pass across CellText and the Hwnd of Excel
             FusionServer.ProcessCell(cellText, Translation, mappingStr, openType, translationType, GetActiveWindow(), cur, tot, LCID, isCancel)
         ElseIf AnalyseRunning Then
-            translationType = 1
+            translationType = AnalyWB
 AnalyseCall:
             On Error GoTo AnalyseRetry
             'Pass across CellText and the Hwnd of Excel
             FusionServer.ProcessCell(cellText, Translation, mappingStr, openType, translationType, GetActiveWindow(), cur, tot, LCID, isCancel)
         Else
-            translationType = 0
+            translationType = ManTran
 OpenCall:
             On Error GoTo OpenRetry
             FusionServer.OpenCell(cellText, Translation, mappingStr, oriBook.Name, openType, translationType, True, GetActiveWindow())
@@ -116,14 +116,14 @@ OpenRetry:
         End If
 
         Select Case openType
-            Case 1  'Closing a chart
+            Case ChartType  'Closing a chart
                 CloseChart(True)
-            Case 0
+            Case CellType
                 CloseCell(True)
             ' Types 2 and 3 both close as a text box.
-            Case 2
+            Case TBoxType
                 CloseTBox(True)
-            Case 3
+            Case TCommentType
                 CloseTBox(True)
         End Select
 

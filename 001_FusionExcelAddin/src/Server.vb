@@ -50,7 +50,7 @@ Public Module Server
             Exit Function
         End If
         If silent = False Then
-            MsgBox("Fusion Translate is not running!" + vbCrLf + vbCrLf + "Please launch Fusion Translate and try again.", MsgBoxStyle.Exclamation, "Fusion Warning")
+            MsgBox(msgFusionNotRunning, MsgBoxStyle.Exclamation, titleFusionExclamation)
         End If
     End Function
 

@@ -324,10 +324,10 @@ Public Module Tools
                     End If
                 Next
 
-                Server.FusionServer.ProcessComplete(2, True, 0, "")
+                Server.FusionServer.ProcessComplete(PreTrWB, True, 0, "")
 
             Catch ex As Exception
-                Server.FusionServer.ProcessComplete(2, False, 123453, ex.Message)
+                Server.FusionServer.ProcessComplete(PreTrWB, False, 123453, ex.Message)
             Finally
 
                 ' If this routine opened the book, the original is closed unsaved and the fusion
@@ -371,7 +371,7 @@ Public Module Tools
             Try
                 GetAnalyseOptions()
             Catch ex As Exception
-                Server.FusionServer.ProcessComplete(1, False, 123454, "Cannot retrieve Translation Options from Fusion Translate: " & ex.Message)
+                Server.FusionServer.ProcessComplete(AnalyWB, False, 123454, "Cannot retrieve Translation Options from Fusion Translate: " & ex.Message)
                 Return
             End Try
 
@@ -382,7 +382,7 @@ Public Module Tools
                 Try
                     Book = CurApp.Workbooks.Open(oriFileName)
                 Catch ex As Exception
-                    Server.FusionServer.ProcessComplete(1, False, 123455, ex.Message)
+                    Server.FusionServer.ProcessComplete(AnalyWB, False, 123455, ex.Message)
                     Return
                 End Try
                 bNewlyOpened = True
@@ -570,10 +570,10 @@ Public Module Tools
                 ' hidden and cannot be.
                 ActivateFirstVisibleSheet(oriBook)
 
-                Server.FusionServer.ProcessComplete(1, True, 0, "")
+                Server.FusionServer.ProcessComplete(AnalyWB, True, 0, "")
 
             Catch ex As Exception
-                Server.FusionServer.ProcessComplete(1, False, 123456, ex.Message)
+                Server.FusionServer.ProcessComplete(AnalyWB, False, 123456, ex.Message)
                 ' Returning from the Catch still runs the Finally, so the reference sheet is
                 ' removed and a newly opened book is closed.
                 Return
@@ -583,8 +583,8 @@ Public Module Tools
                 ' Alerts are off so Excel does not ask to confirm the delete. The sheet is made
                 ' visible before Delete, since Excel will not delete a very hidden sheet.
                 CurApp.DisplayAlerts = False
-                oriBook.Sheets("FusionRefSheet").Visible = XlSheetVisibility.xlSheetVisible
-                oriBook.Sheets("FusionRefSheet").Delete()
+                oriBook.Sheets(FusionRefSheet).Visible = XlSheetVisibility.xlSheetVisible
+                oriBook.Sheets(FusionRefSheet).Delete()
                 CurApp.DisplayAlerts = True
 
                 ' Only a book this routine opened is closed, and it is closed unsaved; results go
@@ -615,7 +615,7 @@ Public Module Tools
         Try
             GetCleanUpOptions()
         Catch ex As Exception
-            Server.FusionServer.ProcessComplete(3, False, 132457, "Cannot retrieve Translation Options from Fusion Translate: " & ex.Message)
+            Server.FusionServer.ProcessComplete(CleanWB, False, 132457, "Cannot retrieve Translation Options from Fusion Translate: " & ex.Message)
             Return
         End Try
 
@@ -627,7 +627,7 @@ Public Module Tools
             Try
                 oriBook = CurApp.Workbooks.Open(oriFileName)
             Catch ex As Exception
-                Server.FusionServer.ProcessComplete(3, False, 132458, ex.Message)
+                Server.FusionServer.ProcessComplete(CleanWB, False, 132458, ex.Message)
                 Return
             End Try
             bNewlyOpened = True
@@ -635,7 +635,7 @@ Public Module Tools
 
         OpenBookFusion(oriFileName)
         If Not isSet() Then
-            Server.FusionServer.ProcessComplete(3, False, 123459, "Cannot open the translated copy of " & oriFileName)
+            Server.FusionServer.ProcessComplete(CleanWB, False, 123459, "Cannot open the translated copy of " & oriFileName)
             Return
         End If
         DisplayBookPair(False)
@@ -707,7 +707,7 @@ Public Module Tools
 
                                 ' openType is 0 for cells, 1 for charts and chart sheets, and 2
                                 ' for shapes. It is set before each group.
-                                openType = 0
+                                openType = CellType
 
                                 If Not SkipCell(objCurCell, True) Then
 
@@ -739,7 +739,7 @@ Public Module Tools
                         fusBook.Activate()
                         fsheet.Range("A1").Select()
 
-                        openType = 1
+                        openType = ChartType
                         For Each oChart As ChartObject In osheet.ChartObjects
                             current += 1
                             oriBook.Activate()
@@ -755,7 +755,7 @@ Public Module Tools
                             End If
                         Next oChart
 
-                        openType = 2
+                        openType = TBoxType
                         For Each oshape As Microsoft.Office.Interop.Excel.Shape In osheet.Shapes
                             current += 1
 
@@ -817,7 +817,7 @@ Public Module Tools
                 Next 'sheets
 
                 ' Translate Chartsheets
-                openType = 1
+                openType = ChartType
                 For Each ochartsheet As Microsoft.Office.Interop.Excel.Chart In oriBook.Charts
                     ' As with worksheets, a hidden chart sheet is revealed in both books while
                     ' skipHidden is off, since a hidden sheet cannot be selected.
@@ -855,7 +855,7 @@ Public Module Tools
 
             Catch ex As Exception
 
-                Server.FusionServer.ProcessComplete(3, False, 123459, ex.Message)
+                Server.FusionServer.ProcessComplete(CleanWB, False, 123459, ex.Message)
                 Return
             End Try
             ' The fusion book's full name is taken before the original is closed, and the book is
@@ -871,9 +871,9 @@ Public Module Tools
                     ' the book is left open, so the cleaned book is not lost; the Finally blocks
                     ' still reset the ready state.
                     fusBookfromOri.SaveAs(SaveAsFileName, fusBookfromOri.FileFormat, "", "", False, False, XlSaveAsAccessMode.xlNoChange)
-                    Server.FusionServer.ProcessComplete(3, True, 0, "")
+                    Server.FusionServer.ProcessComplete(CleanWB, True, 0, "")
                 Catch ex As Exception
-                    Server.FusionServer.ProcessComplete(3, False, 123459, ex.Message)
+                    Server.FusionServer.ProcessComplete(CleanWB, False, 123459, ex.Message)
                     Return
                 End Try
 

@@ -468,12 +468,12 @@ Public Module Util
     End Function
 
     Public Sub ClearCellRefs()
-        fusBook.Sheets("FusionRefSheet").Range("A1").ClearContents()
-        fusBook.Sheets("FusionRefSheet").Range("B1").ClearContents()
-        fusBook.Sheets("FusionRefSheet").Range("C1").ClearContents()
-        fusBook.Sheets("FusionRefSheet").Range("D1").ClearContents()
-        fusBook.Sheets("FusionRefSheet").Range("E1").ClearContents()
-        fusBook.Sheets("FusionRefSheet").Range("F1").ClearContents()
+        fusBook.Sheets(FusionRefSheet).Range("A1").ClearContents()
+        fusBook.Sheets(FusionRefSheet).Range("B1").ClearContents()
+        fusBook.Sheets(FusionRefSheet).Range("C1").ClearContents()
+        fusBook.Sheets(FusionRefSheet).Range("D1").ClearContents()
+        fusBook.Sheets(FusionRefSheet).Range("E1").ClearContents()
+        fusBook.Sheets(FusionRefSheet).Range("F1").ClearContents()
     End Sub
 
     ''' <summary>
@@ -517,10 +517,10 @@ Public Module Util
         Dim fExt As String
         Dim strFus As String
         fExt = GetFileExtension(fileName)
-        strFus = Right(GetFileName(fileName), Len("_(Fusion)") + Len(fExt))
+        strFus = Right(GetFileName(fileName), Len(FusionSuffix) + Len(fExt))
 
         IsFileFusion = False
-        If StrComp(strFus, "_(Fusion)" & fExt, vbTextCompare) = 0 Then
+        If StrComp(strFus, FusionSuffix & fExt, vbTextCompare) = 0 Then
             IsFileFusion = True
         End If
     End Function
@@ -872,7 +872,7 @@ Failed:
 
         ' The first case-insensitive match of the extension gets the suffix: "C:\d\Book.xlsx"
         ' becomes "C:\d\Book_(Fusion).xlsx". Dir returns "" when that file is absent.
-        fusName = Replace(fName, fExt, "_(Fusion)" & fExt, 1, 1, vbTextCompare)
+        fusName = Replace(fName, fExt, FusionSuffix & fExt, 1, 1, vbTextCompare)
 
         If Dir(fusName) <> "" Then TranslatedFileExists = True Else TranslatedFileExists = False
     End Function
@@ -1158,9 +1158,9 @@ LStr:
     ''' </summary>
     Public Function ExcelSuffix() As String
         If Val(CurApp.Version) < 12 Then
-            ExcelSuffix = ".xls"
+            ExcelSuffix = ExcelSuffix11
         Else
-            ExcelSuffix = ".xlsx"
+            ExcelSuffix = ExcelSuffix12
         End If
     End Function
     ''' <summary>
@@ -1203,15 +1203,15 @@ LStr:
         GetCurWorkbook()
         Try
             ' Made visible before Delete, as RemoveRefSheets also does.
-            CurBook.Worksheets("FusionRefSheet").Visible = XlSheetVisibility.xlSheetVisible
-            CurBook.Worksheets("FusionRefSheet").Delete()
+            CurBook.Worksheets(FusionRefSheet).Visible = XlSheetVisibility.xlSheetVisible
+            CurBook.Worksheets(FusionRefSheet).Delete()
         Finally
             ReleaseWorkbook()
         End Try
     End Sub
     Public Sub GetExtensions()
         ' Entries include the leading dot, matching what GetFileExtension returns.
-        ExtensionsList = Split(".xls:.xlsx:.xlsm", ":")
+        ExtensionsList = Split(ExcelExtensions, ":")
     End Sub
 
     Public Sub CreateRefSheets()
@@ -1250,8 +1250,8 @@ LStr:
                         ' Text format makes Excel keep whatever is written to these cells as text
                         ' instead of turning it into numbers or dates.
                         refSheet.Cells.NumberFormat = "@"
-                        refSheet.Name = "FusionRefSheet" & CStr(i)
-                        refFormatStr = refFormatStr & sheet.Name & "/FusionRefSheet" & CStr(i) & vbLf
+                        refSheet.Name = FusionRefSheet & CStr(i)
+                        refFormatStr = refFormatStr & sheet.Name & "/" & FusionRefSheet & CStr(i) & vbLf
                         refSheet.Visible = XlSheetVisibility.xlSheetVeryHidden
                         i = i + 1
 
@@ -1261,13 +1261,13 @@ LStr:
                         For Each curShape In sheet.Shapes
                             If curShape.Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
                                 refObj = refSheet.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, curShape.Left, curShape.Top, curShape.Width, curShape.Height)
-                                refObj.Name = curShape.Name & "_TBoxMapping"
+                                refObj.Name = curShape.Name & TBoxMapping
                             ElseIf curShape.Type = Microsoft.Office.Core.MsoShapeType.msoComment Then
                                 refObj = refSheet.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, curShape.Left, curShape.Top, curShape.Width, curShape.Height)
-                                refObj.Name = curShape.Name & "_CommentMapping"
+                                refObj.Name = curShape.Name & CommentMapping
                             ElseIf curShape.Type = Microsoft.Office.Core.MsoShapeType.msoChart Then
                                 refObj = refSheet.Shapes.AddTextbox(Microsoft.Office.Core.MsoTextOrientation.msoTextOrientationHorizontal, curShape.Left, curShape.Top, curShape.Width, curShape.Height)
-                                refObj.Name = curShape.Name & "_ChartMapping"
+                                refObj.Name = curShape.Name & ChartMapping
                             End If
 
                         Next curShape
@@ -1278,8 +1278,8 @@ LStr:
             For Each chSheet In fusBook.Charts
                 If chSheet.Visible <> XlSheetVisibility.xlSheetVeryHidden Then
                     chRefSheet = fusBook.Charts.Add(, chSheet)
-                    chRefSheet.Name = "FusionRefSheet" & CStr(i)
-                    refFormatStr = refFormatStr & chSheet.Name & "/FusionRefSheet" & CStr(i) & vbLf
+                    chRefSheet.Name = FusionRefSheet & CStr(i)
+                    refFormatStr = refFormatStr & chSheet.Name & "/" & FusionRefSheet & CStr(i) & vbLf
                     chRefSheet.Visible = XlSheetVisibility.xlSheetVeryHidden
                     i = i + 1
                 End If
@@ -1288,7 +1288,7 @@ LStr:
             ' "Sheet1/FusionRefSheet1" LF "Chart1/FusionRefSheet2" LF.
             refSheet = fusBook.Sheets.Add
             refSheet.Cells.NumberFormat = "@"
-            refSheet.Name = "FusionRefSheet"
+            refSheet.Name = FusionRefSheet
             refSheet.Visible = XlSheetVisibility.xlSheetVeryHidden
             refSheet.Range("B3").Value = refFormatStr
             ' Sheets.Add activates each new sheet, so the sheet that was active is activated again
@@ -1306,7 +1306,7 @@ LStr:
         Dim refSheetName As String
         Dim chkPos As Integer
         Dim stPos As Integer
-        refFormatStr = fusBook.Sheets("FusionRefSheet").Range("B3").Text
+        refFormatStr = fusBook.Sheets(FusionRefSheet).Range("B3").Text
 
         ' Excel does not allow "/" in sheet names, so each "/" in the map marks exactly one entry.
         ' The companion name runs from just after it to the next line feed, and that whole line is
@@ -1321,8 +1321,8 @@ LStr:
             chkPos = InStr(1, refFormatStr, "/", vbTextCompare)
         End While
         ' The master sheet is removed last. Like each companion, it is made visible before Delete.
-        fusBook.Sheets("FusionRefSheet").Visible = XlSheetVisibility.xlSheetVisible
-        fusBook.Sheets("FusionRefSheet").Delete()
+        fusBook.Sheets(FusionRefSheet).Visible = XlSheetVisibility.xlSheetVisible
+        fusBook.Sheets(FusionRefSheet).Delete()
     End Sub
 
     Public Function GetRefSheet(ByVal shName As String) As String
@@ -1330,7 +1330,7 @@ LStr:
         Dim chkPos As Integer
         Dim slashPos As Integer
         Dim stPos As Integer
-        refFormatStr = fusBook.Worksheets("FusionRefSheet").Range("B3").value
+        refFormatStr = fusBook.Worksheets(FusionRefSheet).Range("B3").value
 
         ' Matching is case-insensitive and returns "" when the name is absent. Example: "sheet1"
         ' against "Sheet1/FusionRefSheet1" LF returns "FusionRefSheet1". Only a whole entry name
@@ -1349,14 +1349,14 @@ LStr:
         Dim refFormatStr As String
         Dim chkPos As Integer
         Dim stPos As Integer
-        refFormatStr = fusBook.Worksheets("FusionRefSheet").Range("B3").Text
+        refFormatStr = fusBook.Worksheets(FusionRefSheet).Range("B3").Text
 
         ' The entry is matched as in GetRefSheet, and the edited map is written back to B3.
         chkPos = InStr(1, vbLf & refFormatStr, vbLf & shName & "/", vbTextCompare)
         If chkPos = 0 Then
             If newRefName <> "" Then
                 refFormatStr = refFormatStr & newShName & "/" & newRefName & vbLf
-                fusBook.Worksheets("FusionRefSheet").Range("B3").Value = refFormatStr
+                fusBook.Worksheets(FusionRefSheet).Range("B3").Value = refFormatStr
             End If
             Exit Sub
         End If
@@ -1370,7 +1370,7 @@ LStr:
         Else
             refFormatStr = Left(refFormatStr, chkPos - 1) & Replace(refFormatStr, Mid(refFormatStr, chkPos, stPos - chkPos + 1), newShName & "/" & newRefName & vbLf, chkPos, 1, vbTextCompare)
         End If
-        fusBook.Worksheets("FusionRefSheet").Range("B3").Value = refFormatStr
+        fusBook.Worksheets(FusionRefSheet).Range("B3").Value = refFormatStr
     End Sub
     Public Sub ClearMappingInfo()
 
@@ -1383,7 +1383,7 @@ LStr:
             ' Mappings exist only in the target workbook. Full paths are compared
             ' case-insensitively. Exit Sub here still runs the Finally block.
             If StrComp(CurBook.FullName, fusBook.FullName, vbTextCompare) <> 0 Then
-                MsgBox("Wrong workbook selected!" & vbCrLf & vbCrLf & "Please bring the target workbook into focus, and select the object for which you wish to" & vbCrLf & "clear the mapping information, then try again.")
+                MsgBox(msgClearMappingFusBookNotFocused)
                 Exit Sub
             End If
 
@@ -1394,7 +1394,7 @@ LStr:
                 If refSheet = "Range" Then
                     address = CurSelection.Address()
                     sheetName = CurSheet.Name
-                    openType = 0
+                    openType = CellType
                 ElseIf refSheet = "ChartObject" Or refSheet = "ChartArea" Or _
                         refSheet = "Axis" Or refSheet = "AxisTitle" Or _
                         refSheet = "ChartTitle" Or refSheet = "Legend" Or _
@@ -1404,20 +1404,20 @@ LStr:
                     ' chart, keyed by the name of its ChartObject.
                     address = CurChart.Parent.name
                     sheetName = CurSheet.Name
-                    openType = 1
+                    openType = ChartType
                 ElseIf refSheet = "TextBox" Then
                     address = CurSelection.name
                     sheetName = CurSheet.Name
                     If CurSelection.ShapeRange(1).Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
-                        openType = 2
+                        openType = TBoxType
                     ElseIf CurSelection.ShapeRange.Type = Microsoft.Office.Core.MsoShapeType.msoComment Then
-                        openType = 3
+                        openType = TCommentType
                     End If
                 End If
             ElseIf TypeOf CurSheet Is Chart Then
                 address = ""
                 sheetName = CurSheet.Name
-                openType = 1
+                openType = ChartType
             End If
 
             Dim chSheet As String = GetRefSheet(sheetName)
@@ -1428,9 +1428,9 @@ LStr:
             ' at the same address on the companion sheet. A shape's mapping sits in the
             ' placeholder named with its suffix.
             Select Case openType
-                Case 1
+                Case ChartType
                     If address <> "" Then
-                        tBox = fusBook.Sheets(chSheet).Shapes(address & "_ChartMapping")
+                        tBox = fusBook.Sheets(chSheet).Shapes(address & ChartMapping)
                         tBox.TextFrame.Characters().Text = ""
                     Else
                         ' For a chart sheet, the companion is a chart sheet and its chart title is
@@ -1438,13 +1438,13 @@ LStr:
                         CVal = fusBook.Charts(chSheet)
                         CVal.ChartTitle.Caption = ""
                     End If
-                Case 0
+                Case CellType
                     fusBook.Sheets(chSheet).Range(address).value = ""
-                Case 2
-                    tBox = fusBook.Sheets(chSheet).Shapes(address & "_TBoxMapping")
+                Case TBoxType
+                    tBox = fusBook.Sheets(chSheet).Shapes(address & TBoxMapping)
                     tBox.TextFrame.Characters().Text = ""
-                Case 3
-                    tBox = fusBook.Sheets(chSheet).Shapes(address & "_CommentMapping")
+                Case TCommentType
+                    tBox = fusBook.Sheets(chSheet).Shapes(address & CommentMapping)
                     tBox.TextFrame.Characters().Text = ""
             End Select
 
