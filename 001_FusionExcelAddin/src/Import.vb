@@ -14,7 +14,7 @@ Public Module Import
     ''' lines of the file.
     ''' </summary>
     Function SaveAsText(ByVal sourceFileName As String, ByVal targetFileName As String, ByVal skipHidden As Boolean) As Boolean
-        Dim sourceRange As Excel.Range, sourceChart As Excel.Chart, readOnly_ As Boolean = False, curSheetIndex As Integer
+        Dim sourceRange As Excel.Range, sourceChart As Excel.Chart, openedHere As Boolean = False, column As Integer
         Dim sourceSheet As Excel.Worksheet, sourceChartObject As Excel.ChartObject
         Dim TotalRowStart As Long, TotalRowFinal As Long, TotalColStart As Integer, TotalColFinal As Integer
         Dim checkRange As Excel.Range, i As Integer, j As Integer, current_sheet_name As String = "", success As Boolean = False
@@ -31,7 +31,7 @@ Public Module Import
             ' closes it without saving.
             If oriBook Is Nothing Then
                 oriBook = CurApp.Workbooks.Open(sourceFileName)
-                readOnly_ = True
+                openedHere = True
             End If
             ' Encoding.Unicode writes UTF-16 little-endian with a byte order mark; False
             ' overwrites any existing file.
@@ -48,11 +48,11 @@ Public Module Import
                     If (CInt(sourceSheet.Visible) = -1 Or (sourceSheet.Visible = Excel.XlSheetVisibility.xlSheetHidden And Not skipHidden)) AndAlso Not sourceSheet.ProtectContents Then
                         FindUsedRange(sourceSheet, TotalRowStart, TotalRowFinal, TotalColStart, TotalColFinal)
                         For row = TotalRowStart To TotalRowFinal
-                            For curSheetIndex = TotalColStart To TotalColFinal
-                                sourceRange = sourceSheet.Cells(row, curSheetIndex)
+                            For column = TotalColStart To TotalColFinal
+                                sourceRange = sourceSheet.Cells(row, column)
                                 ' Only the top-left cell of a merged area gets past this test, so
                                 ' merged text is written once, not once per covered cell.
-                                If CBool(sourceRange.MergeCells) AndAlso (CBool(sourceRange.MergeArea.Row < row Or sourceRange.MergeArea.Column < curSheetIndex)) Then
+                                If CBool(sourceRange.MergeCells) AndAlso (CBool(sourceRange.MergeArea.Row < row Or sourceRange.MergeArea.Column < column)) Then
                                     'Test is cell is hidden (this action can take significant time and should be purposeful)
                                 ElseIf Not sourceRange.Value() Is Nothing And Not sourceRange.HasFormula And (Not skipHidden Or Not CheckHiddenRange(sourceRange)) Then
                                     ' Text is the displayed, formatted string, not the raw value;
@@ -166,7 +166,7 @@ Public Module Import
             'pull the original sheet to the front
             If Not isSentenceNothing(current_sheet_name) Then oriBook.Sheets(current_sheet_name).Select()
             'close the book if opened fusion only
-            If readOnly_ Then oriBook.Close(False)
+            If openedHere Then oriBook.Close(False)
             ReleaseObject(oriBook)
             oriBook = pairBook
         End Try

@@ -15,7 +15,7 @@ Partial Module Main
         GetCurSheet()
         Dim curChart As Chart = CurApp.ActiveChart
         Dim enChart As String
-        Dim status As String
+        Dim oriText As String
         Try
             sheetName = CurSheet.Name
             'fix title for charts with an embedded code in sheet
@@ -33,11 +33,11 @@ Partial Module Main
                 GetChartSeries(oriBook, "", chartName)
             End If
             ' The Get* calls fill the shared chartTitle, chartAxes and chartSeries. The original's
-            ' text must be serialized into status before the translated chart is read into the
+            ' text must be serialized into oriText before the translated chart is read into the
             ' same variables.
             If Not IsChartEmpty(chartTitle, chartAxes, chartSeries) Then
                 SaveChartRefs()
-                status = CStr(ChartToFusion(chartTitle, chartAxes, chartSeries))
+                oriText = CStr(ChartToFusion(chartTitle, chartAxes, chartSeries))
                 ' Relies on the translated book having a sheet with the same name as the
                 ' original's.
                 fusBook.Sheets(sheetName).Activate()
@@ -59,7 +59,7 @@ Partial Module Main
                 enChart = CStr(ChartToFusion(chartTitle, chartAxes, chartSeries))
                 mappingStr = GetMappingInfo()
                 FusionServer = GetFusionServerNoCreate()
-                FusionServer.CleanupCell(cur, tot, openType, status, enChart, mappingStr, canClean, isCancel)
+                FusionServer.CleanupCell(cur, tot, openType, oriText, enChart, mappingStr, canClean, isCancel)
             End If
         Finally
             ' The translated sheet was activated above, so control goes back to the original book.
@@ -73,7 +73,7 @@ Partial Module Main
     Public Sub CleanupTextBox(ByVal cur As Long, ByVal tot As Long)
         'fix title for text boxes
         Dim i As Integer
-        Dim status As String = ""
+        Dim oriText As String = ""
         Dim enTBox As String = ""
         SetBusy()
         GetCurSheet()
@@ -88,9 +88,9 @@ Partial Module Main
                 ' longer than that. For example, 600 characters are read as 1–250, 251–500 and
                 ' 501–600.
                 For i = 1 To curTBox.Characters().Count() Step 250
-                    status &= curTBox.Characters(i, 250).Text()
+                    oriText &= curTBox.Characters(i, 250).Text()
                 Next
-                If status <> "" Then
+                If oriText <> "" Then
                     fusBook.Sheets(sheetName).Activate()
                     CurSheet = CType(fusBook.ActiveSheet, Worksheet)
                     ' The translated box is found by the original box's name on the same-named
@@ -104,7 +104,7 @@ Partial Module Main
                     If enTBox = "" Then Exit Sub
                     mappingStr = GetMappingInfo()
                     FusionServer = GetFusionServerNoCreate()
-                    FusionServer.CleanupCell(cur, tot, openType, status, enTBox, mappingStr, canClean, isCancel)
+                    FusionServer.CleanupCell(cur, tot, openType, oriText, enTBox, mappingStr, canClean, isCancel)
                 End If
             Finally
                 ' Releases whichever text box curTBox holds last.
@@ -236,7 +236,7 @@ Partial Module Main
                     Exit Function
             End Select
         Else
-            Dim generateStr As String
+            Dim oriName As String
             Dim ori As Workbook
             'counts only pairs - for Copy Fusion Back
             AnalyseBooks = 0
@@ -246,8 +246,8 @@ Partial Module Main
                 If (StrComp(Right$(FusionBook.FullName, Len(FusionSuffix) + Len(ext)), FusionSuffix & ext, vbTextCompare) = 0) Then
                     ' For example, "C:\Docs\Report_(Fusion).xlsx" gives "C:\Docs\Report.xlsx".
                     ' Only Fusion books whose original is also open count as a pair.
-                    generateStr = Replace(FusionBook.FullName, FusionSuffix & ext, ext, , 1, CompareMethod.Text)
-                    ori = GetWorkbook(generateStr)
+                    oriName = Replace(FusionBook.FullName, FusionSuffix & ext, ext, , 1, CompareMethod.Text)
+                    ori = GetWorkbook(oriName)
                     'check if the pair workbook is also opened
                     If Not (ori Is Nothing) Then
                         AnalyseBooks = AnalyseBooks + 1
@@ -270,8 +270,8 @@ Partial Module Main
                     'there is only one pair opened
                     fusBook = GetWorkbook(AllFiles(0))
                     ext = GetFileExtension(fusBook.FullName)
-                    generateStr = Replace(AllFiles(0), FusionSuffix & ext, ext, , 1, CompareMethod.Text)
-                    oriBook = GetWorkbook(generateStr)
+                    oriName = Replace(AllFiles(0), FusionSuffix & ext, ext, , 1, CompareMethod.Text)
+                    oriBook = GetWorkbook(oriName)
                     SetDocs = True
                     docsSet = True
                     'define the reference sheet for general and checking

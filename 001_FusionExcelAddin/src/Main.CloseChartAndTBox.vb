@@ -21,12 +21,12 @@ Partial Public Module Main
         If (Not DocumentManagement.IsDocumentReady) Then Exit Sub
         SetBusy()
         Dim chart As Excel.Chart
-        Dim resTerr() As String
+        Dim resLines() As String
         Util.GetCurSheet()
         Try
             ' The -1 limit keeps every line. Blank lines become empty titles, and lines must be
             ' split by LF alone, since a CR before the LF would stay in the title.
-            resTerr = Split(resString, vbLf, -1, CompareMethod.Text)
+            resLines = Split(resString, vbLf, -1, CompareMethod.Text)
             ' FusionRefSheet holds the target sheet name in C1 and the chart name in A1.
             sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value()
             chartName = fusBook.Sheets(FusionRefSheet).Range("A1").value()
@@ -47,21 +47,21 @@ Partial Public Module Main
                 ' only that title.
                 Try
                     If chart.HasTitle Then
-                        chart.ChartTitle.Characters().Text = resTerr(0)
+                        chart.ChartTitle.Characters().Text = resLines(0)
                     End If
                 Catch sysExcep As Exception
 
                 End Try
                 Try
                     If chart.HasAxis(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary) Then
-                        chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resTerr(1)
+                        chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resLines(1)
                     End If
                 Catch sysExcep As Exception
 
                 End Try
                 Try
                     If chart.HasAxis(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary) Then
-                        chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resTerr(2)
+                        chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resLines(2)
                     End If
                 Catch sysExcep As Exception
 
@@ -69,7 +69,7 @@ Partial Public Module Main
                 Try
                     If chart.ChartType = Excel.XlChartType.xl3DArea Or chart.ChartType = Excel.XlChartType.xl3DAreaStacked Or chart.ChartType = Excel.XlChartType.xl3DAreaStacked100 Or chart.ChartType = Excel.XlChartType.xl3DBarClustered Or chart.ChartType = Excel.XlChartType.xl3DBarStacked Or chart.ChartType = Excel.XlChartType.xl3DBarStacked100 Or chart.ChartType = Excel.XlChartType.xl3DColumn Or chart.ChartType = Excel.XlChartType.xl3DColumnClustered Or chart.ChartType = Excel.XlChartType.xl3DColumnStacked Or chart.ChartType = Excel.XlChartType.xl3DColumnStacked100 Or chart.ChartType = Excel.XlChartType.xl3DLine Or chart.ChartType = Excel.XlChartType.xl3DPie Or chart.ChartType = Excel.XlChartType.xl3DPieExploded Then
                         If chart.HasAxis(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlPrimary) Then
-                            chart.Axes(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resTerr(3)
+                            chart.Axes(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlPrimary).AxisTitle.Characters().Text = resLines(3)
                         End If
 
                     End If
@@ -78,14 +78,14 @@ Partial Public Module Main
                 End Try
                 Try
                     If (CType(chart, Excel.Chart).HasAxis(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary)) Then
-                        chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resTerr(4)
+                        chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resLines(4)
                     End If
                 Catch sysExcep As Exception
 
                 End Try
                 Try
                     If (CType(chart, Excel.Chart).HasAxis(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary)) Then
-                        chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resTerr(5)
+                        chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resLines(5)
                     End If
                 Catch sysExcep As Exception
 
@@ -93,7 +93,7 @@ Partial Public Module Main
                 Try
                     If chart.ChartType = Excel.XlChartType.xl3DArea Or chart.ChartType = Excel.XlChartType.xl3DAreaStacked Or chart.ChartType = Excel.XlChartType.xl3DAreaStacked100 Or chart.ChartType = Excel.XlChartType.xl3DBarClustered Or chart.ChartType = Excel.XlChartType.xl3DBarStacked Or chart.ChartType = Excel.XlChartType.xl3DBarStacked100 Or chart.ChartType = Excel.XlChartType.xl3DColumn Or chart.ChartType = Excel.XlChartType.xl3DColumnClustered Or chart.ChartType = Excel.XlChartType.xl3DColumnStacked Or chart.ChartType = Excel.XlChartType.xl3DColumnStacked100 Or chart.ChartType = Excel.XlChartType.xl3DLine Or chart.ChartType = Excel.XlChartType.xl3DPie Or chart.ChartType = Excel.XlChartType.xl3DPieExploded Then
                         If chart.HasAxis(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlSecondary) Then
-                            chart.Axes(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resTerr(6)
+                            chart.Axes(Excel.XlAxisType.xlSeriesAxis, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resLines(6)
                         End If
                     End If
                 Catch sysExcep As Exception
@@ -108,7 +108,7 @@ Partial Public Module Main
                     ' When there are fewer lines than series, the index error is caught and the
                     ' remaining names stay unchanged.
                     Try
-                        chart.SeriesCollection(cntr).name = resTerr(cntr + 6)
+                        chart.SeriesCollection(cntr).name = resLines(cntr + 6)
                     Catch sysExcep As Exception
 
                     End Try

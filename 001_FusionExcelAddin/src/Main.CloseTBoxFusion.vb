@@ -31,7 +31,7 @@ Partial Public Module Main
         openType = fusBook.Sheets(FusionRefSheet).Range("C2").value
         Dim tBox As Excel.TextBox = Nothing
         Dim cmt As Excel.Comment = Nothing
-        Dim fullName As String
+        Dim resText As String
         Dim Shts As Excel.Worksheet
         Dim K As Integer
         Dim pos As Integer
@@ -97,7 +97,7 @@ Partial Public Module Main
             End If
             ' Turn line breaks into one character each before the text is sliced, so all later
             ' offsets count a break as 1. The match ignores case.
-            fullName = Replace(resString, "<br>", vbLf, 1, -1, vbTextCompare)
+            resText = Replace(resString, "<br>", vbLf, 1, -1, vbTextCompare)
             i = 1 'first Text to be input in the Textbox
             ReDim Preserve locBold(i)
             locBold(i) = 1
@@ -130,22 +130,22 @@ Partial Public Module Main
             ReDim Preserve idFlag(i)
             idFlag(i) = -1
             'FINDS the attributes of each text segment that has a new font name, size or color
-            fullName = Mid(fullName, 43, Len(fullName) - 49)
-            While InStr(1, fullName, "<FONT", vbTextCompare) > 0
+            resText = Mid(resText, 43, Len(resText) - 49)
+            While InStr(1, resText, "<FONT", vbTextCompare) > 0
                 i = i + 1
                 ReDim Preserve locBold(i)
-                locBold(i) = InStr(1, fullName, "<FONT", vbTextCompare)
+                locBold(i) = InStr(1, resText, "<FONT", vbTextCompare)
                 ReDim Preserve locEndBold(i)
-                locEndBold(i) = InStr(locBold(i), fullName, ">", vbTextCompare)
+                locEndBold(i) = InStr(locBold(i), resText, ">", vbTextCompare)
                 ReDim Preserve locStart(i)
-                locStart(i) = InStr(locBold(i), fullName, "</FONT>", vbTextCompare)
+                locStart(i) = InStr(locBold(i), resText, "</FONT>", vbTextCompare)
                 'Look for Face=
                 ReDim Preserve fontName(i)
                 ' A face= only counts if it comes before the '>' that closes this tag. Otherwise
                 ' Arial is used. j + 5 skips "face=" and the quote, so aWord starts at the name.
-                j = InStr(locBold(i), fullName, "face=" & Convert.ToChar(34), vbTextCompare)
+                j = InStr(locBold(i), resText, "face=" & Convert.ToChar(34), vbTextCompare)
                 If (j < locEndBold(i)) And (j <> 0) Then
-                    aWord = VB.Right(fullName, Len(fullName) - (j + 5))
+                    aWord = VB.Right(resText, Len(resText) - (j + 5))
                     j = InStr(1, aWord, Convert.ToChar(34), vbTextCompare)
                     aWord = VB.Left(aWord, j - 1)
                     fontName(i) = aWord
@@ -156,11 +156,11 @@ Partial Public Module Main
                 fontStyle(i) = "Regular"
                 'look for size=
                 ReDim Preserve fontSize(i)
-                j = InStr(locBold(i), fullName, "size=", vbTextCompare)
+                j = InStr(locBold(i), resText, "size=", vbTextCompare)
                 If (j < locEndBold(i)) And (j <> 0) Then
                     ' Only the one character right after "size=" is looked up in HTMLSizes. If
                     ' nothing matches, the size falls back to 10.
-                    aWord = Mid(fullName, j + 5, 1)
+                    aWord = Mid(resText, j + 5, 1)
                     fontSize(i) = -1
                     ' Every entry of HTMLSizes is checked, so the last match wins.
                     For k = LBound(HTMLSizes) To UBound(HTMLSizes)
@@ -189,13 +189,13 @@ Partial Public Module Main
                 fontUnderline(i) = -4142
                 ReDim Preserve fontColor(i)
                 'Look for Color=
-                j = InStr(locBold(i), fullName, "color=" & Convert.ToChar(34), vbTextCompare)
+                j = InStr(locBold(i), resText, "color=" & Convert.ToChar(34), vbTextCompare)
                 If (j < locEndBold(i)) And (j <> 0) Then
                     ' The name Blue is the reverse of how it is used. The first hex pair lands in
                     ' Blue and goes in as RGB's red argument, so "FF0000" gives RGB(255, 0, 0) =
                     ' 255. One character after the opening quote is skipped before the six hex
                     ' digits are taken.
-                    aWord = VB.Right(fullName, Len(fullName) - (j + 7))
+                    aWord = VB.Right(resText, Len(resText) - (j + 7))
                     aWord = VB.Left(aWord, 6)
                     Blue = HexToDec(VB.Left(aWord, 2))
                     Green = HexToDec(Mid(aWord, 3, 2))
@@ -210,20 +210,20 @@ Partial Public Module Main
                 ' For "<FONT size=3>ab</FONT>c" the values are locBold 1, locEndBold 13 and
                 ' locStart 16, so the result is "abc" with locStart moved to 3, and the run is 1
                 ' to 2.
-                fullName = VB.Left(fullName, locBold(i) - 1) & Mid(fullName, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(fullName, Len(fullName) - locStart(i) - 6)
+                resText = VB.Left(resText, locBold(i) - 1) & Mid(resText, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(resText, Len(resText) - locStart(i) - 6)
                 locStart(i) = locStart(i) - (locEndBold(i) - locBold(i) + 1)
             End While
             'FINDS the text segments that are Bold and Italic
-            While InStr(1, fullName, "<B><I>", vbTextCompare) > 0
+            While InStr(1, resText, "<B><I>", vbTextCompare) > 0
                 i = i + 1
                 ReDim Preserve locBold(i)
-                locBold(i) = InStr(1, fullName, "<B><I>", vbTextCompare)
+                locBold(i) = InStr(1, resText, "<B><I>", vbTextCompare)
                 ReDim Preserve locEndBold(i)
                 ' "<B><I>" is 6 characters long, so the tag ends 5 after its start. The closing
                 ' "</I></B>" is 8 characters, which is why Right drops locStart + 7.
                 locEndBold(i) = locBold(i) + 5
                 ReDim Preserve locStart(i)
-                locStart(i) = InStr(locBold(i), fullName, "</I></B>", vbTextCompare)
+                locStart(i) = InStr(locBold(i), resText, "</I></B>", vbTextCompare)
                 ReDim Preserve fontName(i)
                 fontName(i) = "Arial"
                 ReDim Preserve fontStyle(i)
@@ -246,7 +246,7 @@ Partial Public Module Main
                 fontColor(i) = 0
                 ReDim Preserve idFlag(i)
                 idFlag(i) = 1
-                fullName = VB.Left(fullName, locBold(i) - 1) & Mid(fullName, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(fullName, Len(fullName) - locStart(i) - 7)
+                resText = VB.Left(resText, locBold(i) - 1) & Mid(resText, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(resText, Len(resText) - locStart(i) - 7)
                 locStart(i) = locStart(i) - (locEndBold(i) - locBold(i) + 1)
                 ' Blue holds a shift amount here: 6 for "<B><I>" plus 8 for "</I></B>". Earlier
                 ' entries that start after this tag move left by the characters removed.
@@ -263,14 +263,14 @@ Partial Public Module Main
                 Next
             End While
             'FINDS the text segments that are Bold
-            While InStr(1, fullName, "<B>", vbTextCompare) > 0
+            While InStr(1, resText, "<B>", vbTextCompare) > 0
                 i = i + 1
                 ReDim Preserve locBold(i)
-                locBold(i) = InStr(1, fullName, "<B>", vbTextCompare)
+                locBold(i) = InStr(1, resText, "<B>", vbTextCompare)
                 ReDim Preserve locEndBold(i)
                 locEndBold(i) = locBold(i) + 2
                 ReDim Preserve locStart(i)
-                locStart(i) = InStr(locBold(i), fullName, "</B>", vbTextCompare)
+                locStart(i) = InStr(locBold(i), resText, "</B>", vbTextCompare)
                 ReDim Preserve fontName(i)
                 fontName(i) = "Arial"
                 ReDim Preserve fontStyle(i)
@@ -293,7 +293,7 @@ Partial Public Module Main
                 fontColor(i) = 0
                 ReDim Preserve idFlag(i)
                 idFlag(i) = 1
-                fullName = VB.Left(fullName, locBold(i) - 1) & Mid(fullName, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(fullName, Len(fullName) - locStart(i) - 3)
+                resText = VB.Left(resText, locBold(i) - 1) & Mid(resText, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(resText, Len(resText) - locStart(i) - 3)
                 locStart(i) = locStart(i) - (locEndBold(i) - locBold(i) + 1)
                 'if a <b> is found adjust all the unadjusted locations
                 Blue = 7
@@ -308,14 +308,14 @@ Partial Public Module Main
                 Next
             End While
             'FINDS the text segments that are Italic
-            While InStr(1, fullName, "<I>", vbTextCompare) > 0
+            While InStr(1, resText, "<I>", vbTextCompare) > 0
                 i = i + 1
                 ReDim Preserve locBold(i)
-                locBold(i) = InStr(1, fullName, "<I>", vbTextCompare)
+                locBold(i) = InStr(1, resText, "<I>", vbTextCompare)
                 ReDim Preserve locEndBold(i)
                 locEndBold(i) = locBold(i) + 2
                 ReDim Preserve locStart(i)
-                locStart(i) = InStr(locBold(i), fullName, "</I>", vbTextCompare)
+                locStart(i) = InStr(locBold(i), resText, "</I>", vbTextCompare)
                 ReDim Preserve fontName(i)
                 fontName(i) = "Arial"
                 ReDim Preserve fontStyle(i)
@@ -338,7 +338,7 @@ Partial Public Module Main
                 fontColor(i) = 0
                 ReDim Preserve idFlag(i)
                 idFlag(i) = 1
-                fullName = VB.Left(fullName, locBold(i) - 1) & Mid(fullName, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(fullName, Len(fullName) - locStart(i) - 3)
+                resText = VB.Left(resText, locBold(i) - 1) & Mid(resText, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(resText, Len(resText) - locStart(i) - 3)
                 locStart(i) = locStart(i) - (locEndBold(i) - locBold(i) + 1)
                 'if a <i> is found adjust all the unadjusted locations
                 Blue = 7
@@ -352,14 +352,14 @@ Partial Public Module Main
                     End If
                 Next
             End While
-            While InStr(1, fullName, "<U>", vbTextCompare) > 0
+            While InStr(1, resText, "<U>", vbTextCompare) > 0
                 i = i + 1
                 ReDim Preserve locBold(i)
-                locBold(i) = InStr(1, fullName, "<U>", vbTextCompare)
+                locBold(i) = InStr(1, resText, "<U>", vbTextCompare)
                 ReDim Preserve locEndBold(i)
                 locEndBold(i) = locBold(i) + 2
                 ReDim Preserve locStart(i)
-                locStart(i) = InStr(locBold(i), fullName, "</U>", vbTextCompare)
+                locStart(i) = InStr(locBold(i), resText, "</U>", vbTextCompare)
                 ReDim Preserve fontName(i)
                 fontName(i) = "Arial"
                 ReDim Preserve fontStyle(i)
@@ -383,7 +383,7 @@ Partial Public Module Main
                 fontColor(i) = 0
                 ReDim Preserve idFlag(i)
                 idFlag(i) = 2
-                fullName = VB.Left(fullName, locBold(i) - 1) & Mid(fullName, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(fullName, Len(fullName) - locStart(i) - 3)
+                resText = VB.Left(resText, locBold(i) - 1) & Mid(resText, locEndBold(i) + 1, locStart(i) - locEndBold(i) - 1) & Right(resText, Len(resText) - locStart(i) - 3)
                 locStart(i) = locStart(i) - (locEndBold(i) - locBold(i) + 1)
                 'if a <u> is found adjust all the unadjusted locations
                 Blue = 7
@@ -401,11 +401,11 @@ Partial Public Module Main
             ' Start at 1 and move k one past each '&', so a character that was just decoded is not
             ' checked again.
             k = 1
-            While InStr(k, fullName, "&", vbTextCompare) > 0
-                k = InStr(k, fullName, "&", vbTextCompare)
+            While InStr(k, resText, "&", vbTextCompare) > 0
+                k = InStr(k, resText, "&", vbTextCompare)
                 For j = LBound(HTMLCodes) To UBound(HTMLCodes)
-                    If StrComp(Mid(fullName, k, Len(HTMLCodes(j))), HTMLCodes(j), vbTextCompare) = 0 Then
-                        fullName = Replace(fullName, HTMLCodes(j), HTMLChars(j), 1, 1, vbTextCompare)
+                    If StrComp(Mid(resText, k, Len(HTMLCodes(j))), HTMLCodes(j), vbTextCompare) = 0 Then
+                        resText = Replace(resText, HTMLCodes(j), HTMLChars(j), 1, 1, vbTextCompare)
                         Blue = Len(HTMLCodes(j)) - 1
                         ' Each code turns into its character, so every recorded offset after k
                         ' moves left by the code length minus one. A 5-character code moves them
@@ -424,22 +424,22 @@ Partial Public Module Main
                 k = k + 1
             End While
             ' Entry 1's end is the final length, counted after all tags and codes are removed.
-            locStart(1) = Len(fullName)
+            locStart(1) = Len(resText)
             'use this to insert it into the textbox
             If Val(CurApp.Version) < 12 Then
                 ' Before version 12, both text boxes and comments are reached through tBox. The
                 ' text is written in 254-character pieces, with k taking 1, 255, 509 and so on.
-                For k = 1 To Len(fullName) Step 254
-                    tBox.Characters(k, 254).Text = Mid(fullName, k, 254)
+                For k = 1 To Len(resText) Step 254
+                    tBox.Characters(k, 254).Text = Mid(resText, k, 254)
                 Next
             Else
                 If openType = TBoxType Then
-                    tBox.Text = fullName
+                    tBox.Text = resText
                 ElseIf openType = TCommentType Then
-                    For k = 1 To Len(fullName) Step 254
+                    For k = 1 To Len(resText) Step 254
                         ' The comment is built piece by piece, each piece placed at its start
                         ' position k.
-                        cmt.Text(Mid(fullName, k, 254), k)
+                        cmt.Text(Mid(resText, k, 254), k)
                     Next
                 End If
             End If
@@ -455,7 +455,7 @@ Partial Public Module Main
             Try
                 ' Reset the whole text to Arial 10 regular first, so the runs laid on top start
                 ' from a known base.
-                With CurSelection.Characters(Start:=1, Length:=Len(fullName)).Font
+                With CurSelection.Characters(Start:=1, Length:=Len(resText)).Font
                     .name = "Arial"
                     .FontStyle = "Regular"
                     .Size = 10

@@ -89,12 +89,12 @@ Partial Public Module Main
                 ' Each failed paste waits 100 ms and tries again. After 5 failures in a row
                 ' the user is asked. Retry starts a fresh count of 5, and any other answer
                 ' rethrows the error.
-                Dim fs As Boolean = True
+                Dim mustRetry As Boolean = True
                 Dim retryCount As Integer = 0
-                While (fs)
+                While (mustRetry)
                     Try
                         Util.CurSheet.PasteSpecial()
-                        fs = False
+                        mustRetry = False
                     Catch ex As Exception
                         retryCount += 1
                         If (retryCount > 4) Then
@@ -129,14 +129,14 @@ Partial Public Module Main
                 Util.CurSelection.AddIndent = addIndent
                 Util.CurSelection.IndentLevel = indentLevel
             Else
-                Dim fs As Boolean = True
+                Dim mustRetry As Boolean = True
                 Dim retryCount As Integer = 0
                 ' Same retry rule as the merged case: 5 failures in a row, then the user
                 ' chooses Retry or Cancel.
-                While (fs)
+                While (mustRetry)
                     Try
                         Util.CurSheet.PasteSpecial()
-                        fs = False
+                        mustRetry = False
                     Catch ex As Exception
                         retryCount += 1
                         If (retryCount > 4) Then

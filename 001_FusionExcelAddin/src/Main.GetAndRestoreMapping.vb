@@ -15,7 +15,7 @@ Partial Module Main
         Dim theChart As Excel.Chart
         Dim theShape As Excel.Shape
         Dim k As Integer
-        Dim theStr As String
+        Dim shtName As String
 
         returnStr = ""
         ' A1 holds the address, C1 the sheet name and C2 the open type. These also overwrite the
@@ -24,14 +24,14 @@ Partial Module Main
         sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value
         openType = CInt(fusBook.Sheets(FusionRefSheet).Range("C2").value)
 
-        theStr = Util.GetRefSheet(sheetName)
+        shtName = Util.GetRefSheet(sheetName)
 
         Select Case openType
             Case ChartType
                 ' An empty address means the chart sheet itself. Otherwise the text is in a
                 ' mapping shape.
                 If address <> "" Then
-                    theShape = fusBook.Sheets(theStr).Shapes(address + ChartMapping)
+                    theShape = fusBook.Sheets(shtName).Shapes(address + ChartMapping)
 
                     If Not theShape Is Nothing Then
                         returnStr = theShape.TextFrame.Characters().Text
@@ -39,7 +39,7 @@ Partial Module Main
                         returnStr = ""
                     End If
                 Else
-                    theChart = fusBook.Charts(theStr)
+                    theChart = fusBook.Charts(shtName)
 
                     ' ChartTitle can only be read once the chart has a title, so reading also
                     ' turns the title on.
@@ -51,9 +51,9 @@ Partial Module Main
                 End If
             Case CellType
                 ' Text gives the displayed, formatted text rather than the raw value.
-                returnStr = fusBook.Sheets(theStr).Range(address).Text
+                returnStr = fusBook.Sheets(shtName).Range(address).Text
             Case TBoxType
-                theShape = fusBook.Sheets(theStr).Shapes(address + TBoxMapping)
+                theShape = fusBook.Sheets(shtName).Shapes(address + TBoxMapping)
                 If Not theShape Is Nothing Then
                     ' Characters().Text can cut long text short, so it is read 250 characters at a
                     ' time. For example, 600 characters are read from 1, 251 and 501, and the last
@@ -65,7 +65,7 @@ Partial Module Main
                     returnStr = ""
                 End If
             Case TCommentType
-                theShape = fusBook.Sheets(theStr).Shapes(address + CommentMapping)
+                theShape = fusBook.Sheets(shtName).Shapes(address + CommentMapping)
                 If Not theShape Is Nothing Then
                     For k = 1 To theShape.TextFrame.Characters().Count Step 250
                         returnStr = returnStr & theShape.TextFrame.Characters(k, 250).Text
@@ -85,22 +85,22 @@ Partial Module Main
     Sub RestoreMappingInfo()
         Dim theChart As Excel.Chart
         Dim theShape As Excel.Shape
-        Dim theStr As String
+        Dim shtName As String
 
 
         address = fusBook.Sheets(FusionRefSheet).Range("A1").value
         sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value
         openType = CInt(fusBook.Sheets(FusionRefSheet).Range("C2").value)
 
-        theStr = Util.GetRefSheet(sheetName)
+        shtName = Util.GetRefSheet(sheetName)
 
         Select Case openType
             Case ChartType
                 If address <> "" Then
-                    theShape = fusBook.Sheets(theStr).Shapes(address + ChartMapping)
+                    theShape = fusBook.Sheets(shtName).Shapes(address + ChartMapping)
                     theShape.TextFrame.Characters().Text = ""
                 Else
-                    theChart = fusBook.Charts(theStr)
+                    theChart = fusBook.Charts(shtName)
 
                     If theChart.HasTitle = False Then
                         theChart.HasTitle = True
@@ -110,12 +110,12 @@ Partial Module Main
                 End If
 
             Case CellType
-                fusBook.Sheets(theStr).Range(address).value = ""
+                fusBook.Sheets(shtName).Range(address).value = ""
             Case TBoxType
-                theShape = fusBook.Sheets(theStr).Shapes(address + TBoxMapping)
+                theShape = fusBook.Sheets(shtName).Shapes(address + TBoxMapping)
                 theShape.TextFrame.Characters().Text = ""
             Case TCommentType
-                theShape = fusBook.Sheets(theStr).Shapes(address + CommentMapping)
+                theShape = fusBook.Sheets(shtName).Shapes(address + CommentMapping)
                 theShape.TextFrame.Characters().Text = ""
         End Select
 

@@ -5,9 +5,9 @@ Partial Public Module Main
 
 #Region "Restore Source Color"
     Public Sub RestoreBkgrdColour()
-        Dim ori_txt_box As Excel.TextBox
+        Dim fus_txtbx As Excel.TextBox
         Dim ori_txtbx As Excel.TextBox = Nothing
-        ori_txt_box = Nothing
+        fus_txtbx = Nothing
 
         ' Row 1 of FusionRefSheet holds the address in A1, the colour index in B1 and the sheet
         ' name in C1; a negative colour means no saved colour.
@@ -65,28 +65,28 @@ Partial Public Module Main
                 Case TBoxType, TCommentType 'textbox
                     If address <> "" Then
                         ori_txtbx = oriBook.Sheets(sheetName).Shapes(address).DrawingObject
-                        ori_txt_box = fusBook.Sheets(sheetName).Shapes(address).DrawingObject
+                        fus_txtbx = fusBook.Sheets(sheetName).Shapes(address).DrawingObject
                         Try
                             If color < 0 Then
                                 ' Val takes the leading number of the version string, so "12.0"
                                 ' gives 12 and uses xlColorIndexAutomatic.
                                 If Val(CurApp.Version) < 12 Then
                                     ori_txtbx.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
-                                    ori_txt_box.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
+                                    fus_txtbx.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexNone
                                 Else
                                     ori_txtbx.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexAutomatic
-                                    ori_txt_box.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexAutomatic
+                                    fus_txtbx.Interior.ColorIndex = Excel.XlColorIndex.xlColorIndexAutomatic
                                 End If
                             Else
                                 ori_txtbx.Interior.ColorIndex = color
-                                ori_txt_box.Interior.ColorIndex = color
+                                fus_txtbx.Interior.ColorIndex = color
                             End If
                         Finally
                             If ori_txtbx IsNot Nothing Then
                                 ReleaseObject(ori_txtbx)
                             End If
-                            If ori_txt_box IsNot Nothing Then
-                                ReleaseObject(ori_txt_box)
+                            If fus_txtbx IsNot Nothing Then
+                                ReleaseObject(fus_txtbx)
                             End If
                         End Try
                     Else
@@ -110,7 +110,7 @@ Partial Public Module Main
         Dim usedRight As Integer
         Dim usedBottom As Long
         Dim dirty As Boolean
-        Dim nextCell1 As Excel.Range = Nothing
+        Dim cell As Excel.Range = Nothing
         '
         SetBusy()
         SetCell()
@@ -135,36 +135,36 @@ Partial Public Module Main
                     End If
                     GetCurCell()
                     Try
-                        nextCell1 = CurApp.ActiveCell
+                        cell = CurApp.ActiveCell
                         dirty = False
                         ' Each pass moves one row down in the same column until a cell is found
                         ' that SkipCell does not skip.
                         While Not dirty
-                            If nextCell1.Row < usedBottom Then
+                            If cell.Row < usedBottom Then
                                 ' The cell passed over is released before the one below is kept.
-                                Dim below As Excel.Range = CurSheet.Cells(nextCell1.Row + 1, nextCell1.Column)
-                                ReleaseObject(nextCell1)
-                                nextCell1 = below
-                                If Not SkipCell(nextCell1, True) Then
+                                Dim below As Excel.Range = CurSheet.Cells(cell.Row + 1, cell.Column)
+                                ReleaseObject(cell)
+                                cell = below
+                                If Not SkipCell(cell, True) Then
                                     dirty = True
-                                    currentRow = nextCell1.Row
+                                    currentRow = cell.Row
                                     CurSheet.Activate()
-                                    nextCell1.Select()
+                                    cell.Select()
                                 Else
                                     ' Exit Sub here and at the end of the used range still runs
                                     ' both Finally blocks, so the cell, sheet and busy state are
                                     ' released without cleaning any cell, and currentRow is left
                                     ' at -1.
-                                    If nextCell1.Row = usedBottom Then
+                                    If cell.Row = usedBottom Then
                                         currentRow = -1
                                         Exit Sub
                                     End If
                                     ' A skipped cell still adds to cur when it holds a value or an
                                     ' error, so cur/tot counts it; empty skipped cells add
                                     ' nothing.
-                                    If IsError(nextCell1.Value) Then
+                                    If IsError(cell.Value) Then
                                         cur += 1
-                                    ElseIf Not nextCell1.Value Is Nothing Then
+                                    ElseIf Not cell.Value Is Nothing Then
                                         cur += 1
                                     End If
                                 End If
@@ -175,11 +175,11 @@ Partial Public Module Main
                         End While
                         ' The refs are saved before CleanupCell, which reads the address and sheet
                         ' back from A1 and C1 of FusionRefSheet.
-                        SaveCellRefs(nextCell1.Address, nextCell1.MergeCells)
+                        SaveCellRefs(cell.Address, cell.MergeCells)
                         CleanupCell(cur, tot)
                     Finally
                         ReleaseCell()
-                        ReleaseObject(nextCell1)
+                        ReleaseObject(cell)
                     End Try
                 Case "on"
                     GetCurCell()
@@ -199,26 +199,22 @@ Partial Public Module Main
         End Try
     End Sub
 
-    ''' <summary>
-    ''' The local color shadows the module-level Integer and holds the original cell's value as
-    ''' text, not a colour index.
-    ''' </summary>
     Public Sub CleanupCell(ByVal cur As Long, ByVal tot As Long)
-        Dim color As String
-        Dim mark As String
+        Dim oriText As String
+        Dim fusText As String
         Dim temp1, temp2 As Object
         '
         address = fusBook.Sheets(FusionRefSheet).Range("A1").value
         sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value
         temp1 = oriBook.Sheets(sheetName).Range(address)
-        color = temp1.value
+        oriText = temp1.value
         temp2 = fusBook.Sheets(sheetName).Range(address)
-        mark = temp2.value
+        fusText = temp2.value
         mappingStr = GetMappingInfo()
         '
         'now open the client sheet and process it in the background
         FusionServer = GetFusionServerNoCreate()
-        FusionServer.CleanupCell(cur, tot, openType, color, mark, mappingStr, canClean, isCancel)
+        FusionServer.CleanupCell(cur, tot, openType, oriText, fusText, mappingStr, canClean, isCancel)
         ReplaceRefs()
     End Sub
 #End Region

@@ -35,7 +35,7 @@ Partial Public Module Main
 		Dim workSheetO As Worksheet = Nothing
 		Dim newRangeF As String = ""
 		Dim rangeName As String = ""
-		Dim chartSheetF As Worksheet = Nothing
+		Dim refSheet As Worksheet = Nothing
 		Dim i As Integer
 
 		If (Not Util.isSet()) Then
@@ -47,11 +47,11 @@ Partial Public Module Main
 		' The reference sheet holds the address in A1, colour in B1, sheet name in C1 and open
 		' type in C2. The open type is 0 for a range, 1 for a chart, 2 for a text box and 3 for a
 		' comment.
-		chartSheetF = CType(fusBook.Sheets(FusionRefSheet), Worksheet)
-		address = CStr(chartSheetF.Range("A1").Value)
-		color = CInt(chartSheetF.Range("B1").Value)
-		sheetName = CStr(chartSheetF.Range("C1").Value)
-		openType = CInt(chartSheetF.Range("C2").Value)
+		refSheet = CType(fusBook.Sheets(FusionRefSheet), Worksheet)
+		address = CStr(refSheet.Range("A1").Value)
+		color = CInt(refSheet.Range("B1").Value)
+		sheetName = CStr(refSheet.Range("C1").Value)
+		openType = CInt(refSheet.Range("C2").Value)
 
 		' Screen updating stays off while the workbooks and sheets are switched.
 		Util.CurApp.ScreenUpdating = False
@@ -82,10 +82,10 @@ Partial Public Module Main
 					Case CellType
 						'COPY THE RANGE/CELL TO GRAPHICS AREA IN EXCEL GRAPH
 						'open type is range
-						rangeFirst = CStr(chartSheetF.Range("G1").Value)
+						rangeFirst = CStr(refSheet.Range("G1").Value)
 
 						If (rangeFirst <> "") Then
-							rangeLast = CStr(chartSheetF.Range("H1").Value)
+							rangeLast = CStr(refSheet.Range("H1").Value)
 							' G1 and H1 hold the first and last cell, so "B2" and "D5" give
 							' "B2:D5".
 							newRangeF = rangeFirst & ":" & rangeLast
@@ -353,7 +353,7 @@ Partial Public Module Main
 			If FusionChart IsNot Nothing Then ReleaseObject(FusionChart)
 			If workSheetO IsNot Nothing Then ReleaseObject(workSheetO)
 			If workSheetF IsNot Nothing Then ReleaseObject(workSheetF)
-			If chartSheetF IsNot Nothing Then ReleaseObject(chartSheetF)
+			If refSheet IsNot Nothing Then ReleaseObject(refSheet)
 			' Screen updating comes back on even when the restore fails.
 			fusBook.Activate()
 			Util.CurApp.ScreenUpdating = True

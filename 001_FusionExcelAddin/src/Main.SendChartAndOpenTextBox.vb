@@ -55,12 +55,12 @@ Partial Public Module Main
             ' rethrown to the caller.
             Dim nbTrials As Integer = 0
             Dim mustRetry As Boolean = True
-            Dim flag As Integer
+            Dim openCtl As Integer
             If PreTranslateRunning Then
-                flag = PreTrWB
+                openCtl = PreTrWB
                 While mustRetry
                     Try
-                        FusionServer.ProcessCell(sourceChart, Translation, mappingStr, openType, flag, GetActiveWindow(),
+                        FusionServer.ProcessCell(sourceChart, Translation, mappingStr, openType, openCtl, GetActiveWindow(),
                                                  cur, tot, LCID, isCancel)
                         mustRetry = False
                     Catch ex As Exception
@@ -73,10 +73,10 @@ Partial Public Module Main
                     End Try
                 End While
             ElseIf AnalyseRunning Then
-                flag = AnalyWB
+                openCtl = AnalyWB
                 While mustRetry
                     Try
-                        FusionServer.ProcessCell(sourceChart, Translation, mappingStr, openType, flag, GetActiveWindow(),
+                        FusionServer.ProcessCell(sourceChart, Translation, mappingStr, openType, openCtl, GetActiveWindow(),
                                                  cur, tot, LCID, isCancel)
                         mustRetry = False
                     Catch ex As Exception
@@ -89,10 +89,10 @@ Partial Public Module Main
                     End Try
                 End While
             Else
-                flag = ManTran
+                openCtl = ManTran
                 While mustRetry
                     Try
-                        FusionServer.OpenCell(sourceChart, transChart, mappingStr, oriBook.Name, openType, flag, True,
+                        FusionServer.OpenCell(sourceChart, transChart, mappingStr, oriBook.Name, openType, openCtl, True,
                                               GetActiveWindow())
                         ' The retry is stopped before highlighting, so a failure there does not
                         ' send OpenCell again.

@@ -1,4 +1,4 @@
-Imports GarvanorCOMAddIn = Microsoft.Office.Interop.Excel
+Imports Excel = Microsoft.Office.Interop.Excel
 
 
 Partial Public Module Main
@@ -45,7 +45,7 @@ Partial Public Module Main
         GetCurSel()
         GetCurCell()
         Try
-            If TypeOf CurSheet Is GarvanorCOMAddIn.Worksheet Then
+            If TypeOf CurSheet Is Excel.Worksheet Then
                 sheetName = CurSheet.Name
                 ' TypeName tells a cell selection from a text box. Any other selection type leaves
                 ' the original's selection as it is.
@@ -62,7 +62,7 @@ Partial Public Module Main
                     CurSheet = oriBook.ActiveSheet
                     CurSheet.Shapes.Item(address).Select()
                 End If
-            ElseIf TypeOf CurSheet Is GarvanorCOMAddIn.Chart Then
+            ElseIf TypeOf CurSheet Is Excel.Chart Then
                 sheetName = CurSheet.Name
                 oriBook.Sheets(sheetName).Activate()
             End If
@@ -90,7 +90,7 @@ Partial Public Module Main
         HandleError("Fusion")
     End Sub
     Public Sub Analyse()
-        Dim FusionRange As GarvanorCOMAddIn.Worksheet
+        Dim refSheet As Excel.Worksheet
         GetCurWorkbook()
         Try
             If CurBook Is Nothing Then
@@ -103,9 +103,9 @@ Partial Public Module Main
                 ' book is one of the pair.
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     fusBook.Activate()
-                    FusionRange = fusBook.Worksheets(FusionRefSheet)
+                    refSheet = fusBook.Worksheets(FusionRefSheet)
                     Try
-                        If FusionRange.Range("A1").Value <> "" Then
+                        If refSheet.Range("A1").Value <> "" Then
                             MsgBox(msgAnalyseCellOpen, MsgBoxStyle.Exclamation, titleFusionExclamation)
                             Call SetReady()
                             Exit Sub
@@ -113,7 +113,7 @@ Partial Public Module Main
                     Finally
                         ' Released in Finally, so the early Exit Sub does not keep the COM
                         ' reference.
-                        ReleaseObject(FusionRange)
+                        ReleaseObject(refSheet)
                     End Try
                     ' Activating the original makes the active workbook read below the original,
                     ' so the analysis runs on its path.
@@ -147,14 +147,14 @@ Partial Public Module Main
             If bReady Then
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     fusBook.Activate()
-                    Dim FusionRange As GarvanorCOMAddIn.Worksheet = fusBook.Worksheets(FusionRefSheet)
+                    Dim refSheet As Excel.Worksheet = fusBook.Worksheets(FusionRefSheet)
                     Try
-                        If FusionRange.Range("A1").Value <> "" Then
+                        If refSheet.Range("A1").Value <> "" Then
                             MsgBox(msgPreTranCellOpen, MsgBoxStyle.Exclamation, titleFusionExclamation)
                             Exit Sub
                         End If
                     Finally
-                        ReleaseObject(FusionRange)
+                        ReleaseObject(refSheet)
                     End Try
                     ' In the paired case a translated document already exists, so confirmation is
                     ' always asked.
@@ -196,15 +196,15 @@ Partial Public Module Main
             ElseIf isSet() And Not fusBook Is Nothing And Not oriBook Is Nothing Then
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     fusBook.Activate()
-                    Dim FusionRange As GarvanorCOMAddIn.Worksheet = fusBook.Worksheets(FusionRefSheet)
+                    Dim refSheet As Excel.Worksheet = fusBook.Worksheets(FusionRefSheet)
                     Try
-                        If FusionRange.Range("A1").Value <> "" Then
+                        If refSheet.Range("A1").Value <> "" Then
                             MsgBox(msgCleanupCellOpen, MsgBoxStyle.Exclamation, titleFusionExclamation)
                             Call SetReady()
                             Exit Sub
                         End If
                     Finally
-                        ReleaseObject(FusionRange)
+                        ReleaseObject(refSheet)
                     End Try
                     oriBook.Activate()
                 End If

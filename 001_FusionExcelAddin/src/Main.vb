@@ -584,7 +584,7 @@ Err2:
         Dim colStep As Integer = 0
         Dim msgNoCell As String = ""
         Dim oriSheet As Excel.Worksheet
-        Dim nextCell1 As Excel.Range = Nothing
+        Dim cell As Excel.Range = Nothing
 
         If isSet() = False Then
             If SetDocs(False) = False Then
@@ -631,36 +631,36 @@ Err2:
             End If
             ' Validity is judged on the original book, as OpenCell does.
             oriSheet = oriBook.Worksheets(sheetName)
-            nextCell1 = oriSheet.Range(address)
+            cell = oriSheet.Range(address)
             If NextCell <> "on" Then
                 FindUsedRange(oriSheet, usedTop, usedBottom, usedLeft, usedRight)
                 ' Each pass moves one cell in the direction until a cell is found that SkipCell
                 ' does not skip; the used range's edge ends the walk with nothing opened.
                 Do
-                    If nextCell1.Row + rowStep < usedTop Or nextCell1.Row + rowStep > usedBottom Or _
-                        nextCell1.Column + colStep < usedLeft Or nextCell1.Column + colStep > usedRight Then
+                    If cell.Row + rowStep < usedTop Or cell.Row + rowStep > usedBottom Or _
+                        cell.Column + colStep < usedLeft Or cell.Column + colStep > usedRight Then
                         If Not PreTranslateRunning And Not AnalyseRunning Then
                             MsgBox(msgNoCell, MsgBoxStyle.Exclamation, titleFusionExclamation)
                         End If
                         Exit Sub
                     End If
-                    nextCell1 = oriSheet.Cells(nextCell1.Row + rowStep, nextCell1.Column + colStep)
-                Loop While SkipCell(nextCell1, True)
+                    cell = oriSheet.Cells(cell.Row + rowStep, cell.Column + colStep)
+                Loop While SkipCell(cell, True)
             End If
-            currentRow = nextCell1.Row
+            currentRow = cell.Row
             isPTCellEmpty = False
 
             ' Both books select the cell and the target stays active, as after OpenCell, so the
             ' translation is pasted into the target.
             oriBook.Activate()
             oriSheet.Activate()
-            nextCell1.Select()
+            cell.Select()
             fusBook.Activate()
             fusBook.Worksheets(sheetName).Activate()
-            fusBook.Worksheets(sheetName).Range(nextCell1.Address).Select()
-            DoOpenCell(nextCell1.Address, cur, tot)
+            fusBook.Worksheets(sheetName).Range(cell.Address).Select()
+            DoOpenCell(cell.Address, cur, tot)
         Finally
-            ReleaseObject(nextCell1)
+            ReleaseObject(cell)
             SetReady()
         End Try
     End Sub

@@ -276,14 +276,14 @@ Public Module Tools
                 Next 'sheets
 
                 ' Translate Chartsheets
-                Dim bSheetWasHidden1 As Boolean
+                Dim bChartWasHidden As Boolean
                 ' Chart sheets come after all worksheets. The fusion copy is activated first so
                 ' the original ends up active. Only xlSheetHidden chart sheets are revealed, in
                 ' both books, and only while skipHidden is off.
                 For Each ochartsheet As Microsoft.Office.Interop.Excel.Chart In oriBook.Charts
-                    bSheetWasHidden1 = False
+                    bChartWasHidden = False
                     If Not skipHidden And ochartsheet.Visible = XlSheetVisibility.xlSheetHidden Then
-                        bSheetWasHidden1 = True
+                        bChartWasHidden = True
                         ochartsheet.Visible = True
                         fusBook.Charts(ochartsheet.Name).Visible = True
                     End If
@@ -300,7 +300,7 @@ Public Module Tools
                         End If
                     End If
 
-                    If bSheetWasHidden1 Then
+                    If bChartWasHidden Then
                         ochartsheet.Visible = XlSheetVisibility.xlSheetHidden
                         fusBook.Charts(ochartsheet.Name).Visible = XlSheetVisibility.xlSheetHidden
                     End If

@@ -1387,25 +1387,25 @@ LStr:
                 Exit Sub
             End If
 
-            Dim refSheet As String
+            Dim selType As String
 
             If TypeOf CurSheet Is Worksheet Then
-                refSheet = TypeName(CurSelection)
-                If refSheet = "Range" Then
+                selType = TypeName(CurSelection)
+                If selType = "Range" Then
                     address = CurSelection.Address()
                     sheetName = CurSheet.Name
                     openType = CellType
-                ElseIf refSheet = "ChartObject" Or refSheet = "ChartArea" Or _
-                        refSheet = "Axis" Or refSheet = "AxisTitle" Or _
-                        refSheet = "ChartTitle" Or refSheet = "Legend" Or _
-                        refSheet = "LegendEntry" Or refSheet = "PlotArea" Or _
-                        refSheet = "Series" Or refSheet = "DataTable" Then
+                ElseIf selType = "ChartObject" Or selType = "ChartArea" Or _
+                        selType = "Axis" Or selType = "AxisTitle" Or _
+                        selType = "ChartTitle" Or selType = "Legend" Or _
+                        selType = "LegendEntry" Or selType = "PlotArea" Or _
+                        selType = "Series" Or selType = "DataTable" Then
                     ' Any of the chart element selections above resolves to the whole embedded
                     ' chart, keyed by the name of its ChartObject.
                     address = CurChart.Parent.name
                     sheetName = CurSheet.Name
                     openType = ChartType
-                ElseIf refSheet = "TextBox" Then
+                ElseIf selType = "TextBox" Then
                     address = CurSelection.name
                     sheetName = CurSheet.Name
                     If CurSelection.ShapeRange(1).Type = Microsoft.Office.Core.MsoShapeType.msoTextBox Then
@@ -1422,7 +1422,7 @@ LStr:
 
             Dim chSheet As String = GetRefSheet(sheetName)
             Dim tBox As Shape
-            Dim CVal As Chart
+            Dim refChart As Chart
 
             ' openType 0 is a cell, 1 a chart, 2 a text box and 3 a comment. A cell's mapping sits
             ' at the same address on the companion sheet. A shape's mapping sits in the
@@ -1435,8 +1435,8 @@ LStr:
                     Else
                         ' For a chart sheet, the companion is a chart sheet and its chart title is
                         ' what gets cleared.
-                        CVal = fusBook.Charts(chSheet)
-                        CVal.ChartTitle.Caption = ""
+                        refChart = fusBook.Charts(chSheet)
+                        refChart.ChartTitle.Caption = ""
                     End If
                 Case CellType
                     fusBook.Sheets(chSheet).Range(address).value = ""
