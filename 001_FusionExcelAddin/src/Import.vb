@@ -45,14 +45,14 @@ Public Module Import
                 For Each sourceSheet In oriBook.Worksheets
                     ' Sheets with protected contents are skipped whatever their visibility; hidden
                     ' sheets are exported only when skipHidden is False.
-                    If (CInt(sourceSheet.Visible) = -1 Or (sourceSheet.Visible = Excel.XlSheetVisibility.xlSheetHidden And Not skipHidden)) AndAlso Not sourceSheet.ProtectContents Then
+                    If (sourceSheet.Visible = Excel.XlSheetVisibility.xlSheetVisible Or (sourceSheet.Visible = Excel.XlSheetVisibility.xlSheetHidden And Not skipHidden)) AndAlso Not sourceSheet.ProtectContents Then
                         FindUsedRange(sourceSheet, TotalRowStart, TotalRowFinal, TotalColStart, TotalColFinal)
                         For row = TotalRowStart To TotalRowFinal
                             For column = TotalColStart To TotalColFinal
                                 sourceRange = sourceSheet.Cells(row, column)
                                 ' Only the top-left cell of a merged area gets past this test, so
                                 ' merged text is written once, not once per covered cell.
-                                If CBool(sourceRange.MergeCells) AndAlso (CBool(sourceRange.MergeArea.Row < row Or sourceRange.MergeArea.Column < column)) Then
+                                If CBool(sourceRange.MergeCells) AndAlso (sourceRange.MergeArea.Row < row Or sourceRange.MergeArea.Column < column) Then
                                     'Test is cell is hidden (this action can take significant time and should be purposeful)
                                 ElseIf Not sourceRange.Value() Is Nothing And Not sourceRange.HasFormula And (Not skipHidden Or Not CheckHiddenRange(sourceRange)) Then
                                     ' Text is the displayed, formatted string, not the raw value;
@@ -87,16 +87,16 @@ Public Module Import
                                     myStreamWriter.WriteLine(str_item)
                                 End If
                                 For i = LBound(chartAxes) To UBound(chartAxes)
-                                    If AdvanceTrim(chartAxes((i))) <> "" Then
-                                        str_item = chartAxes((i))
+                                    If AdvanceTrim(chartAxes(i)) <> "" Then
+                                        str_item = chartAxes(i)
                                         str_item = Replace(str_item, vbCrLf, vbLf)
                                         str_item = Replace(str_item, vbLf, vbCrLf)
                                         myStreamWriter.WriteLine(str_item)
                                     End If
                                 Next
                                 For i = LBound(chartSeries) To UBound(chartSeries)
-                                    If AdvanceTrim(chartSeries((i))) <> "" Then
-                                        str_item = chartSeries((i))
+                                    If AdvanceTrim(chartSeries(i)) <> "" Then
+                                        str_item = chartSeries(i)
                                         str_item = Replace(str_item, vbCrLf, vbLf)
                                         str_item = Replace(str_item, vbLf, vbCrLf)
                                         myStreamWriter.WriteLine(str_item)
@@ -106,14 +106,14 @@ Public Module Import
                         Next
                         For Each shapeObj In sourceSheet.Shapes
                             If shapeObj.Type = MsoShapeType.msoTextBox Or shapeObj.Type = MsoShapeType.msoComment Then
-                                checkRange = sourceSheet.Range(CType(shapeObj, Excel.Shape).TopLeftCell, CType(shapeObj, Excel.Shape).BottomRightCell)
+                                checkRange = sourceSheet.Range(shapeObj.TopLeftCell, shapeObj.BottomRightCell)
                                 If Not skipHidden Or Not CheckHiddenRange(checkRange) Then
                                     str_item = ""
                                     ' Text is read in slices of 250 characters; a 600-character
                                     ' box is read from positions 1, 251 and 501, the last slice
                                     ' holding 100.
-                                    For row = 1 To CType(shapeObj, Excel.Shape).TextFrame.Characters().Count Step 250
-                                        str_item = str_item + CType(shapeObj, Excel.Shape).TextFrame.Characters(row, 250).Text
+                                    For row = 1 To shapeObj.TextFrame.Characters().Count Step 250
+                                        str_item = str_item + shapeObj.TextFrame.Characters(row, 250).Text
                                     Next
                                     str_item = Replace(str_item, vbCrLf, vbLf)
                                     str_item = Replace(str_item, vbLf, vbCrLf)
@@ -126,7 +126,7 @@ Public Module Import
                 ' Chart sheets are handled apart from embedded charts: an empty sheet name is
                 ' passed and no protection test applies.
                 For Each sourceChart In oriBook.Charts
-                    If CInt(sourceChart.Visible) = -1 Or (Not skipHidden And sourceChart.Visible = Excel.XlSheetVisibility.xlSheetHidden) Then
+                    If sourceChart.Visible = Excel.XlSheetVisibility.xlSheetVisible Or (Not skipHidden And sourceChart.Visible = Excel.XlSheetVisibility.xlSheetHidden) Then
                         chartName = sourceChart.Name
                         GetChartTitle(oriBook, "", chartName)
                         GetChartAxes(oriBook, "", chartName)
@@ -138,16 +138,16 @@ Public Module Import
                             myStreamWriter.WriteLine(str_item)
                         End If
                         For i = LBound(chartAxes) To UBound(chartAxes)
-                            If AdvanceTrim(chartAxes((i))) <> "" Then
-                                str_item = chartAxes((i))
+                            If AdvanceTrim(chartAxes(i)) <> "" Then
+                                str_item = chartAxes(i)
                                 str_item = Replace(str_item, vbCrLf, vbLf)
                                 str_item = Replace(str_item, vbLf, vbCrLf)
                                 myStreamWriter.WriteLine(str_item)
                             End If
                         Next
                         For j = LBound(chartSeries) To UBound(chartSeries)
-                            If AdvanceTrim(chartSeries((j))) <> "" Then
-                                str_item = chartSeries((j))
+                            If AdvanceTrim(chartSeries(j)) <> "" Then
+                                str_item = chartSeries(j)
                                 str_item = Replace(str_item, vbCrLf, vbLf)
                                 str_item = Replace(str_item, vbLf, vbCrLf)
                                 myStreamWriter.WriteLine(str_item)

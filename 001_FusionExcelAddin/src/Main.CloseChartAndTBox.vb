@@ -77,14 +77,14 @@ Partial Public Module Main
 
                 End Try
                 Try
-                    If (CType(chart, Excel.Chart).HasAxis(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary)) Then
+                    If (chart.HasAxis(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary)) Then
                         chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resLines(4)
                     End If
                 Catch sysExcep As Exception
 
                 End Try
                 Try
-                    If (CType(chart, Excel.Chart).HasAxis(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary)) Then
+                    If (chart.HasAxis(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary)) Then
                         chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlSecondary).AxisTitle.Characters().Text = resLines(5)
                     End If
                 Catch sysExcep As Exception

@@ -93,12 +93,10 @@ Try
             ' Both windows scroll to the same row and column so the source and translation stay
             ' side by side.
             objRange.Copy()
-            Dim wordRange As Excel.Range = objRange
-            oriBook.Windows(1).ScrollRow = wordRange.Row
-            oriBook.Windows(1).ScrollColumn = wordRange.Column
-            fusBook.Windows(1).ScrollRow = wordRange.Row
-            fusBook.Windows(1).ScrollColumn = wordRange.Column
-            wordRange = Nothing
+            oriBook.Windows(1).ScrollRow = objRange.Row
+            oriBook.Windows(1).ScrollColumn = objRange.Column
+            fusBook.Windows(1).ScrollRow = objRange.Row
+            fusBook.Windows(1).ScrollColumn = objRange.Column
         End If
 
         trying = True

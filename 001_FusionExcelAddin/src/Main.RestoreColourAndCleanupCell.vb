@@ -202,14 +202,11 @@ Partial Public Module Main
     Public Sub CleanupCell(ByVal cur As Long, ByVal tot As Long)
         Dim oriText As String
         Dim fusText As String
-        Dim temp1, temp2 As Object
         '
         address = fusBook.Sheets(FusionRefSheet).Range("A1").value
         sheetName = fusBook.Sheets(FusionRefSheet).Range("C1").value
-        temp1 = oriBook.Sheets(sheetName).Range(address)
-        oriText = temp1.value
-        temp2 = fusBook.Sheets(sheetName).Range(address)
-        fusText = temp2.value
+        oriText = oriBook.Sheets(sheetName).Range(address).value
+        fusText = fusBook.Sheets(sheetName).Range(address).value
         mappingStr = GetMappingInfo()
         '
         'now open the client sheet and process it in the background

@@ -131,11 +131,8 @@ OpenRetry:
 
     Sub CloseCell(Manual As Boolean)
 
-        Dim res As Integer
-
         If Not Util.isSet Then
-            res = SetDocs(False)
-            If Not res Then
+            If Not SetDocs(False) Then
                 Exit Sub
             End If
         End If
@@ -179,11 +176,8 @@ OpenRetry:
 
     Sub CloseChart(Manual As Boolean)
 
-        Dim res As Integer
-
         If Not Util.isSet Then
-            res = SetDocs(False)
-            If Not res Then
+            If Not SetDocs(False) Then
                 Exit Sub
             End If
         End If

@@ -97,8 +97,7 @@ Partial Public Module Main
                 MsgBox(msgProcessNoFile, MsgBoxStyle.OkOnly, titleFusionExclamation)
                 Exit Sub
             End If
-            Dim bReady As Boolean = SetDocs(True)
-            If bReady Then
+            If SetDocs(True) Then
                 ' The text comparison ignores case. The open-cell check runs only when the active
                 ' book is one of the pair.
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
@@ -143,8 +142,7 @@ Partial Public Module Main
                 MsgBox(msgProcessNoFile, MsgBoxStyle.OkOnly, titleFusionExclamation)
                 Exit Sub
             End If
-            Dim bReady As Boolean = SetDocs(True)
-            If bReady Then
+            If SetDocs(True) Then
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     fusBook.Activate()
                     Dim refSheet As Excel.Worksheet = fusBook.Worksheets(FusionRefSheet)

@@ -242,7 +242,7 @@ Public Module Util
 
         For i = 1 To CurApp.Workbooks.Count
             Try
-                If StrComp(CType(CurApp.Workbooks(i), Workbook).FullName, aFileName, vbTextCompare) = 0 Then
+                If StrComp(CurApp.Workbooks(i).FullName, aFileName, vbTextCompare) = 0 Then
                     GetWorkbook = CurApp.Workbooks(i)
                     Exit For
                 End If
