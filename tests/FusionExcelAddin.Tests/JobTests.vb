@@ -1,4 +1,4 @@
-' One test per Excel job (X1-X20 in shared/JOBS.md), through the add-in as the host loads it.
+' One test per task of the Excel add-in, through the add-in as the host loads it.
 Imports Microsoft.Office.Interop.Excel
 
 Public Class JobTests
@@ -9,7 +9,7 @@ Public Class JobTests
         XL.Start(True, Cells.Split("|"c).Concat(more).ToArray())
     End Sub
 
-    <Fact> Public Sub X01_OpenWorkbookForTranslation()
+    <Fact> Public Sub OpenWorkbookForTranslation()
         StartPair()
         Dim copy As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_(Fusion).xlsx")
         Assert.True(IO.File.Exists(copy))
@@ -20,7 +20,7 @@ Public Class JobTests
         Assert.Contains("FusionRefSheet1", IO.File.ReadAllText(copy))
     End Sub
 
-    <Fact> Public Sub X02_OpenSelectedCell()
+    <Fact> Public Sub OpenSelectedCell()
         StartPair()
         Run("select A1")
         Assert.True(Addin.PressShortcut("Alt+Home"))
@@ -30,7 +30,7 @@ Public Class JobTests
         Assert.Equal("$A$1", Ref("A1"))
     End Sub
 
-    <Fact> Public Sub X03_OpenSelectedChart()
+    <Fact> Public Sub OpenSelectedChart()
         StartPair("add chart D5 Sales|North|South")
         Run("select chart Chart 1")
         Assert.True(Addin.Click("Open Selection"))
@@ -39,7 +39,7 @@ Public Class JobTests
         Assert.Equal("Chart 1", Ref("A1"))
     End Sub
 
-    <Fact> Public Sub X04_OpenSelectedTextBoxAndComment()
+    <Fact> Public Sub OpenSelectedTextBoxAndComment()
         StartPair("add textbox D1 Text box words", "add comment B3 A comment here")
         Run("select shape TextBox 1")
         Assert.True(Addin.Click("Open Selection"))
@@ -49,7 +49,7 @@ Public Class JobTests
         Assert.Equal({"OpenCell(Text box words|Text box words||book.xlsx|2)", "OpenCell(A comment here|A comment here||book.xlsx|3)"}, Calls("OpenCell"))
     End Sub
 
-    <Fact> Public Sub X05_CloseCellWithTranslationOpensNext()
+    <Fact> Public Sub CloseCellWithTranslationOpensNext()
         StartPair()
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -62,7 +62,7 @@ Public Class JobTests
         Assert.Equal(-4142, CInt(Fus().Range("A1").Interior.ColorIndex))
     End Sub
 
-    <Fact> Public Sub X06_CloseChartWithTranslation()
+    <Fact> Public Sub CloseChartWithTranslation()
         StartPair("add chart D5 Sales|North|South")
         Run("select chart Chart 1")
         Addin.PressShortcut("Alt+Home")
@@ -74,7 +74,7 @@ Public Class JobTests
         Assert.Equal("", Ref("A1"))
     End Sub
 
-    <Fact> Public Sub X07_CloseTextBoxWithHtml()
+    <Fact> Public Sub CloseTextBoxWithHtml()
         StartPair("add textbox D1 Text box words")
         Run("select shape TextBox 1")
         Addin.PressShortcut("Alt+Home")
@@ -86,7 +86,7 @@ Public Class JobTests
         Assert.Equal("TU1", CType(Wb("book_(Fusion).xlsx").Sheets("FusionRefSheet1"), Worksheet).Shapes.Item("TextBox 1_TBoxMapping").TextFrame.Characters().Text)
     End Sub
 
-    <Fact> Public Sub X08_CloseManually()
+    <Fact> Public Sub CloseManually()
         StartPair()
         Fusion.Server.Store("Hello world", "Bonjour le monde")
         Run("select A1")
@@ -101,7 +101,7 @@ Public Class JobTests
         Assert.Single(Calls("OpenCell"))
     End Sub
 
-    <Fact> Public Sub X09_OpenNextCellFromFusion()
+    <Fact> Public Sub OpenNextCellFromFusion()
         StartPair()
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -111,7 +111,7 @@ Public Class JobTests
         Assert.Equal(-4142, CInt(Fus().Range("A1").Interior.ColorIndex))
     End Sub
 
-    <Fact> Public Sub X10_RestoreSource()
+    <Fact> Public Sub RestoreSource()
         StartPair()
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -121,7 +121,7 @@ Public Class JobTests
         Assert.Equal("", Ref("A1"))
     End Sub
 
-    <Fact> Public Sub X11_Analyse()
+    <Fact> Public Sub Analyse()
         XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words"}).ToArray())
         Assert.True(Addin.Click("Analyse"))
         Assert.Equal({"AnalyseXL(" & Book & ")"}, Calls("AnalyseXL"))
@@ -130,7 +130,7 @@ Public Class JobTests
         Assert.Equal(1, Wb("book.xlsx").Sheets.Count)
     End Sub
 
-    <Fact> Public Sub X12_Pretranslate()
+    <Fact> Public Sub Pretranslate()
         XL.Start(False, Cells.Split("|"c).Concat({"add chart D5 Sales|North|South"}).ToArray())
         Fusion.Server.Store("Hello world", "Bonjour le monde")
         Fusion.Server.Store("Sales", "Ventes")
@@ -143,7 +143,7 @@ Public Class JobTests
         Assert.Equal({"ProcessComplete(2|True|0|)"}, Calls("ProcessComplete"))
     End Sub
 
-    <Fact> Public Sub X13_Cleanup()
+    <Fact> Public Sub Cleanup()
         StartPair()
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -160,7 +160,7 @@ Public Class JobTests
         Assert.Equal({"ProcessComplete(3|True|0|)"}, Calls("ProcessComplete"))
     End Sub
 
-    <Fact> Public Sub X14_DisplayBookPair()
+    <Fact> Public Sub DisplayBookPair()
         StartPair()
         Wb("book.xlsx").Windows(1).WindowState = XlWindowState.xlMinimized
         Wb("book_(Fusion).xlsx").Windows(1).WindowState = XlWindowState.xlMinimized
@@ -170,7 +170,7 @@ Public Class JobTests
         Assert.Same(Wb("book_(Fusion).xlsx"), Side.App.ActiveWorkbook)
     End Sub
 
-    <Fact> Public Sub X15_WordCount()
+    <Fact> Public Sub WordCount()
         XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words", "add comment B3 A comment here", "add chart D5 Sales|North|South"}).ToArray())
         Assert.True(Addin.Click("Word Count"))
         Assert.Equal({"CountWords(book.xlsx|1)"}, Calls("CountWords"))
@@ -182,7 +182,7 @@ Public Class JobTests
         Assert.Equal("SetCountWord(Total Words|16|1)", counts(10))
     End Sub
 
-    <Fact> Public Sub X16_ClearMappingInfo()
+    <Fact> Public Sub ClearMappingInfo()
         StartPair()
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -195,19 +195,19 @@ Public Class JobTests
         Assert.Equal("Bonjour", Text(Fus(), "A1"))
     End Sub
 
-    <Fact> Public Sub X17_Companion()
+    <Fact> Public Sub Companion()
         StartPair()
         Assert.True(Addin.PressShortcut("Alt+Shift+O"))
         Assert.Equal({"Companion()"}, Calls("Companion"))
     End Sub
 
-    <Fact> Public Sub X18_ProfileOptions()
+    <Fact> Public Sub ProfileOptions()
         XL.Start(False)
         Assert.True(Addin.Click("Profile Options"))
         Assert.Equal({"Preferences(1)"}, Calls("Preferences"))
     End Sub
 
-    <Fact> Public Sub X19_SaveAsText()
+    <Fact> Public Sub SaveAsText()
         XL.Start(False, Cells.Split("|"c).Concat({"set A3 =1+2", "add textbox D1 Text box words"}).ToArray())
         Ori().Rows(2).Hidden = True
         Dim secret As Worksheet = CType(Wb("book.xlsx").Worksheets.Add(After:=Ori()), Worksheet)
@@ -223,7 +223,7 @@ Public Class JobTests
         Assert.Equal({"Hello world", "Second column", "Good morning", "Text box words", "Text on a hidden sheet"}, IO.File.ReadAllLines(txt, System.Text.Encoding.Unicode))
     End Sub
 
-    <Fact> Public Sub X02_OpenCellInACopyWithoutReferenceSheets()
+    <Fact> Public Sub OpenCellInACopyWithoutReferenceSheets()
         XL.Start(False, "set A1 Hello world")
         Dim copy As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "book_(Fusion).xlsx")
         Run("new " & copy)
@@ -239,7 +239,7 @@ Public Class JobTests
         Assert.Equal("$A$1", Ref("A1"))
     End Sub
 
-    <Fact> Public Sub X06_CloseChartAfterARefusedCellOpen()
+    <Fact> Public Sub CloseChartAfterARefusedCellOpen()
         StartPair("add chart D5 Sales|North|South")
         Run("select chart Chart 1")
         Addin.PressShortcut("Alt+Home")
@@ -251,7 +251,7 @@ Public Class JobTests
         Assert.Equal(2, CInt(CType(Fus().ChartObjects(1), ChartObject).Interior.ColorIndex))
     End Sub
 
-    <Fact> Public Sub X07_CommentTranslatedAndRestoredKeepsNoOldText()
+    <Fact> Public Sub CommentTranslatedAndRestoredKeepsNoOldText()
         StartPair("add comment B3 A comment here")
         Run("select shape Comment 1")
         Addin.PressShortcut("Alt+Home")
@@ -264,7 +264,7 @@ Public Class JobTests
         Assert.Equal("A comment here", Fus().Range("B3").Comment.Text())
     End Sub
 
-    <Fact> Public Sub X08_FailedCloseLeavesTheAddinReady()
+    <Fact> Public Sub FailedCloseLeavesTheAddinReady()
         StartPair("add chart D5 Sales|North|South", "add textbox F1 Text box words")
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -297,7 +297,7 @@ Public Class JobTests
         Assert.Equal("TextBox 2", Ref("D1"))
     End Sub
 
-    <Fact> Public Sub X10_FailedOpenOrRestoreTurnsScreenUpdatingBackOn()
+    <Fact> Public Sub FailedOpenOrRestoreTurnsScreenUpdatingBackOn()
         StartPair()
         Run("select A1")
         Addin.PressShortcut("Alt+Home")
@@ -308,7 +308,7 @@ Public Class JobTests
         Assert.True(Side.App.ScreenUpdating)
     End Sub
 
-    <Fact> Public Sub X12_PretranslateTheActiveBookBesideAPair()
+    <Fact> Public Sub PretranslateTheActiveBookBesideAPair()
         StartPair()
         Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")
         Run("new " & other)
@@ -318,7 +318,7 @@ Public Class JobTests
         Assert.Equal({"PreTranslateXL(" & other & ")"}, Calls("PreTranslateXL"))
     End Sub
 
-    <Fact> Public Sub X12_PretranslateAndCleanupEndWhenTheCopyCannotBeMade()
+    <Fact> Public Sub PretranslateAndCleanupEndWhenTheCopyCannotBeMade()
         StartPair()
         Fusion.Server.Store("Hello world", "Bonjour le monde")
         Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")
@@ -334,7 +334,7 @@ Public Class JobTests
                       "ProcessComplete(3|False|123459|Cannot open the translated copy of " & other & ")"}, Calls("ProcessComplete"))
     End Sub
 
-    <Fact> Public Sub X19_SaveAsTextOfAnotherBookKeepsThePair()
+    <Fact> Public Sub SaveAsTextOfAnotherBookKeepsThePair()
         StartPair()
         Dim other As String = IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx")
         Run("new " & other)
@@ -347,7 +347,7 @@ Public Class JobTests
         Assert.Equal({"OpenCell(Hello world|Hello world||book.xlsx|0)"}, Calls("OpenCell"))
     End Sub
 
-    <Fact> Public Sub X20_ClosingABookDropsThePair()
+    <Fact> Public Sub ClosingABookDropsThePair()
 
         StartPair()
         Run("new " & IO.Path.Combine(IO.Path.GetDirectoryName(Book), "other.xlsx"))
