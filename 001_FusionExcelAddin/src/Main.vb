@@ -211,35 +211,35 @@ Partial Public Module Main
 
     Public Sub OpenBookFusionManual()
 
-        Dim rc As String = ""
+        Dim fileName As String = ""
         If IsFusionRunning(False) = False Then
             Exit Sub
         End If
 
-        Dim rglWkBooks As Microsoft.Office.Core.FileDialog
+        Dim openDialog As Microsoft.Office.Core.FileDialog
 
-        rglWkBooks = CurApp.FileDialog(Microsoft.Office.Core.MsoFileDialogType.msoFileDialogOpen)
+        openDialog = CurApp.FileDialog(Microsoft.Office.Core.MsoFileDialogType.msoFileDialogOpen)
 
-        rglWkBooks.Title = titleFusionOpen
-        rglWkBooks.AllowMultiSelect = False
-        rglWkBooks.Filters.Clear()
+        openDialog.Title = titleFusionOpen
+        openDialog.AllowMultiSelect = False
+        openDialog.Filters.Clear()
 
-        rglWkBooks.Filters.Add("Excel Files", "*.xls; *.xlsx; *.xlsm", 1)
+        openDialog.Filters.Add("Excel Files", "*.xls; *.xlsx; *.xlsm", 1)
 
         ' Show returns -1 when the user confirms, and -1 equals True in VB. Single selection means
         ' item 1 is the only entry.
-        If rglWkBooks.Show = True And rglWkBooks.SelectedItems.Count = 1 Then
-            rc = rglWkBooks.SelectedItems.Item(1)
+        If openDialog.Show = True And openDialog.SelectedItems.Count = 1 Then
+            fileName = openDialog.SelectedItems.Item(1)
         End If
 
-        rglWkBooks = Nothing
+        openDialog = Nothing
 
-        ' An empty rc means the dialog was cancelled or nothing was chosen.
-        If rc = "" Then
+        ' An empty fileName means the dialog was cancelled or nothing was chosen.
+        If fileName = "" Then
             Exit Sub
         End If
 
-        OpenBookFusion(rc)
+        OpenBookFusion(fileName)
     End Sub
 
     '*********************************************************************
@@ -252,11 +252,11 @@ Partial Public Module Main
     ' Changes:		
     '************************************************************************
     Public Sub OpenBookFusion(ByVal strName As String)
-        Dim rc As String = ""
+        Dim fileName As String = ""
         Dim pairName As String = ""
         Dim ext As String
         Dim pair As Boolean
-        rc = strName
+        fileName = strName
         ' This is reset on every open, so a value left from a previous pair is not reused.
         isDisplayBookPair = 0 'initialize.
         ext = GetFileExtension(strName)
@@ -266,11 +266,11 @@ Partial Public Module Main
             Exit Sub
         End If
 
-        pair = IsFileFusion(rc)
+        pair = IsFileFusion(fileName)
         ' Any failure to open the file the user picked ends at Err1 with nothing else changed.
         On Error GoTo Err1
         If pair = True Then
-            pairName = rc
+            pairName = fileName
             fusBook = GetWorkbook(pairName)
             ' An already open book is reused instead of being opened a second time.
             If fusBook Is Nothing Then
@@ -278,9 +278,9 @@ Partial Public Module Main
             End If
         Else
 
-            oriBook = GetWorkbook(rc)
+            oriBook = GetWorkbook(fileName)
             If oriBook Is Nothing Then
-                oriBook = CurApp.Workbooks.Open(rc)
+                oriBook = CurApp.Workbooks.Open(fileName)
             End If
         End If
 
@@ -291,10 +291,10 @@ Partial Public Module Main
             ' The selected file is the translated copy, so the original's name is found by taking
             ' out the first occurrence of the suffix and extension, ignoring case. For example,
             ' "Book_(Fusion).xlsx" becomes "Book.xlsx".
-            rc = Replace(pairName, FusionSuffix & ext, ext, 1, 1, CompareMethod.Text)
-            oriBook = GetWorkbook(rc)
+            fileName = Replace(pairName, FusionSuffix & ext, ext, 1, 1, CompareMethod.Text)
+            oriBook = GetWorkbook(fileName)
             If oriBook Is Nothing Then
-                oriBook = CurApp.Workbooks.Open(rc)
+                oriBook = CurApp.Workbooks.Open(fileName)
             End If
             ' The handler covers finding and opening the books only; a failure while the pair is
             ' shown is raised as it is.
@@ -309,7 +309,7 @@ Partial Public Module Main
             On Error GoTo FusionSelected
             ' The copy's name is built by putting the suffix in front of the first occurrence of
             ' the extension, ignoring case. For example, "Book.xlsx" becomes "Book_(Fusion).xlsx".
-            pairName = Replace(rc, ext, FusionSuffix & ext, 1, 1, CompareMethod.Text)
+            pairName = Replace(fileName, ext, FusionSuffix & ext, 1, 1, CompareMethod.Text)
             fusBook = GetWorkbook(pairName)  'checks for already opened file
             If fusBook Is Nothing Then
                 fusBook = CurApp.Workbooks.Open(pairName)
@@ -326,7 +326,7 @@ Partial Public Module Main
 
 FusionSelected:
 
-        OpenNewBook(rc, pairName)
+        OpenNewBook(fileName, pairName)
 
 
         ' This Exit Sub is needed because the error labels below share the same body. Without it,
