@@ -1985,15 +1985,15 @@ returnGetPrevValidTableShape:
     ''' as if the segment had not been translated.
     ''' </summary>
     Public Sub DoRestoreSource()
-        Dim targetTextRng As PowerPoint.TextRange = Nothing
-        Dim sourceTextRng As PowerPoint.TextRange = Nothing
-        Dim pastArea As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
         Dim curSlideIdx As Integer
         Dim curShapeID As String
         Dim curSenIdx As Integer
-        Dim lastSenSource As Integer
-        Dim textRng As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
+        Dim nbrSenSource As Integer
+        Dim targetTextRng As PowerPoint.TextRange = Nothing
+        Dim sourceTextRng As PowerPoint.TextRange = Nothing
         Dim curSlide As Microsoft.Office.Interop.PowerPoint.Slide
         Dim pastNbrSen As Boolean
         Dim curShapeRng As PowerPoint.Shape
@@ -2022,28 +2022,26 @@ returnGetPrevValidTableShape:
             curSlide = sourcePP.Slides(curSlideIdx)
         End If
 
-        ' By position these are the open marker, middle marker, close marker, source text and
-        ' target text; the local names here do not follow that order.
-        If Not GetSegmentRanges(pastArea, sourceTextRng, targetTextRng, translationAreaRng, textRng) Then Exit Sub
-        If StrComp(Trim(translationAreaRng.Text), "", CompareMethod.Text) = 0 Then GoTo exitSubBecauseOfEmptySentence
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, sourceTextRng, targetTextRng) Then Exit Sub
+        If StrComp(Trim(sourceTextRng.Text), "", CompareMethod.Text) = 0 Then GoTo exitSubBecauseOfEmptySentence
 
-        ' lastSenSource here is the number of source sentences. It goes to UpdateSourceIndexes
-        ' with 0 target sentences and score -1.
-        lastSenSource = NbrOfSentencesInRange(translationAreaRng, pastNbrSen)
-        If pastNbrSen Then lastSenSource = lastSenSource - 1
+        ' The number of source sentences goes to UpdateSourceIndexes with 0 target sentences and
+        ' score -1.
+        nbrSenSource = NbrOfSentencesInRange(sourceTextRng, pastNbrSen)
+        If pastNbrSen Then nbrSenSource = nbrSenSource - 1
 
         ' Update the source indexes to account for removal of translations
-        Call UpdateSourceIndexes(curSenIdx, lastSenSource, 0, -1, True)
+        Call UpdateSourceIndexes(curSenIdx, nbrSenSource, 0, -1, True)
 
         ' Remove the translation text and the tag texts from the target text
-        curShapeRng.TextFrame.TextRange.Characters(targetTextRng.Start + Len(closeBalise) + 1, 0).Select()
+        curShapeRng.TextFrame.TextRange.Characters(closeTagRng.Start + Len(closeBalise) + 1, 0).Select()
 
         ' Deletion runs from the end backwards: close marker, target text, middle marker, open
         ' marker. The source text stays.
-        targetTextRng.Delete()
-        If Not String.IsNullOrEmpty(textRng.Text) Then textRng.Delete()
-        sourceTextRng.Delete()
-        pastArea.Delete()
+        closeTagRng.Delete()
+        If Not String.IsNullOrEmpty(targetTextRng.Text) Then targetTextRng.Delete()
+        midTagRng.Delete()
+        openTagRng.Delete()
 
         Call ReplaceRefs()
 
@@ -2146,10 +2144,10 @@ exitSubBecauseOfEmptySentence:
         Dim nSize As Integer
         Dim nBold As Boolean
         Dim nColor As Integer
-        Dim startTextRng As PowerPoint.TextRange
+        Dim openTagRng As PowerPoint.TextRange
         Dim translatedTextRng As PowerPoint.TextRange
-        Dim endTextRng As PowerPoint.TextRange
-        Dim targetTextRng As PowerPoint.TextRange
+        Dim closeTagRng As PowerPoint.TextRange
+        Dim midTagRng As PowerPoint.TextRange
         Dim copyTrans As Boolean = False
 
         ' Retrieving properties of the source paragraph
@@ -2178,9 +2176,9 @@ exitSubBecauseOfEmptySentence:
         If hasTranslation Then
             ' The translation exists
             ' Insert the Close Balise
-            startTextRng = targetDocRng.InsertAfter(closeBalise)
-            If Not isNotes Then startTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
-            With startTextRng.Font
+            closeTagRng = targetDocRng.InsertAfter(closeBalise)
+            If Not isNotes Then closeTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            With closeTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2188,15 +2186,15 @@ exitSubBecauseOfEmptySentence:
             End With
 
             ' Insert the Open Balise
-            endTextRng = targetDocRng.InsertBefore(openBalise)
-            With endTextRng.Font
+            openTagRng = targetDocRng.InsertBefore(openBalise)
+            With openTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
                 .Color.RGB = RGB(153, 0, 153)
             End With
             ' The caret goes right after the open marker, where the copy of the source is pasted.
-            endTextRng.Characters(endTextRng.Length + 1, 0).Select()
+            openTagRng.Characters(openTagRng.Length + 1, 0).Select()
 
             sourceDocRng.Copy()
             Call GetCurWindow()
@@ -2216,7 +2214,7 @@ exitSubBecauseOfEmptySentence:
                 Call ReleaseWindow()
             End Try
 
-            If Not isNotes Then endTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            If Not isNotes Then openTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
             ' The pasted range is cut to the source length plus 2, leaving room for one added
             ' space on each side. A 20-character source gives at most 22 characters.
@@ -2237,20 +2235,20 @@ exitSubBecauseOfEmptySentence:
             End If
 
             ' Inserting the Score
-            targetTextRng = translatedTextRng.InsertAfter("<}" & CStr(transScore) & "{>")
-            If Not isNotes Then targetTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
-            With targetTextRng.Font
+            midTagRng = translatedTextRng.InsertAfter("<}" & CStr(transScore) & "{>")
+            If Not isNotes Then midTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            With midTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
                 .Color.RGB = RGB(153, 0, 153)
             End With
 
-            targetTextRng.Characters(targetTextRng.Length + 1, 0).Select()
+            midTagRng.Characters(midTagRng.Length + 1, 0).Select()
         Else
-            targetTextRng = targetDocRng.InsertAfter("<}" & CStr(transScore) & "{>")
-            If Not isNotes Then targetTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
-            With targetTextRng.Font
+            midTagRng = targetDocRng.InsertAfter("<}" & CStr(transScore) & "{>")
+            If Not isNotes Then midTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            With midTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2264,7 +2262,7 @@ exitSubBecauseOfEmptySentence:
                 copyTrans = True
             End If
 
-            translatedTextRng = targetTextRng.InsertAfter(transText)
+            translatedTextRng = midTagRng.InsertAfter(transText)
             If Not isNotes Then translatedTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
             With translatedTextRng.Font
@@ -2276,11 +2274,11 @@ exitSubBecauseOfEmptySentence:
 
             translatedTextRng.LanguageID = targetPP.Tags(tagTargetLang)
 
-            endTextRng = translatedTextRng.InsertAfter(closeBalise)
+            closeTagRng = translatedTextRng.InsertAfter(closeBalise)
 
-            If Not isNotes Then endTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            If Not isNotes Then closeTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
-            With endTextRng.Font
+            With closeTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2288,10 +2286,10 @@ exitSubBecauseOfEmptySentence:
             End With
 
             ' The open marker goes in last, in front of the original text.
-            startTextRng = targetDocRng.InsertBefore(openBalise)
-            If Not isNotes Then startTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            openTagRng = targetDocRng.InsertBefore(openBalise)
+            If Not isNotes Then openTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
-            With startTextRng.Font
+            With openTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2301,7 +2299,7 @@ exitSubBecauseOfEmptySentence:
             If copyTrans Then
                 If Val(curApp.Version) < 12 Then
                     ' Below version 12 the position is offset by the open marker's length.
-                    translatedTextRng.Characters(startTextRng.Length + 1, 1).Select()
+                    translatedTextRng.Characters(openTagRng.Length + 1, 1).Select()
                 Else
                     translatedTextRng.Characters(1, 1).Select()
                 End If
@@ -2309,7 +2307,7 @@ exitSubBecauseOfEmptySentence:
                 If Val(curApp.Version) < 12 Then
                     translatedTextRng.Characters(translatedTextRng.Length + 1, 0).Select()
                 Else
-                    translatedTextRng.Characters(translatedTextRng.Length - (endTextRng.Length) + 1, 0).Select()
+                    translatedTextRng.Characters(translatedTextRng.Length - (closeTagRng.Length) + 1, 0).Select()
                 End If
             End If
         End If
@@ -2748,9 +2746,9 @@ LoopOutside1:
     End Sub
 
     Public Sub CopySourceToTarget()
-        Dim pastArea As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
-        Dim targetTextRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
         Dim parentRng As PowerPoint.TextRange = Nothing
         Dim newSelRng As PowerPoint.TextRange = Nothing
         Dim newSourceRng As PowerPoint.TextRange = Nothing
@@ -2769,15 +2767,14 @@ LoopOutside1:
 
         isNotes = CInt(targetPP.Tags(tagCurInNotes)) = isInNotes
 
-        ' By position: open marker, middle marker, close marker, source text, target text.
-        If Not GetSegmentRanges(pastArea, translationAreaRng, targetTextRng, newSourceRng, newSelRng) Then Exit Sub
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, newSourceRng, newSelRng) Then Exit Sub
 
         newSourceRng.Copy()
         newSelRng.Paste()
         parentRng = newSelRng.Parent.TextRange
         ' The search starts at the middle marker so it finds the pasted copy, not the source text
         ' before it.
-        newSelRng = parentRng.Find(Trim(newSourceRng.Text), translationAreaRng.Start)
+        newSelRng = parentRng.Find(Trim(newSourceRng.Text), midTagRng.Start)
 
         ' Remove the possibly problematic leading and trailing white spaces
         If isSpace(parentRng.Characters(newSelRng.Start + newSelRng.Length, 1).Text) Then
@@ -3184,9 +3181,9 @@ LoopOutside1:
     ''' Otherwise targetStr replaces the whole target and aScore the score.
     ''' </summary>
     Public Sub ReplaceFromCompanion(ByVal sourceStr As String, ByVal targetStr As String, ByVal isExpression As Boolean, ByVal aScore As Integer)
-        Dim pastArea As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
-        Dim targetTextRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
         Dim newTargetRng As PowerPoint.TextRange = Nothing
         Dim newSourceRng As PowerPoint.TextRange = Nothing
         Dim curStr As String
@@ -3200,7 +3197,7 @@ LoopOutside1:
             Exit Sub
         End If
 
-        If Not GetSegmentRanges(pastArea, translationAreaRng, targetTextRng, newSourceRng, newTargetRng) Then Exit Sub
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, newSourceRng, newTargetRng) Then Exit Sub
 
         If isExpression Then
             curStr = newTargetRng.Text
@@ -3234,7 +3231,7 @@ LoopOutside1:
         Else
             newTargetRng.Text = targetStr
             newTargetRng.LanguageID = targetLang
-            translationAreaRng.Text = "<}" + CStr(aScore) + "{>"
+            midTagRng.Text = "<}" + CStr(aScore) + "{>"
             targetPP.Tags.Add(tagTransScore, aScore)
         End If
 
@@ -3561,11 +3558,11 @@ LoopOutside1:
     End Sub
 
     Public Sub AddAsNewTranslation()
-        Dim pastArea As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
+        Dim sourceTextRng As PowerPoint.TextRange = Nothing
         Dim targetTextRng As PowerPoint.TextRange = Nothing
-        Dim pastTargetParRng As PowerPoint.TextRange = Nothing
-        Dim sourceParRng As PowerPoint.TextRange = Nothing
 
         If Not IsDocumentReady() Then Exit Sub
 
@@ -3580,23 +3577,21 @@ LoopOutside1:
 
         targetPP.Windows(1).Activate()
 
-        If Not GetSegmentRanges(pastArea, translationAreaRng, targetTextRng, pastTargetParRng, sourceParRng) Then
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, sourceTextRng, targetTextRng) Then
         Else
-            ' pastTargetParRng is the source text and sourceParRng the target text, by position in
-            ' GetSegmentRanges.
-            If StrComp(Trim(pastTargetParRng.Text), "", CompareMethod.Text) = 0 Then
+            If StrComp(Trim(sourceTextRng.Text), "", CompareMethod.Text) = 0 Then
                 MsgBox(msgCannotAddEmptySource, MsgBoxStyle.Exclamation, msgTitleInformation)
                 Exit Sub
             End If
 
-            If StrComp(Trim(sourceParRng.Text), "", CompareMethod.Text) = 0 Then
+            If StrComp(Trim(targetTextRng.Text), "", CompareMethod.Text) = 0 Then
                 MsgBox(msgCannotAddEmptyTarget, MsgBoxStyle.Exclamation, msgTitleInformation)
                 Exit Sub
             End If
 
-            FusionServer.CloseSegment(Trim(pastTargetParRng.Text), Trim(sourceParRng.Text), sourcePP.Name, True)
+            FusionServer.CloseSegment(Trim(sourceTextRng.Text), Trim(targetTextRng.Text), sourcePP.Name, True)
             ' The pair is reopened on the server with score 100.
-            FusionServer.OpenSegment(Trim(pastTargetParRng.Text), Trim(sourceParRng.Text), 100, FullCount, False, GetActiveWindow())
+            FusionServer.OpenSegment(Trim(sourceTextRng.Text), Trim(targetTextRng.Text), 100, FullCount, False, GetActiveWindow())
         End If
     End Sub
 
