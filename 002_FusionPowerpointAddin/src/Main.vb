@@ -2380,8 +2380,8 @@ exitSubBecauseOfEmptySentence:
         Dim colCount As Integer
         Dim tgtSlideOrder As Integer
         Dim reply As Integer
+        Dim tgtShapeRng As PowerPoint.Shape = Nothing
         Dim srcShapeRng As PowerPoint.Shape = Nothing
-        Dim tmpShapeRng As PowerPoint.Shape = Nothing
         Dim selShapeName As String
         Dim ourShapeLst() As String = Nothing
         Dim idx As Integer
@@ -2408,9 +2408,9 @@ exitSubBecauseOfEmptySentence:
         curShapeID = sourcePP.Windows(1).Selection.ShapeRange(1).Tags(tagShapeID)
         tgtSlideOrder = sourcePP.Windows(1).Selection.ShapeRange(1).ZOrderPosition
 
-        tmpShapeRng = sourcePP.Windows(1).Selection.ShapeRange(1)
+        srcShapeRng = sourcePP.Windows(1).Selection.ShapeRange(1)
         Try
-            If tmpShapeRng.Type = MsoShapeType.msoGroup Then
+            If srcShapeRng.Type = MsoShapeType.msoGroup Then
                 reply = MsgBox(msgConfirmRestoreGroup, MsgBoxStyle.OkCancel, msgTitleConfirmation)
                 If reply = MsgBoxResult.Cancel Then Exit Sub
 
@@ -2426,12 +2426,12 @@ exitSubBecauseOfEmptySentence:
 
                 For cShapeCount = 1 To curSlide.Shapes.Count
                     ' The target shape is found by tagShapeID on the slide with the same index.
-                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = tmpShapeRng.Tags(tagShapeID) Then
-                        srcShapeRng = curSlide.Shapes(cShapeCount)
+                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = srcShapeRng.Tags(tagShapeID) Then
+                        tgtShapeRng = curSlide.Shapes(cShapeCount)
                         GoTo LoopOutside1
                     End If
                 Next cShapeCount
-            ElseIf (tmpShapeRng.Type = MsoShapeType.msoTable) Or tmpShapeRng.HasTable Then
+            ElseIf (srcShapeRng.Type = MsoShapeType.msoTable) Or srcShapeRng.HasTable Then
                 reply = MsgBox(msgConfirmRestoreTable, MsgBoxStyle.OkCancel, msgTitleConfirmation)
                 If reply = MsgBoxResult.Cancel Then Exit Sub
 
@@ -2446,43 +2446,43 @@ exitSubBecauseOfEmptySentence:
                 End Try
 
                 For cShapeCount = 1 To curSlide.Shapes.Count
-                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = tmpShapeRng.Tags(tagShapeID) Then
-                        srcShapeRng = curSlide.Shapes(cShapeCount)
+                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = srcShapeRng.Tags(tagShapeID) Then
+                        tgtShapeRng = curSlide.Shapes(cShapeCount)
                         GoTo LoopOutside1
                     End If
                 Next cShapeCount
-            ElseIf tmpShapeRng.HasTextFrame Then
-                srcShapeRng = GetTargetShapeByID(curSlideIdx, curShapeID)
+            ElseIf srcShapeRng.HasTextFrame Then
+                tgtShapeRng = GetTargetShapeByID(curSlideIdx, curShapeID)
             End If
         Catch
         End Try
 
 LoopOutside1:
-        ' Any failure in the lookup above leaves srcShapeRng as Nothing and ends here.
-        If srcShapeRng Is Nothing Then
+        ' Any failure in the lookup above leaves tgtShapeRng as Nothing and ends here.
+        If tgtShapeRng Is Nothing Then
             MsgBox(msgErrorRestoreShapeNotFound, MsgBoxStyle.OkOnly, Nothing)
             Exit Sub
         End If
 
         targetPP.Windows(1).Activate()
 
-        If tmpShapeRng.Type = MsoShapeType.msoGroup Then
+        If srcShapeRng.Type = MsoShapeType.msoGroup Then
             ' Replace group items
-            For subShapeIdx = 1 To tmpShapeRng.GroupItems.Count
-                If tmpShapeRng.GroupItems(subShapeIdx).HasTextFrame Then
-                    tmpShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Copy()
-                    srcShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Paste()
+            For subShapeIdx = 1 To srcShapeRng.GroupItems.Count
+                If srcShapeRng.GroupItems(subShapeIdx).HasTextFrame Then
+                    srcShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Copy()
+                    tgtShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Paste()
 
-                    selShapeName = tmpShapeRng.GroupItems(subShapeIdx).Tags(tagShapeID)
+                    selShapeName = srcShapeRng.GroupItems(subShapeIdx).Tags(tagShapeID)
                     Call SetDefaultShapeMapping(curSlideIdx, selShapeName, selShapeName, rowIdx, colIdx)
                 End If
             Next subShapeIdx
 
-        ElseIf (tmpShapeRng.Type = MsoShapeType.msoTable) Or tmpShapeRng.HasTable Then
-            For rowCount = 1 To tmpShapeRng.Table.Rows.Count
-                For colCount = 1 To tmpShapeRng.Table.Columns.Count
-                    tmpShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Copy()
-                    srcShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Paste()
+        ElseIf (srcShapeRng.Type = MsoShapeType.msoTable) Or srcShapeRng.HasTable Then
+            For rowCount = 1 To srcShapeRng.Table.Rows.Count
+                For colCount = 1 To srcShapeRng.Table.Columns.Count
+                    srcShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Copy()
+                    tgtShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Paste()
 
                     If Val(curApp.Version) >= 12 Then
                         ' From version 12 the mapping name is the table's tag, "_r", the row number,
@@ -2499,33 +2499,33 @@ LoopOutside1:
                         targetPP.Tags.Add(tagCurCol, colCount)
                         isTable = True
                     Else
-                        selShapeName = tmpShapeRng.Table.Cell(rowCount, colCount).Shape.Tags(tagShapeID)
+                        selShapeName = srcShapeRng.Table.Cell(rowCount, colCount).Shape.Tags(tagShapeID)
                     End If
 
                     Call SetDefaultShapeMapping(curSlideIdx, curShapeID, selShapeName, rowIdx, colIdx)
                 Next colCount
             Next rowCount
         Else
-            tmpShapeRng.TextFrame.TextRange.Copy()
-            srcShapeRng.TextFrame.TextRange.Paste()
+            srcShapeRng.TextFrame.TextRange.Copy()
+            tgtShapeRng.TextFrame.TextRange.Paste()
 
             selShapeName = curShapeID
 
             Call SetDefaultShapeMapping(curSlideIdx, curShapeID, selShapeName, rowIdx, colIdx)
         End If
 
-        srcShapeRng.Top = tmpShapeRng.Top
-        srcShapeRng.Left = tmpShapeRng.Left
-        srcShapeRng.Height = tmpShapeRng.Height
-        srcShapeRng.Width = tmpShapeRng.Width
+        tgtShapeRng.Top = srcShapeRng.Top
+        tgtShapeRng.Left = srcShapeRng.Left
+        tgtShapeRng.Height = srcShapeRng.Height
+        tgtShapeRng.Width = srcShapeRng.Width
         idx = 0
         ' The shape is sent backwards until it is no higher than the source shape's z-order
         ' position, in at most 100 steps.
-        While (srcShapeRng.ZOrderPosition > tgtSlideOrder) And idx < 100
-            srcShapeRng.ZOrder(MsoZOrderCmd.msoSendBackward)
+        While (tgtShapeRng.ZOrderPosition > tgtSlideOrder) And idx < 100
+            tgtShapeRng.ZOrder(MsoZOrderCmd.msoSendBackward)
             idx = idx + 1
         End While
-        srcShapeRng.Select(MsoTriState.msoTrue)
+        tgtShapeRng.Select(MsoTriState.msoTrue)
 
         If targetPP.Tags(tagCurSlide) <> "" Then
             Try
