@@ -639,7 +639,7 @@ errHandler:
         Dim currSlide As Integer
         Dim currTargetShapeID As String
         Dim currSourceShapeID As String
-        Dim shrMapStr As String, errMsg As String
+        Dim shrMapStr As String, shapeMap As String
         Dim tempStr As String
         Dim endPos As Integer, foundGrp As Boolean
         Dim sourceNbr As Integer, targetNbr As Integer
@@ -658,9 +658,9 @@ errHandler:
         End If
 
         shrMapStr = targetPP.Slides(currSlide).Tags("{FusionTagSlideMappingInfo}")
-        errMsg = "(" & currSourceShapeID & ","
+        shapeMap = "(" & currSourceShapeID & ","
 
-        pos = InStr(1, shrMapStr, errMsg, CompareMethod.Text)
+        pos = InStr(1, shrMapStr, shapeMap, CompareMethod.Text)
         ' With no entry yet for this shape or cell, a one-to-one default map is written and the
         ' sentence maps to itself, untranslated.
         If pos = 0 Then
@@ -673,13 +673,13 @@ errHandler:
             isTranslated = grNotTranslated
             Exit Sub
         End If
-        errMsg = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
+        shapeMap = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
         ' Both counts are read from the entry header before the group scan, so they keep the
         ' header values even when the scan ends at BadMapping.
-        nbrInSource = GetSourceNbrFromMap(errMsg)
-        nbrInTarget = GetTargetNbrFromMap(errMsg)
+        nbrInSource = GetSourceNbrFromMap(shapeMap)
+        nbrInTarget = GetTargetNbrFromMap(shapeMap)
 
-        pos = InStr(1, errMsg, "[", CompareMethod.Text)
+        pos = InStr(1, shapeMap, "[", CompareMethod.Text)
         If pos = 0 Then
             GoTo BadMapping
         End If
@@ -688,7 +688,7 @@ errHandler:
         ' Position 2 of the array string "[<..." is the "<" of the first group, which is where
         ' GetGroupsFromMap expects startPos.
         i = 2
-        tempStr = GetArrayFromShapeMap(errMsg)
+        tempStr = GetArrayFromShapeMap(shapeMap)
         If String.IsNullOrEmpty(tempStr) Then
             GoTo BadMapping
         End If
@@ -719,7 +719,7 @@ BadMapping:
         Dim currSlide As Integer
         Dim currTargetShapeID As String
         Dim currSourceShapeID As String
-        Dim shrMapStr As String, errMsg As String
+        Dim shrMapStr As String, shapeMap As String
         Dim tempStr As String, temp2Str As String
         Dim endPos As Integer, foundGrp As Boolean, sameLength As Boolean
         Dim sourceNbr As Integer, targetNbr As Integer
@@ -744,17 +744,17 @@ BadMapping:
         End If
 
         shrMapStr = targetPP.Slides(currSlide).Tags("{FusionTagSlideMappingInfo}")
-        errMsg = "(" & currSourceShapeID & ","
+        shapeMap = "(" & currSourceShapeID & ","
 
-        pos = InStr(1, shrMapStr, errMsg, CompareMethod.Text)
+        pos = InStr(1, shrMapStr, shapeMap, CompareMethod.Text)
         If pos = 0 Then
             GoTo BadMapping
         End If
 
-        errMsg = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
+        shapeMap = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
 
 
-        tempStr = errMsg
+        tempStr = shapeMap
         pos = InStr(1, tempStr, "[", CompareMethod.Text)
         If pos = 0 Then
             GoTo BadMapping
@@ -821,10 +821,10 @@ BadMapping:
                 If i = -1 Then
                     GoTo BadMapping
                 End If
-                ' errMsg still holds the entry exactly as read from the tag, so it is the text
+                ' shapeMap still holds the entry exactly as read from the tag, so it is the text
                 ' that finds the old entry in shrMapStr. All edits were made on the copy in
                 ' tempStr.
-                shrMapStr = Replace(shrMapStr, errMsg, tempStr, 1, 1, CompareMethod.Text)
+                shrMapStr = Replace(shrMapStr, shapeMap, tempStr, 1, 1, CompareMethod.Text)
                 targetPP.Slides(currSlide).Tags.Add("{FusionTagSlideMappingInfo}", shrMapStr)
 
             Else
@@ -834,7 +834,7 @@ BadMapping:
                     errMsg2 = "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & groupIsTranslated & ">"
                     errMsg3 = "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & isTranslated & ">"
                     tempStr = Replace(tempStr, errMsg2, errMsg3, 1, 1, CompareMethod.Text)
-                    shrMapStr = Replace(shrMapStr, errMsg, tempStr, 1, 1, CompareMethod.Text)
+                    shrMapStr = Replace(shrMapStr, shapeMap, tempStr, 1, 1, CompareMethod.Text)
                     targetPP.Slides(currSlide).Tags.Add("{FusionTagSlideMappingInfo}", shrMapStr)
                 End If
             End If
@@ -893,7 +893,7 @@ BadMapping:
             End If
             'MXD 35000 update end
 
-            shrMapStr = Replace(shrMapStr, errMsg, tempStr, 1, 1, CompareMethod.Text)
+            shrMapStr = Replace(shrMapStr, shapeMap, tempStr, 1, 1, CompareMethod.Text)
             targetPP.Slides(currSlide).Tags.Add("{FusionTagSlideMappingInfo}", shrMapStr)
 
         End If
@@ -909,7 +909,7 @@ BadMapping:
         Dim currSlide As Integer
         Dim currTargetShapeID As String, currSourceShapeID As String
         Dim shrMapStr As String
-        Dim errMsg As String
+        Dim shapeMap As String
         Dim mapStr As String
         Dim tempRows As Integer
         Dim tempCols As Integer
@@ -926,13 +926,13 @@ BadMapping:
         End If
 
         shrMapStr = targetPP.Slides(currSlide).Tags("{FusionTagSlideMappingInfo}")
-        errMsg = "(" & currSourceShapeID & ","
-        pos = InStr(1, shrMapStr, errMsg, CompareMethod.Text)
+        shapeMap = "(" & currSourceShapeID & ","
+        pos = InStr(1, shrMapStr, shapeMap, CompareMethod.Text)
         If pos = 0 Then
             GoTo BadMapping
         End If
 
-        errMsg = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
+        shapeMap = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
 
         ' Merges the group with the single untranslated group that directly follows it. Example:
         ' <2,2,2,2,1><3,3,3,3,-1> becomes <2,3,2,3,1>. Both groups must sit side by side with
@@ -941,14 +941,14 @@ BadMapping:
         temp1Str = "<" & sStartIdx & "," & sEndIdx & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & "><" & sEndIdx + 1 & "," & sEndIdx + 1 & "," & tEndIdx + 1 & "," & tEndIdx + 1 & "," & -1 & ">"
         temp2Str = "<" & sStartIdx & "," & sEndIdx + 1 & "," & tStartIdx & "," & tEndIdx + 1 & "," & isTranslated & ">"
 
-        pos = InStr(1, errMsg, temp1Str, CompareMethod.Text)
+        pos = InStr(1, shapeMap, temp1Str, CompareMethod.Text)
         If pos = 0 Then
             GoTo BadMapping
         End If
 
-        mapStr = Replace(errMsg, temp1Str, temp2Str, 1, 1, CompareMethod.Text)
+        mapStr = Replace(shapeMap, temp1Str, temp2Str, 1, 1, CompareMethod.Text)
 
-        shrMapStr = Replace(shrMapStr, errMsg, mapStr, 1, 1, CompareMethod.Text)
+        shrMapStr = Replace(shrMapStr, shapeMap, mapStr, 1, 1, CompareMethod.Text)
         targetPP.Slides(currSlide).Tags.Add("{FusionTagSlideMappingInfo}", shrMapStr)
         Exit Function
 BadMapping:
@@ -967,7 +967,7 @@ BadMapping:
         Dim currSlide As Integer
         Dim currTargetShapeID As String, currSourceShapeID As String
         Dim shrMapStr As String
-        Dim errMsg As String
+        Dim shapeMap As String
         Dim tempStr As String
         Dim sourceNbr As Integer, targetNbr As Integer
         Dim sNbrstr As String, tNbrStr As String
@@ -983,16 +983,16 @@ BadMapping:
         End If
 
         shrMapStr = targetPP.Slides(currSlide).Tags("{FusionTagSlideMappingInfo}")
-        errMsg = "(" & currSourceShapeID & ","
+        shapeMap = "(" & currSourceShapeID & ","
 
-        pos = InStr(1, shrMapStr, errMsg, CompareMethod.Text)
+        pos = InStr(1, shrMapStr, shapeMap, CompareMethod.Text)
         If pos = 0 Then
             GoTo BadMapping
         End If
 
-        errMsg = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
+        shapeMap = GetShapeMapFromTag(currSourceShapeID, shrMapStr)
 
-        tempStr = errMsg
+        tempStr = shapeMap
 
         If newSSen Then
             extraSen = -1
@@ -1018,8 +1018,8 @@ BadMapping:
 
         'replace group str
         temp1Str = "<" & sStartIdx & "," & sEndIdx & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & ">"
-        pos = InStr(1, errMsg, temp1Str, CompareMethod.Text)
-        ' endGrpPos is the position in errMsg just after this group, which is the "<" of the next
+        pos = InStr(1, shapeMap, temp1Str, CompareMethod.Text)
+        ' endGrpPos is the position in shapeMap just after this group, which is the "<" of the next
         ' group.
         endGrpPos = pos + Len(temp1Str)
 
@@ -1029,7 +1029,7 @@ BadMapping:
             ' <2,2,2,2,1><3,3,3,3,-1>, and later groups move one target slot (1 + extraGrp = 1).
             temp2Str = "<" & sStartIdx & "," & sEndIdx + extraSen & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & "><" & sEndIdx + 1 + extraSen & "," & sEndIdx + 1 + extraSen & "," & tEndIdx + 1 & "," & tEndIdx + 1 & "," & -1 & ">"
         Else
-            If Not GetGroupsFromMap(errMsg, endGrpPos, sStart, sEnd, tStart, tEnd, groupIsTranslated) Then
+            If Not GetGroupsFromMap(shapeMap, endGrpPos, sStart, sEnd, tStart, tEnd, groupIsTranslated) Then
                 GoTo BadMapping
             End If
             temp1Str = temp1Str & "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & groupIsTranslated & ">"
@@ -1046,13 +1046,13 @@ BadMapping:
         ' temp1Str and temp2Str collect the old and new text from the group to the end of the
         ' list, so a single Replace rewrites the whole tail at once instead of one group at a
         ' time.
-        Do While GetGroupsFromMap(errMsg, endGrpPos, sStart, sEnd, tStart, tEnd, groupIsTranslated)
+        Do While GetGroupsFromMap(shapeMap, endGrpPos, sStart, sEnd, tStart, tEnd, groupIsTranslated)
             temp1Str = temp1Str & "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & groupIsTranslated & ">"
             temp2Str = temp2Str & "<" & sStart + 1 + extraSen & "," & sEnd + 1 + extraSen & "," & tStart + 1 + extraGrp & "," & tEnd + 1 + extraGrp & "," & groupIsTranslated & ">"
         Loop
 
         tempStr = Replace(tempStr, temp1Str, temp2Str, 1, 1, CompareMethod.Text)
-        shrMapStr = Replace(shrMapStr, errMsg, tempStr, 1, 1, CompareMethod.Text)
+        shrMapStr = Replace(shrMapStr, shapeMap, tempStr, 1, 1, CompareMethod.Text)
 
         targetPP.Slides(currSlide).Tags.Add("{FusionTagSlideMappingInfo}", shrMapStr)
         Exit Function
