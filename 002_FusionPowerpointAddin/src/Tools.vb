@@ -104,31 +104,31 @@ Module Tools
                             ' it covers. A position is skipped when its Shape is the one last
                             ' processed or the one directly above, so a merged cell is translated
                             ' once.
-                            Dim processCellicedMerged As Boolean
+                            Dim isMergedCell As Boolean
                             For column = 1 To t.Columns.Count
                                 If t.Cell(row, column).Shape.TextFrame.HasText Then
                                     If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                         ' The first cell with valid text in a table is never
                                         ' treated as merged.
                                         If rowBefore = 0 Or columnBefore = 0 Then
-                                            processCellicedMerged = False
+                                            isMergedCell = False
                                         Else
                                             Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                             'Check if cell is part of the same cell as the before cell
                                             If curCell.Shape Is prevCell.Shape Then
-                                                processCellicedMerged = True
+                                                isMergedCell = True
                                             Else
                                                 If row > 1 Then
                                                     'Check if cell is part of the  the cell on the line above
                                                     prevCell = t.Cell(row - 1, column)
                                                     If curCell.Shape Is prevCell.Shape Then
-                                                        processCellicedMerged = True
+                                                        isMergedCell = True
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 Else
-                                                    processCellicedMerged = False
+                                                    isMergedCell = False
                                                 End If
                                             End If
                                         End If
@@ -137,7 +137,7 @@ Module Tools
                                         ' against the last processed cell.
                                         rowBefore = row
                                         columnBefore = column
-                                        If processCellicedMerged Then
+                                        If isMergedCell Then
                                             Continue For
                                         End If
                                         Dim mrng = sourcePP.Slides(si).Shapes(shprange).Table.Cell(row, column).Shape.TextFrame.TextRange
@@ -200,35 +200,35 @@ Module Tools
                             Dim rowBefore As Integer = 0
                             Dim columnBefore As Integer = 0
                             For row = 1 To t.Rows.Count
-                                Dim processCellicedMerged As Boolean
+                                Dim isMergedCell As Boolean
                                 For column = 1 To t.Columns.Count
                                     If t.Cell(row, column).Shape.TextFrame.HasText Then
                                         If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                             If rowBefore = 0 Or columnBefore = 0 Then
-                                                processCellicedMerged = False
+                                                isMergedCell = False
                                             Else
                                                 Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                                 Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                                 'Check if cell is part of the same cell as the before cell
                                                 If curCell.Shape Is prevCell.Shape Then
-                                                    processCellicedMerged = True
+                                                    isMergedCell = True
                                                 Else
                                                     If row > 1 Then
                                                         'Check if cell is part of the  the cell on the line above
                                                         prevCell = t.Cell(row - 1, column)
                                                         If curCell.Shape Is prevCell.Shape Then
-                                                            processCellicedMerged = True
+                                                            isMergedCell = True
                                                         Else
-                                                            processCellicedMerged = False
+                                                            isMergedCell = False
                                                         End If
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 End If
                                             End If
                                             rowBefore = row
                                             columnBefore = column
-                                            If processCellicedMerged Then
+                                            If isMergedCell Then
                                                 Continue For
                                             End If
                                             Dim mrng = sourcePP.Slides(si).NotesPage(1).Shapes(nshprange).Table.Cell(row, column).Shape.TextFrame.TextRange
@@ -523,35 +523,35 @@ Module Tools
                         Dim rowBefore As Integer = 0
                         Dim columnBefore As Integer = 0
                         For row = 1 To t.Rows.Count
-                            Dim processCellicedMerged As Boolean
+                            Dim isMergedCell As Boolean
                             For column = 1 To t.Columns.Count
                                 If t.Cell(row, column).Shape.TextFrame.HasText Then
                                     If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                         If rowBefore = 0 Or columnBefore = 0 Then
-                                            processCellicedMerged = False
+                                            isMergedCell = False
                                         Else
                                             Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                             'Check if cell is part of the same cell as the before cell
                                             If curCell.Shape Is prevCell.Shape Then
-                                                processCellicedMerged = True
+                                                isMergedCell = True
                                             Else
                                                 If row > 1 Then
                                                     'Check if cell is part of the  the cell on the line above
                                                     prevCell = t.Cell(row - 1, column)
                                                     If curCell.Shape Is prevCell.Shape Then
-                                                        processCellicedMerged = True
+                                                        isMergedCell = True
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 Else
-                                                    processCellicedMerged = False
+                                                    isMergedCell = False
                                                 End If
                                             End If
                                         End If
                                         rowBefore = row
                                         columnBefore = column
-                                        If processCellicedMerged Then
+                                        If isMergedCell Then
                                             Continue For
                                         End If
                                         procCurrent += 1
@@ -630,35 +630,35 @@ Module Tools
                             Dim rowBefore As Integer = 0
                             Dim columnBefore As Integer = 0
                             For row = 1 To t.Rows.Count
-                                Dim processCellicedMerged As Boolean
+                                Dim isMergedCell As Boolean
                                 For column = 1 To t.Columns.Count
                                     If t.Cell(row, column).Shape.TextFrame.HasText Then
                                         If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                             If rowBefore = 0 Or columnBefore = 0 Then
-                                                processCellicedMerged = False
+                                                isMergedCell = False
                                             Else
                                                 Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                                 Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                                 'Check if cell is part of the same cell as the before cell
                                                 If curCell.Shape Is prevCell.Shape Then
-                                                    processCellicedMerged = True
+                                                    isMergedCell = True
                                                 Else
                                                     If row > 1 Then
                                                         'Check if cell is part of the  the cell on the line above
                                                         prevCell = t.Cell(row - 1, column)
                                                         If curCell.Shape Is prevCell.Shape Then
-                                                            processCellicedMerged = True
+                                                            isMergedCell = True
                                                         Else
-                                                            processCellicedMerged = False
+                                                            isMergedCell = False
                                                         End If
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 End If
                                             End If
                                             rowBefore = row
                                             columnBefore = column
-                                            If processCellicedMerged Then
+                                            If isMergedCell Then
                                                 Continue For
                                             End If
                                             procCurrent += 1
@@ -962,7 +962,7 @@ CleanupDone:
     ''' <remarks></remarks>
     Private Sub CleanupShape(ByVal slIdx As Integer, ByVal mainShIdx As String, ByRef tagStr As String, ByRef uCancel As Boolean)
         Dim shapeTag, shapeMap, mapSearch As String
-        Dim ipStartSource, ipStopSource, ipStartTarget, ipStopTarget, groupsCount, startGroup, stopGroup, srcCount As Integer
+        Dim ipStartSource, ipStopSource, ipStartTarget, ipStopTarget, groupsCount, startGroup, stopGroup, grTranslated As Integer
         Dim vSourceRng, vTargetRng As Microsoft.Office.Interop.PowerPoint.TextRange
         Dim removeTag As Boolean
         ' This must build the same key that TranslateShape wrote: "_r" and "_c" are appended only
@@ -982,13 +982,13 @@ CleanupDone:
             ipStartSource = 2
             removeTag = True
             For gg = 1 To groupsCount
-                Segment.GetGroupsFromMap(mapSearch, ipStartSource, startGroup, stopGroup, ipStartTarget, ipStopTarget, srcCount)
+                Segment.GetGroupsFromMap(mapSearch, ipStartSource, startGroup, stopGroup, ipStartTarget, ipStopTarget, grTranslated)
                 ' The source and target ranges are fetched with the untrimmed mainShIdx, not the
                 ' per-cell key.
                 vSourceRng = Segment.GetSourceRange(slIdx, mainShIdx, startGroup, stopGroup)
                 vTargetRng = Segment.GetTargetRange(slIdx, mainShIdx, ipStartTarget, ipStopTarget)
-                ' Groups whose count reads -1 are not sent to the server.
-                If srcCount <> -1 Then
+                ' Groups marked untranslated (-1) are not sent to the server.
+                If grTranslated <> -1 Then
                     FusionServer.ProcessSegment(3, procCurrent, procTotal, Segment.StripBreaksInRange(vSourceRng), Segment.StripBreaksInRange(vTargetRng), score, LCID, procCancel, canClean)
                 End If
                 ' A single group the server will not clean keeps the whole entry for this range.
@@ -1055,17 +1055,17 @@ CleanupDone:
                         For row = 1 To t.Rows.Count
                             For column = 1 To t.Columns.Count
                                 If t.Cell(row, column).Shape.TextFrame.HasText Then
-                                    Dim processCellicedMerged As Boolean = False
+                                    Dim isMergedCell As Boolean = False
                                     Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                     If row > 1 Then
                                         Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row - 1, column)
-                                        If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                        If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                     End If
                                     If column > 1 Then
                                         Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column - 1)
-                                        If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                        If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                     End If
-                                    If Not processCellicedMerged And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
+                                    If Not isMergedCell And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                         ctShapes += 1
                                     End If
                                 End If
@@ -1097,17 +1097,17 @@ CleanupDone:
                             For row = 1 To t.Rows.Count
                                 For column = 1 To t.Columns.Count
                                     If t.Cell(row, column).Shape.TextFrame.HasText Then
-                                        Dim processCellicedMerged As Boolean = False
+                                        Dim isMergedCell As Boolean = False
                                         Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                         If row > 1 Then
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row - 1, column)
-                                            If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                            If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                         End If
                                         If column > 1 Then
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column - 1)
-                                            If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                            If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                         End If
-                                        If Not processCellicedMerged And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
+                                        If Not isMergedCell And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                             ctShapes += 1
                                         End If
                                     End If
