@@ -203,10 +203,8 @@ Module Main
     Public Sub OpenPPFusionManual()
         Dim strFile As String = ""
         Dim fdFusFile As Microsoft.Office.Core.FileDialog
-        Dim isRunning As Boolean
 
-        isRunning = IsFusionRunning(False)
-        If Not isRunning Then Exit Sub
+        If Not IsFusionRunning(False) Then Exit Sub
 
         fdFusFile = curApp.FileDialog(MsoFileDialogType.msoFileDialogOpen)
         fdFusFile.Title = msgTitleOpen
@@ -946,7 +944,6 @@ returnGetShapeType:
     Public Function GetPrevShapeOnSlide(ByRef slIdx As Integer, ByRef mainShIdx As Integer, ByRef subShIdx As Integer, Optional iRow As Integer = 1, Optional iCol As Integer = 1) As Boolean
         Dim isFound As Boolean
         Dim slCount As Integer
-        Dim lastSlide As Boolean
         Dim curShapeRng As PowerPoint.Shape
         Dim nbrSentences As Integer
         Dim hasOneSentence As Boolean
@@ -1066,8 +1063,7 @@ returnGetShapeType:
 
         ' The notes of slide slIdx - 1 come right before this slide's shapes in reading order.
         If Not skipNotes And Not isNotes And slIdx > 1 Then
-            lastSlide = HasNotes(targetPP.Slides(slIdx - 1))
-            If lastSlide Then
+            If HasNotes(targetPP.Slides(slIdx - 1)) Then
                 For slCount = (targetPP.Slides(slIdx - 1).NotesPage(1).Shapes.Count) To (1) Step -1
                     curShapeRng = targetPP.Slides(slIdx - 1).NotesPage(1).Shapes(slCount)
 
@@ -3465,7 +3461,6 @@ LoopOutside1:
 
     Public Sub PreTranslate()
         Dim activeDoc As PowerPoint.Presentation = curApp.ActivePresentation
-        Dim tempBool As Boolean
 
         Try
             If activeDoc Is Nothing Then
@@ -3477,15 +3472,13 @@ LoopOutside1:
             If isSet Then
                 Try
                     ' If it is, we verify that it is not currently being translated: if it is not, we warn the user that the target Document might be overwritten/destroyed
-                    tempBool = (StrComp(activeDoc.Name, targetPP.Name, CompareMethod.Text) = 0) Or (StrComp(activeDoc.Name, sourcePP.Name, CompareMethod.Text) = 0)
-                    If tempBool Then
+                    If (StrComp(activeDoc.Name, targetPP.Name, CompareMethod.Text) = 0) Or (StrComp(activeDoc.Name, sourcePP.Name, CompareMethod.Text) = 0) Then
                         If IsSegmentOpen() Then
                             MsgBox(msgPreTranSegmentOpen, MsgBoxStyle.Exclamation, msgTitleError)
                             Exit Sub
                         Else
                             ' No segment is open, but the file already exists and we offer to overwrite it. Default selection not overwrite
-                            tempBool = Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes)
-                            If tempBool Then Exit Sub
+                            If Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes) Then Exit Sub
 
                             sourcePP.Windows(1).Activate()
                             targetPP.Close()
@@ -3496,17 +3489,14 @@ LoopOutside1:
                 End Try
             Else
                 ' Make sure file does not originate from Fusion
-                tempBool = IsFileFusion(activeDoc.Name)
-                If tempBool Then
+                If IsFileFusion(activeDoc.Name) Then
                     MsgBox(msgProcessFusionFile, MsgBoxStyle.OkOnly, msgTitleError)
                     Exit Sub
                 End If
 
                 ' Verify that the file is not already translated
-                tempBool = TranslatedFileExists(activeDoc.FullName)
-                If tempBool Then
-                    tempBool = Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes)
-                    If tempBool Then Exit Sub
+                If TranslatedFileExists(activeDoc.FullName) Then
+                    If Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes) Then Exit Sub
                     DeleteTranslatedFile(activeDoc.FullName)
                 End If
             End If
@@ -3515,14 +3505,12 @@ LoopOutside1:
 
             FusionServer.PreTranslatePP(curApp.ActivePresentation.FullName, GetActiveWindow())
         Finally
-            tempBool = Not (activeDoc Is Nothing)
-            If tempBool Then ReleaseObject(activeDoc)
+            If Not (activeDoc Is Nothing) Then ReleaseObject(activeDoc)
         End Try
     End Sub
 
     Public Sub Cleanup()
         Dim activeDoc As PowerPoint.Presentation = curApp.ActivePresentation
-        Dim tempBool As Boolean
 
         Try
             If activeDoc Is Nothing Then
@@ -3535,8 +3523,7 @@ LoopOutside1:
                 If (Not (sourcePP Is Nothing)) And (Not (targetPP Is Nothing)) Then
                     ' If it is, we verify that it is not currently being translated
                     If (StrComp(activeDoc.Name, targetPP.Name, CompareMethod.Text) = 0) Or (StrComp(activeDoc.Name, sourcePP.Name, CompareMethod.Text) = 0) Then
-                        tempBool = IsSegmentOpen()
-                        If tempBool Then
+                        If IsSegmentOpen() Then
                             MsgBox(msgCleanupSegmentOpen, MsgBoxStyle.Exclamation, msgTitleError)
                             SetReady()
                             Exit Sub
@@ -3552,8 +3539,7 @@ LoopOutside1:
             ' The presentation object itself is passed here, not its path.
             FusionServer.CleanupPP(activeDoc, GetActiveWindow())
         Finally
-            tempBool = Not (activeDoc Is Nothing)
-            If tempBool Then ReleaseObject(activeDoc)
+            If Not (activeDoc Is Nothing) Then ReleaseObject(activeDoc)
         End Try
     End Sub
 

@@ -117,11 +117,9 @@ Module Utils
     ''' </summary>
     ''' <returns>True if the document is ready. Otherwise False</returns>
     Function IsDocumentReady() As Boolean
-        Dim Ret As Boolean = True
-
         ' Not ready when Fusion is not running or is busy.
         If Not IsFusionRunning(False) Or IsBusy() Then Return False
-        Return Ret
+        Return True
 
     End Function
 #End Region
@@ -265,8 +263,7 @@ Module Utils
 #End Region
 
     Function IsSegmentValid(ByVal segStr As String) As Boolean
-        Dim myStr As String = Segment.StripAllReturns(segStr)
-        Return FusionServer.IsSegmentValid(myStr)
+        Return FusionServer.IsSegmentValid(Segment.StripAllReturns(segStr))
     End Function
 
     ''' <summary>
@@ -335,7 +332,6 @@ Module Utils
     ''' non-empty. Any error, for example targetPP being Nothing, also yields False.
     ''' </summary>
     Function IsSegmentOpen() As Boolean
-        Dim res As Boolean = True
         On Error GoTo L0
 
         If StrComp(targetPP.Tags("{FusionTagCurrentSentence}"), "", vbTextCompare) = 0 Or
@@ -343,7 +339,7 @@ Module Utils
         StrComp(targetPP.Tags("{FusionTagCurrentShape}"), "", vbTextCompare) = 0 Then
             Return False
         End If
-        Return res
+        Return True
 L0:
         Return False
     End Function
