@@ -371,7 +371,7 @@ Module Main
             Call GetShapeIndex(shapeIndex, subShapeIndex)
 
 findSegment:
-            Select Case CInt(curSel.Type)
+            Select Case curSel.Type
                 Case PowerPoint.PpSelectionType.ppSelectionNone
                     If Not GetPreviousShape(slideIndex, shapeIndex, subShapeIndex) Then
                         ShowInStatusBar("Reached beginning of the presentation!")
@@ -536,7 +536,7 @@ findSegment:
             Call GetShapeIndex(shapeIndex, subShapeIndex)
 
 findSegment:
-            Select Case CInt(curWindow.Selection.Type)
+            Select Case curWindow.Selection.Type
                 Case PowerPoint.PpSelectionType.ppSelectionNone
                     If Not GetNextShape(slideIndex, shapeIndex, subShapeIndex) Then
                         ShowInStatusBar("Reached bottom of the document!")
@@ -721,11 +721,11 @@ findSegment:
                 isNotes = False
                 sourcePP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNormal
                 targetPP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNormal
-                mainShIdx = CInt(targetPP.Slides(slIdx).Shapes.Count)
+                mainShIdx = targetPP.Slides(slIdx).Shapes.Count
             Else
                 slIdx = slIdx - 1
                 ' There is no slide 0; the loop ends once slIdx reaches 0.
-                If slIdx > 0 Then mainShIdx = CInt(targetPP.Slides(slIdx).Shapes.Count)
+                If slIdx > 0 Then mainShIdx = targetPP.Slides(slIdx).Shapes.Count
                 subShIdx = -1
             End If
         End While
@@ -752,9 +752,9 @@ findSegment:
         If isNotes Then
             ' Already in the notes with notes skipped, so nothing on this slide qualifies.
             If skipNotes Then GoTo returnGetShapeType
-            shpCount = CInt(targetPP.Slides(slIdx).NotesPage(1).Shapes.Count)
+            shpCount = targetPP.Slides(slIdx).NotesPage(1).Shapes.Count
         Else
-            shpCount = CInt(targetPP.Slides(slIdx).Shapes.Count)
+            shpCount = targetPP.Slides(slIdx).Shapes.Count
         End If
 
         ' A start index beyond the shape count means the slide's shapes are done; only the notes
@@ -861,7 +861,7 @@ findSegment:
 
         ' The slide's shapes are exhausted; its notes page is searched when notes are not skipped.
         If Not skipNotes And Not isNotes Then
-            shpCount = CInt(targetPP.Slides(slIdx).NotesPage(1).Shapes.Count)
+            shpCount = targetPP.Slides(slIdx).NotesPage(1).Shapes.Count
             For slCount = 1 To shpCount
                 curShapeRng = targetPP.Slides(slIdx).NotesPage(1).Shapes(slCount)
 

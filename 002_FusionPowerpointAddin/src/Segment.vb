@@ -576,7 +576,7 @@ exitPos:
         If needSpace Then
             'detect space after last extened char
             If 2 + j <= delRng.Length Then
-                If Not Char.IsWhiteSpace(CType(delRng.Text.Chars(1 + j), Char)) Then
+                If Not Char.IsWhiteSpace(delRng.Text.Chars(1 + j)) Then
                     j = -1
                 End If
             End If
@@ -609,7 +609,7 @@ errHandler:
         Dim i As Integer, tempDelIdx As Integer
         i = zStartPos
         Do While i < textRng.Length
-            If Not (Char.IsWhiteSpace(CType(textRng.Text.Chars(i), Char)) Or IsDelimChar(textRng.Characters(i + 1, 1), tempDelIdx)) Then
+            If Not (Char.IsWhiteSpace(textRng.Text.Chars(i)) Or IsDelimChar(textRng.Characters(i + 1, 1), tempDelIdx)) Then
                 Exit Do
             End If
             i = i + 1
@@ -1460,7 +1460,7 @@ err1:
         textLength = textRng.Length
         retBool = True
         For i = 0 To textLength - 1
-            If Not (Char.IsWhiteSpace(CType(textRng.Text.Chars(i), Char)) _
+            If Not (Char.IsWhiteSpace(textRng.Text.Chars(i)) _
             Or IsDelimChar(textRng.Characters(i + 1, 1), tempDelIdx)) Then
                 retBool = False
                 Exit For
