@@ -3329,7 +3329,7 @@ LoopOutside1:
     Public Sub ProfileOptions()
         Try
             FusionServer = GetFusionServerNoCreate()
-            FusionServer.Preferences(2)
+            FusionServer.Preferences(FROM_POWERPOINT)
 
         Catch
             HandleError("")

@@ -112,7 +112,7 @@ Module Segment
             Next j
         Next i
 Skip:
-        If SourceLang <= 0 Then SourceLang = 4105 'default to English
+        If SourceLang <= 0 Then SourceLang = MsoLanguageID.msoLanguageIDEnglishCanadian 'default to English
     End Sub
 
     Public Sub GetTargetLanguage()
@@ -132,7 +132,7 @@ Skip:
             Next j
         Next i
 Skip:
-        If TargetLang <= 0 Then TargetLang = 4105 'default to English
+        If TargetLang <= 0 Then TargetLang = MsoLanguageID.msoLanguageIDEnglishCanadian 'default to English
     End Sub
 
     ''' <summary>
@@ -314,7 +314,7 @@ Skip:
         paraIdx = targetPP.Tags("{FusionTagCurrentParagraph}")
         slideIdx = targetPP.Tags("{FusionTagCurrentSlide}")
         shapeID = targetPP.Tags("{FusionTagCurrentShape}")
-        isNotes = (CInt(targetPP.Tags("{FusionTagCurrentIsNotes}")) = 1)
+        isNotes = (CInt(targetPP.Tags("{FusionTagCurrentIsNotes}")) = isInNotes)
         SourceLang = CInt(GetSourceShapeByID(slideIdx, shapeID).TextFrame.TextRange.Paragraphs(paraIdx).LanguageID)
     End Sub
 
@@ -830,7 +830,7 @@ BadMapping:
             Else
                 ' When the lengths are unchanged, only an untranslated group takes the new
                 ' isTranslated flag. A group already marked translated is left as it is.
-                If groupIsTranslated = -1 Then
+                If groupIsTranslated = grNotTranslated Then
                     errMsg2 = "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & groupIsTranslated & ">"
                     errMsg3 = "<" & sStart & "," & sEnd & "," & tStart & "," & tEnd & "," & isTranslated & ">"
                     tempStr = Replace(tempStr, errMsg2, errMsg3, 1, 1, CompareMethod.Text)
@@ -852,7 +852,7 @@ BadMapping:
 
 
             For i = 0 To sGroupLength - 1
-                errMsg3 = errMsg3 & "<" & sStart + i & "," & sStart + i & "," & tStart + i & "," & tStart + i & ",-1" & ">"
+                errMsg3 = errMsg3 & "<" & sStart + i & "," & sStart + i & "," & tStart + i & "," & tStart + i & "," & grNotTranslated & ">"
             Next i
             tempStr = Replace(tempStr, errMsg2, errMsg3, 1, 1, CompareMethod.Text)
 
@@ -938,7 +938,7 @@ BadMapping:
         ' <2,2,2,2,1><3,3,3,3,-1> becomes <2,3,2,3,1>. Both groups must sit side by side with
         ' exactly these values; otherwise nothing is written and False is returned. The header
         ' counts stay the same because no sentence is added or removed.
-        temp1Str = "<" & sStartIdx & "," & sEndIdx & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & "><" & sEndIdx + 1 & "," & sEndIdx + 1 & "," & tEndIdx + 1 & "," & tEndIdx + 1 & "," & -1 & ">"
+        temp1Str = "<" & sStartIdx & "," & sEndIdx & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & "><" & sEndIdx + 1 & "," & sEndIdx + 1 & "," & tEndIdx + 1 & "," & tEndIdx + 1 & "," & grNotTranslated & ">"
         temp2Str = "<" & sStartIdx & "," & sEndIdx + 1 & "," & tStartIdx & "," & tEndIdx + 1 & "," & isTranslated & ">"
 
         pos = InStr(1, shapeMap, temp1Str, CompareMethod.Text)
@@ -1027,7 +1027,7 @@ BadMapping:
             ' The last source sentence of the group is split off into a new untranslated group,
             ' paired with a new target sentence after tEndIdx. Example: <2,3,2,2,1> becomes
             ' <2,2,2,2,1><3,3,3,3,-1>, and later groups move one target slot (1 + extraGrp = 1).
-            temp2Str = "<" & sStartIdx & "," & sEndIdx + extraSen & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & "><" & sEndIdx + 1 + extraSen & "," & sEndIdx + 1 + extraSen & "," & tEndIdx + 1 & "," & tEndIdx + 1 & "," & -1 & ">"
+            temp2Str = "<" & sStartIdx & "," & sEndIdx + extraSen & "," & tStartIdx & "," & tEndIdx & "," & isTranslated & "><" & sEndIdx + 1 + extraSen & "," & sEndIdx + 1 + extraSen & "," & tEndIdx + 1 & "," & tEndIdx + 1 & "," & grNotTranslated & ">"
         Else
             If Not GetGroupsFromMap(shapeMap, endGrpPos, sStart, sEnd, tStart, tEnd, groupIsTranslated) Then
                 GoTo BadMapping
@@ -1089,7 +1089,7 @@ BadMapping:
         x = "(" & shName & "," & sencount & "," & sencount & ",["
 
         For i = 1 To sencount
-            x = x & "<" & i & "," & i & "," & i & "," & i & "," & -1 & ">"
+            x = x & "<" & i & "," & i & "," & i & "," & i & "," & grNotTranslated & ">"
         Next
         x = x & "])"
 

@@ -34,7 +34,7 @@ Module Tools
         Catch ex As Exception
             ' The first argument to ProcessComplete is the same process number passed to
             ' ProcessSegment: 2 for pre-translation, 1 for analysis, 3 for cleanup.
-            FusionServer.ProcessComplete(2, False, 123451, "Cannot retrieve Translation Options from Fusion Translate: " + ex.Message)
+            FusionServer.ProcessComplete(PreTrPP, False, 123451, "Cannot retrieve Translation Options from Fusion Translate: " + ex.Message)
             Exit Sub
         End Try
 
@@ -255,7 +255,7 @@ Module Tools
             targetPP.Windows(1).View.GotoSlide(1)
             ' A failure to deliver the completion message must not stop the save that follows.
             Try
-                FusionServer.ProcessComplete(2, True, 0, "")
+                FusionServer.ProcessComplete(PreTrPP, True, 0, "")
             Catch 'we do not care if the message does not get delivered
             End Try
 
@@ -277,7 +277,7 @@ Module Tools
             End If
 
         Catch ex As Exception
-            FusionServer.ProcessComplete(2, False, 123452, ex.Message)
+            FusionServer.ProcessComplete(PreTrPP, False, 123452, ex.Message)
         Finally
             ' The running flag and ready state are reset on every exit path after the run begins.
             ' The early exit when options fail happens before the flag is set.
@@ -317,7 +317,7 @@ Module Tools
             'check if need to insert a replacement delimiter in target
             sourceSentRng = Segment.GetSentence(sourceRng, i)
             procTranslation = ""
-            FusionServer.ProcessSegment(2, procCurrent, procTotal, sourceSentRng.Text, procTranslation, score, LCID, isCancel, canClean)
+            FusionServer.ProcessSegment(PreTrPP, procCurrent, procTotal, sourceSentRng.Text, procTranslation, score, LCID, isCancel, canClean)
             If Not String.IsNullOrEmpty(procTranslation) Then
                 ' Find searches after the position it is given, so passing fromIndex - 1 lets a
                 ' match that starts exactly at fromIndex be found. On the first sentence that
@@ -440,7 +440,7 @@ Module Tools
             'Get analyse options
             GetAnalyseOptions()
         Catch ex As Exception
-            FusionServer.ProcessComplete(1, False, 123453, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) ' fusion process complete 
+            FusionServer.ProcessComplete(AnalyPP, False, 123453, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) ' fusion process complete 
             Exit Sub
         End Try
 
@@ -459,7 +459,7 @@ Module Tools
             ' presentation.
             targetPP = sourcePP
         Catch ex As Exception
-            FusionServer.ProcessComplete(1, False, 123454, ex.Message) ' fusion process complete 
+            FusionServer.ProcessComplete(AnalyPP, False, 123454, ex.Message) ' fusion process complete 
             Exit Sub
         End Try
 
@@ -487,7 +487,7 @@ Module Tools
                                 For i = 1 To segmentCount
                                     Dim sentenceRng = Segment.GetSentence(slide.Shapes(shprange).TextFrame.TextRange, i)
                                     procTranslation = ""
-                                    FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                    FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                     If procCancel Then
                                         GoTo AnalyseDone
                                     End If
@@ -509,7 +509,7 @@ Module Tools
                                         For i = 1 To segmentCount
                                             Dim sentenceRng = Segment.GetSentence(slide.Shapes(shprange).GroupItems(itemrange).TextFrame.TextRange, i)
                                             procTranslation = ""
-                                            FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                            FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                             If procCancel Then
                                                 GoTo AnalyseDone
                                             End If
@@ -564,7 +564,7 @@ Module Tools
                                         For i = 1 To segmentCount
                                             Dim sentenceRng = Segment.GetSentence(t.Cell(row, column).Shape.TextFrame.TextRange, i)
                                             procTranslation = ""
-                                            FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                            FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                             If procCancel Then
                                                 GoTo AnalyseDone
                                             End If
@@ -594,7 +594,7 @@ Module Tools
                                     For i = 1 To segmentCount
                                         Dim sentenceRng = Segment.GetSentence(noteShp.Shapes(shprange).TextFrame.TextRange, i)
                                         procTranslation = ""
-                                        FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                        FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                         If procCancel Then
                                             GoTo AnalyseDone
                                         End If
@@ -616,7 +616,7 @@ Module Tools
                                             For i = 1 To segmentCount
                                                 Dim sentenceRng = Segment.GetSentence(noteShp.Shapes(shprange).GroupItems(itemrange).TextFrame.TextRange, i)
                                                 procTranslation = ""
-                                                FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                                FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                                 If procCancel Then
                                                     GoTo AnalyseDone
                                                 End If
@@ -671,7 +671,7 @@ Module Tools
                                             For i = 1 To segmentCount
                                                 Dim sentenceRng = Segment.GetSentence(t.Cell(row, column).Shape.TextFrame.TextRange, i)
                                                 procTranslation = ""
-                                                FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                                FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                                 If procCancel Then
                                                     GoTo AnalyseDone
                                                 End If
@@ -689,12 +689,12 @@ AnalyseDone:
             sourcePP.Windows(1).View.GotoSlide(1)
 
             Try
-                FusionServer.ProcessComplete(1, True, 0, "")
+                FusionServer.ProcessComplete(AnalyPP, True, 0, "")
             Catch 'we do not care if the message does not get delivered
             End Try
 
         Catch ex As Exception
-            FusionServer.ProcessComplete(1, False, 123455, ex.Message)
+            FusionServer.ProcessComplete(AnalyPP, False, 123455, ex.Message)
         End Try
 
         ' The presentation is only closed when this run opened it. This runs even after an error,
@@ -729,7 +729,7 @@ AnalyseDone:
             'get cleanup options
             GetCleanupOptions()
         Catch ex As Exception
-            FusionServer.ProcessComplete(3, False, 123456, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) 'fusion process complete
+            FusionServer.ProcessComplete(CleanPP, False, 123456, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) 'fusion process complete
             Exit Sub
         End Try
 
@@ -752,13 +752,13 @@ AnalyseDone:
         ' Both files must exist before anything is opened. These exits reset isSet without calling
         ' SetBusy or setting the running flag.
         If Not File.Exists(fileName) Then
-            FusionServer.ProcessComplete(3, False, 123456, "The source presentation could not be found!" & vbCrLf &
+            FusionServer.ProcessComplete(CleanPP, False, 123456, "The source presentation could not be found!" & vbCrLf &
                                              "The presentation was not cleaned.")
             isSet = False
             Exit Sub
         End If
         If Not File.Exists(savedTranslatedFileName) Then
-            FusionServer.ProcessComplete(3, False, 123457, "The translated presentation could not be found!" & vbCrLf &
+            FusionServer.ProcessComplete(CleanPP, False, 123457, "The translated presentation could not be found!" & vbCrLf &
                                              "The presentation was not cleaned.")
             isSet = False
             Exit Sub
@@ -900,12 +900,12 @@ CleanupDone:
                 sourcePP.Windows(1).View.GotoSlide(1)
 
                 Try
-                    FusionServer.ProcessComplete(3, True, 0, "")
+                    FusionServer.ProcessComplete(CleanPP, True, 0, "")
                 Catch 'we do not care if the message does not get delivered
                 End Try
 
             Catch ex As Exception
-                FusionServer.ProcessComplete(3, False, 123457, ex.Message)
+                FusionServer.ProcessComplete(CleanPP, False, 123457, ex.Message)
                 errorReading = True
             End Try
             ' The target's name is captured so it can be looked up again after the source is
@@ -987,9 +987,9 @@ CleanupDone:
                 ' per-cell key.
                 vSourceRng = Segment.GetSourceRange(slIdx, mainShIdx, startGroup, stopGroup)
                 vTargetRng = Segment.GetTargetRange(slIdx, mainShIdx, ipStartTarget, ipStopTarget)
-                ' Groups marked untranslated (-1) are not sent to the server.
-                If grTranslated <> -1 Then
-                    FusionServer.ProcessSegment(3, procCurrent, procTotal, Segment.StripBreaksInRange(vSourceRng), Segment.StripBreaksInRange(vTargetRng), score, LCID, procCancel, canClean)
+                ' Groups marked untranslated are not sent to the server.
+                If grTranslated <> grNotTranslated Then
+                    FusionServer.ProcessSegment(CleanPP, procCurrent, procTotal, Segment.StripBreaksInRange(vSourceRng), Segment.StripBreaksInRange(vTargetRng), score, LCID, procCancel, canClean)
                 End If
                 ' A single group the server will not clean keeps the whole entry for this range.
                 If Not canClean Then
