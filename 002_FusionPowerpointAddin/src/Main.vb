@@ -983,9 +983,9 @@ returnGetShapeType:
 
             If GetTablePrevValidShape(curTable, iRow, iCol) Then
                 Call SetNotes()
-                ' Table and group hits leave isFound False and exit through returnUnknown, which
+                ' Table and group hits leave isFound False and exit through returnFound, which
                 ' returns True. Only plain text frames and notes text set isFound.
-                GoTo returnUnknown
+                GoTo returnFound
             Else
                 isTable = False
             End If
@@ -1020,7 +1020,7 @@ returnGetShapeType:
                                 sentenceRng.Characters(1, 0).Select()
 
                                 Call SetNotes()
-                                GoTo returnUnknown
+                                GoTo returnFound
                             End If
                         End If
                     End If
@@ -1052,7 +1052,7 @@ returnGetShapeType:
                     Call SetNotes()
                     sourcePP.Windows(1).View.GotoSlide(slIdx)
                     targetPP.Windows(1).View.GotoSlide(slIdx)
-                    GoTo returnUnknown
+                    GoTo returnFound
                 Else
                     isTable = False
                 End If
@@ -1110,7 +1110,7 @@ returnGetShapeType:
                                             sentenceRng.Characters(1, 0).Select()
 
                                             Call SetNotes()
-                                            GoTo returnUnknown
+                                            GoTo returnFound
                                         End If
                                     End If
                                 End If
@@ -1127,7 +1127,7 @@ returnGetShapeType:
                                 sourcePP.Windows(1).View.GotoSlide(slIdx - 1)
                                 targetPP.Windows(1).View.GotoSlide(slIdx - 1)
                                 Call SetNotes()
-                                GoTo returnUnknown
+                                GoTo returnFound
                             Else
                                 isTable = False
                             End If
@@ -1139,7 +1139,7 @@ returnGetShapeType:
 exitNotesTest:
         Return (isFound)
 
-returnUnknown:
+returnFound:
         Return True
     End Function
 
@@ -1424,7 +1424,7 @@ exitGetShapeIndex:
 
                     ' Need to investigate why there is an issue with colspan, where one cell is wrongly used twice
                     If skipCell Then
-                        GoTo trythis
+                        GoTo nextCell
                     End If
 
                     If tTable.Cell(rowIdx, colIdx).Shape.TextFrame.HasText Then
@@ -1441,7 +1441,7 @@ exitGetShapeIndex:
                             GoTo returnTableValue
                         End If
                     End If
-trythis:
+nextCell:
                 Next colIdx
                 iCol = 1
             Next rowIdx
@@ -1509,7 +1509,7 @@ returnTableValue:
                     lastCol = colIdx
 
                     If skipCell Then
-                        GoTo trythis
+                        GoTo nextCell
                     End If
 
                     If tTable.Cell(rowIdx, colIdx).Shape.TextFrame.HasText Then
@@ -1528,7 +1528,7 @@ returnTableValue:
                             GoTo returnGetPrevValidTableShape
                         End If
                     End If
-trythis:
+nextCell:
                 Next colIdx
                 iCol = tTable.Columns.Count
             Next rowIdx

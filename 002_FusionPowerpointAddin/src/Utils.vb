@@ -332,7 +332,7 @@ Module Utils
     ''' non-empty. Any error, for example targetPP being Nothing, also yields False.
     ''' </summary>
     Function IsSegmentOpen() As Boolean
-        On Error GoTo L0
+        On Error GoTo errHandler
 
         If StrComp(targetPP.Tags("{FusionTagCurrentSentence}"), "", vbTextCompare) = 0 Or
         StrComp(targetPP.Tags("{FusionTagCurrentSlide}"), "", vbTextCompare) = 0 Or
@@ -340,7 +340,7 @@ Module Utils
             Return False
         End If
         Return True
-L0:
+errHandler:
         Return False
     End Function
 #End Region
@@ -433,19 +433,19 @@ L0:
         fSIdx = targetPP.Tags("{FusionTagCurrentSentence}")
 
         'Check source slide
-        On Error GoTo L1
+        On Error GoTo sourceSlideNotFound
         oSl = sourcePP.Slides(iSlId)
 
         'Check target slide
-        On Error GoTo L0
+        On Error GoTo targetSlideNotFound
         oSl = targetPP.Slides(iSlId)
-        On Error GoTo L3
+        On Error GoTo sourceShapeNotFound
         oSh = GetSourceShapeByID(iSlId, fSID)
-        If oSh Is Nothing Then GoTo L3
+        If oSh Is Nothing Then GoTo sourceShapeNotFound
 
-        On Error GoTo L5
+        On Error GoTo targetShapeNotFound
         oSh = GetTargetShapeByID(iSlId, fSID)
-        If oSh Is Nothing Then GoTo L5
+        If oSh Is Nothing Then GoTo targetShapeNotFound
 
         ' If the segment ranges can still be resolved, there is nothing to repair and the text is
         ' left unchanged.
@@ -487,16 +487,16 @@ L0:
         End If
 
         Exit Sub
-L0:
+targetSlideNotFound:
         MsgBox(msgFixSlideTarget, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Exit Sub
-L1:
+sourceSlideNotFound:
         MsgBox(msgFixSlideSource, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Exit Sub
-L3:
+sourceShapeNotFound:
         MsgBox(msgFixShapeSource, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Exit Sub
-L5:
+targetShapeNotFound:
         MsgBox(msgFixShapeTarget, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
     End Sub
 
@@ -508,10 +508,10 @@ L5:
     ''' 0, Mid raises an error, and the result is "".
     ''' </summary>
     Function GetFileExtension(ByVal fileName As String) As String
-        On Error GoTo L0
+        On Error GoTo errHandler
         GetFileExtension = Mid(fileName, InStrRev(fileName, "."))
         Exit Function
-L0:
+errHandler:
         GetFileExtension = ""
         On Error GoTo 0
         Exit Function
