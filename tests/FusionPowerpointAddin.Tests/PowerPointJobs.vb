@@ -1,6 +1,6 @@
-''' <summary>The PowerPoint jobs (JOBS.md P1-P26) through the add-in as the host loads it, on a deck
-''' made with the PowerPoint stand-in: slide 1 a text box of two sentences and notes, slide 2 a
-''' 2x2 table. Then the rules the jobs rest on: segmentation, groups and tables, notes, refusals.</summary>
+''' <summary>The add-in's commands through the add-in as the host loads it, on a deck made with the
+''' PowerPoint stand-in: slide 1 a text box of two sentences and notes, slide 2 a 2x2 table. Then
+''' the rules the commands rest on: segmentation, groups and tables, notes, refusals.</summary>
 Public Class PowerPointJobs
     Implements IDisposable
 
@@ -60,7 +60,7 @@ Public Class PowerPointJobs
         Return Fusion.Server.Received.Where(Function(c) c.StartsWith("OpenSegmentPP(")).ToList()
     End Function
 
-    <Fact> Public Sub P01_OpenForTranslation_CopiesTagsAndPairs()
+    <Fact> Public Sub OpenForTranslation_CopiesTagsAndPairs()
         OpenPair()
         Assert.True(IO.File.Exists(IO.Path.Combine(dir, Copy)))
         Assert.Equal("SlideShape_1", Pres().Slides(1).Shapes(1).Tags("{FusionTagShapeID}"))
@@ -68,7 +68,7 @@ Public Class PowerPointJobs
         Assert.Equal("1036", Pres().Tags("{FusionTagTargetLanguage}"))
     End Sub
 
-    <Fact> Public Sub P02_OpenAndGet_PutsFusionsTranslation()
+    <Fact> Public Sub OpenAndGet_PutsFusionsTranslation()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         OpenPair()
         Key("Alt+Home")
@@ -76,7 +76,7 @@ Public Class PowerPointJobs
         Assert.Equal({"OpenSegmentPP(Hello world.|True)"}, Opened())
     End Sub
 
-    <Fact> Public Sub P02_OpenAndGet_StartsAtTheSelectedShape()
+    <Fact> Public Sub OpenAndGet_StartsAtTheSelectedShape()
         Host("slide", "1")
         Host("addbox", "Second box.")
         Host("save")
@@ -86,7 +86,7 @@ Public Class PowerPointJobs
         Assert.Equal({"OpenSegmentPP(Second box.|True)"}, Opened())
     End Sub
 
-    <Fact> Public Sub P03_OpenNoGet_LeavesTheTargetEmpty()
+    <Fact> Public Sub OpenNoGet_LeavesTheTargetEmpty()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         OpenPair()
         Key("Ctrl+Alt+Home")
@@ -94,7 +94,7 @@ Public Class PowerPointJobs
         Assert.Equal({"OpenSegmentPP(Hello world.|False)"}, Opened())
     End Sub
 
-    <Fact> Public Sub P04_NextSegment_ClosesAndOpensTheNext()
+    <Fact> Public Sub NextSegment_ClosesAndOpensTheNext()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.CloseOpenSegmentPP("Un.")
@@ -103,7 +103,7 @@ Public Class PowerPointJobs
         Assert.Equal("Un.", Fusion.Server.Memory("Hello world."))
     End Sub
 
-    <Fact> Public Sub P04_NextSegment_PassesOverAnInvalidLastSentence()
+    <Fact> Public Sub NextSegment_PassesOverAnInvalidLastSentence()
         Pres("deck.pptx").Slides(1).Shapes(1).TextFrame.TextRange.Text = "Hello world. 2024"
         Host("save")
         OpenPair()
@@ -112,7 +112,7 @@ Public Class PowerPointJobs
         Assert.Equal({"OpenSegmentPP(Hello world.|True)", "OpenSegmentPP(Speaker notes here.|True)"}, Opened())
     End Sub
 
-    <Fact> Public Sub P05_PreviousSegment_ClosesAndReopensThePrevious()
+    <Fact> Public Sub PreviousSegment_ClosesAndReopensThePrevious()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.CloseOpenSegmentPP("Un.")
@@ -123,7 +123,7 @@ Public Class PowerPointJobs
         Assert.Equal("Deux.", Fusion.Server.Memory("This is a test."))
     End Sub
 
-    <Fact> Public Sub P06_CloseAndSave_StoresThePair()
+    <Fact> Public Sub CloseAndSave_StoresThePair()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.CloseOpenSegmentPP("Salut.")
@@ -133,7 +133,7 @@ Public Class PowerPointJobs
         Assert.Equal("", Pres().Tags("{FusionTagCurrentSlide}"))
     End Sub
 
-    <Fact> Public Sub P06_CloseAndSave_ASentenceAddedToTheSource()
+    <Fact> Public Sub CloseAndSave_ASentenceAddedToTheSource()
         Pres("deck.pptx").Slides(1).Shapes(1).TextFrame.TextRange.Text = "One here. Two here. Three here."
         Host("save")
         OpenPair()
@@ -146,7 +146,7 @@ Public Class PowerPointJobs
         Assert.Equal("{(SlideShape_1,4,4,[<1,2,1,2,100><3,3,3,3,-1><4,4,4,4,-1>])}", Pres().Slides(1).Tags("{FusionTagSlideMappingInfo}"))
     End Sub
 
-    <Fact> Public Sub P07_CloseNoSave_SendsNothing()
+    <Fact> Public Sub CloseNoSave_SendsNothing()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         OpenPair()
         Key("Alt+Home")
@@ -155,7 +155,7 @@ Public Class PowerPointJobs
         Assert.False(Fusion.Server.WasCalled("CloseSegment"))
     End Sub
 
-    <Fact> Public Sub P08_RestoreSource_DropsTheTranslation()
+    <Fact> Public Sub RestoreSource_DropsTheTranslation()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         OpenPair()
         Key("Alt+Home")
@@ -164,14 +164,14 @@ Public Class PowerPointJobs
         Assert.Equal("", Pres().Tags("{FusionTagCurrentSlide}"))
     End Sub
 
-    <Fact> Public Sub P09_CopySource_FillsTheTarget()
+    <Fact> Public Sub CopySource_FillsTheTarget()
         OpenPair()
         Key("Ctrl+Alt+Home")
         Key("Alt+Insert")
         Assert.Equal("{0>Hello world.<}0{>Hello world.<0} This is a test.", Box())
     End Sub
 
-    <Fact> Public Sub P10_Expand_JoinsTheNextSentence()
+    <Fact> Public Sub Expand_JoinsTheNextSentence()
         OpenPair()
         Key("Alt+Home")
         Key("Alt+Add")
@@ -179,7 +179,7 @@ Public Class PowerPointJobs
         Assert.Contains("OpenSegmentPP(Hello world. This is a test.|True)", Opened())
     End Sub
 
-    <Fact> Public Sub P11_Shrink_LeavesTheLastSentenceOut()
+    <Fact> Public Sub Shrink_LeavesTheLastSentenceOut()
         OpenPair()
         Key("Alt+Home")
         Key("Alt+Add")
@@ -187,7 +187,7 @@ Public Class PowerPointJobs
         Assert.Equal("{0>Hello world.<}0{> <0} This is a test.", Box())
     End Sub
 
-    <Fact> Public Sub P12_AddAsNewTranslation_SendsThePairAndKeepsItOpen()
+    <Fact> Public Sub AddAsNewTranslation_SendsThePairAndKeepsItOpen()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.CloseOpenSegmentPP("Salut.")
@@ -197,20 +197,20 @@ Public Class PowerPointJobs
         Assert.StartsWith("{0>Hello world.<}100{>Salut.<0}", Box())
     End Sub
 
-    <Fact> Public Sub P13_SearchInCompanion_SendsTheSelectedText()
+    <Fact> Public Sub SearchInCompanion_SendsTheSelectedText()
         OpenPair()
         Host("select", "1 1 5")
         Click("Search in Companion")
         Assert.Equal({"SearchInCompanion(Hello)", "Companion()"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub P14_Companion()
+    <Fact> Public Sub Companion()
         OpenPair()
         Key("Ctrl+Shift+O")
         Assert.Equal({"Companion()"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub P15_ReplaceFromCompanion_TermOrWholeTranslation()
+    <Fact> Public Sub ReplaceFromCompanion_TermOrWholeTranslation()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.ReplaceFromCompanion("world", "monde", True, 0)
@@ -220,12 +220,12 @@ Public Class PowerPointJobs
         Assert.Equal("87", Pres().Tags("{FusionTagTransScore}"))
     End Sub
 
-    <Fact> Public Sub P16_ProfileOptions()
+    <Fact> Public Sub ProfileOptions()
         Click("Profile Options")
         Assert.Equal({"Preferences(2)"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub P17_Analyse_SendsEverySourceTextOnce()
+    <Fact> Public Sub Analyse_SendsEverySourceTextOnce()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.CloseOpenSegmentPP("Salut.")
@@ -240,7 +240,7 @@ Public Class PowerPointJobs
         Assert.Equal(2, Fusion.Server.AnalysedExactWords)
     End Sub
 
-    <Fact> Public Sub P18_Pretranslate_FillsAndSavesTheCopy()
+    <Fact> Public Sub Pretranslate_FillsAndSavesTheCopy()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         OpenPair()
         Key("Alt+Home")
@@ -253,7 +253,7 @@ Public Class PowerPointJobs
         Assert.Equal("ProcessComplete(2|True|0|)", Fusion.Server.Received.Last())
     End Sub
 
-    <Fact> Public Sub P19_Cleanup_SavesUnderTheSaveAsNameWithoutTags()
+    <Fact> Public Sub Cleanup_SavesUnderTheSaveAsNameWithoutTags()
         OpenPair()
         Key("Alt+Home")
         Fusion.Server.CloseOpenSegmentPP("Salut.")
@@ -266,7 +266,7 @@ Public Class PowerPointJobs
         Assert.Equal("ProcessComplete(3|True|0|)", Fusion.Server.Received.Last())
     End Sub
 
-    <Fact> Public Sub P20_RestoreShape_CopiesTheSourceShapeBack()
+    <Fact> Public Sub RestoreShape_CopiesTheSourceShapeBack()
         Fusion.Server.Store("Hello world.", "Bonjour le monde.")
         Click("Pretranslate")
         Host("activate", "deck.pptx")
@@ -277,7 +277,7 @@ Public Class PowerPointJobs
         Assert.Contains("(SlideShape_1,2,2,[<1,1,1,1,-1><2,2,2,2,-1>])", Pres().Slides(1).Tags("{FusionTagSlideMappingInfo}"))
     End Sub
 
-    <Fact> Public Sub P21_RestoreSlide_CopiesTheSourceSlideBack()
+    <Fact> Public Sub RestoreSlide_CopiesTheSourceSlideBack()
         Fusion.Server.Store("One cell.", "Une cellule.")
         Click("Pretranslate")
         Assert.Equal("Une cellule.", Pres().Slides(2).Shapes(1).Table.Cell(1, 1).Shape.TextFrame.TextRange.Text)
@@ -289,7 +289,7 @@ Public Class PowerPointJobs
         Assert.Equal("", Pres().Slides(2).Tags("{FusionTagSlideMappingInfo}"))
     End Sub
 
-    <Fact> Public Sub P22_ClearReferences_ForgetsTheOpenSegment()
+    <Fact> Public Sub ClearReferences_ForgetsTheOpenSegment()
         OpenPair()
         Key("Alt+Home")
         Click("Clear References")
@@ -297,7 +297,7 @@ Public Class PowerPointJobs
         Assert.Equal("", Pres().Tags("{FusionTagCurrentShape}"))
     End Sub
 
-    <Fact> Public Sub P23_FixPresentation_RemovesBrokenMarkers()
+    <Fact> Public Sub FixPresentation_RemovesBrokenMarkers()
         OpenPair()
         Key("Alt+Home")
         Host("select", "1 22 3")
@@ -308,7 +308,7 @@ Public Class PowerPointJobs
         Assert.StartsWith("Fusion found and fixed", Kit.Shown.Last())
     End Sub
 
-    <Fact> Public Sub P24_SaveAsText_WritesEveryTextAsUtf16_DuringATranslation()
+    <Fact> Public Sub SaveAsText_WritesEveryTextAsUtf16_DuringATranslation()
         OpenPair()
         Key("Alt+Home")
         Dim txt As String = IO.Path.Combine(dir, "deck.txt")
@@ -322,7 +322,7 @@ Public Class PowerPointJobs
         Assert.Contains("CloseSegment(Hello world.|Salut.|deck.pptx|False)", Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub P25_DisableAndActivateShortcuts()
+    <Fact> Public Sub DisableAndActivateShortcuts()
         OpenPair()
         Click("Disable Shortcuts")
         Assert.False(addin.PressShortcut("Ctrl+Shift+O"))
@@ -331,7 +331,7 @@ Public Class PowerPointJobs
         Assert.Equal({"Companion()"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub P26_ClosingTheSourceDropsThePair()
+    <Fact> Public Sub ClosingTheSourceDropsThePair()
         OpenPair()
         Host("close", "deck.pptx")
         Key("Alt+Home")
@@ -339,7 +339,7 @@ Public Class PowerPointJobs
         Assert.Empty(Opened())
     End Sub
 
-    <Fact> Public Sub P26_ClosingTheSourceWhileAnotherIsActiveDropsThePair()
+    <Fact> Public Sub ClosingTheSourceWhileAnotherIsActiveDropsThePair()
         OpenPair()
         Host("new", IO.Path.Combine(dir, "other.pptx"))
         Pres("deck.pptx").Close()
