@@ -2135,7 +2135,7 @@ exitSubBecauseOfEmptySentence:
     ''' </summary>
     Public Sub HighlightParagraph(ByVal sourceDocRng As PowerPoint.TextRange, ByVal targetDocRng As PowerPoint.TextRange, ByVal transText As String, ByVal transScore As Integer, ByVal hasTranslation As Boolean)
 
-        Dim lineCount As Integer
+        Dim prevLength As Integer
         Dim nFont As String
         Dim nSize As Integer
         Dim nBold As Boolean
@@ -2219,15 +2219,15 @@ exitSubBecauseOfEmptySentence:
             ' A single trailing space is removed, and if the range did not shrink with it, it is
             ' shortened by hand. The leading space below is handled the same way.
             If StrComp(translatedTextRng.Characters(translatedTextRng.Length, 1).Text, " ", CompareMethod.Text) = 0 Then
-                lineCount = translatedTextRng.Length
+                prevLength = translatedTextRng.Length
                 translatedTextRng.Characters(translatedTextRng.Length, 1).Delete()
-                If translatedTextRng.Length = lineCount Then translatedTextRng = translatedTextRng.Characters(1, lineCount - 1)
+                If translatedTextRng.Length = prevLength Then translatedTextRng = translatedTextRng.Characters(1, prevLength - 1)
             End If
 
             If StrComp(translatedTextRng.Characters(1, 1).Text, " ", CompareMethod.Text) = 0 Then
-                lineCount = translatedTextRng.Length
+                prevLength = translatedTextRng.Length
                 translatedTextRng.Characters(1, 1).Delete()
-                If translatedTextRng.Length = lineCount Then translatedTextRng = translatedTextRng.Characters(1, lineCount - 1)
+                If translatedTextRng.Length = prevLength Then translatedTextRng = translatedTextRng.Characters(1, prevLength - 1)
             End If
 
             ' Inserting the Score
