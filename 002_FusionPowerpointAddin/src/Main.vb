@@ -203,10 +203,8 @@ Module Main
     Public Sub OpenPPFusionManual()
         Dim strFile As String = ""
         Dim fdFusFile As Microsoft.Office.Core.FileDialog
-        Dim isRunning As Boolean
 
-        isRunning = IsFusionRunning(False)
-        If Not isRunning Then Exit Sub
+        If Not IsFusionRunning(False) Then Exit Sub
 
         fdFusFile = curApp.FileDialog(MsoFileDialogType.msoFileDialogOpen)
         fdFusFile.Title = msgTitleOpen
@@ -373,7 +371,7 @@ Module Main
             Call GetShapeIndex(shapeIndex, subShapeIndex)
 
 findSegment:
-            Select Case CInt(curSel.Type)
+            Select Case curSel.Type
                 Case PowerPoint.PpSelectionType.ppSelectionNone
                     If Not GetPreviousShape(slideIndex, shapeIndex, subShapeIndex) Then
                         ShowInStatusBar("Reached beginning of the presentation!")
@@ -538,7 +536,7 @@ findSegment:
             Call GetShapeIndex(shapeIndex, subShapeIndex)
 
 findSegment:
-            Select Case CInt(curWindow.Selection.Type)
+            Select Case curWindow.Selection.Type
                 Case PowerPoint.PpSelectionType.ppSelectionNone
                     If Not GetNextShape(slideIndex, shapeIndex, subShapeIndex) Then
                         ShowInStatusBar("Reached bottom of the document!")
@@ -723,11 +721,11 @@ findSegment:
                 isNotes = False
                 sourcePP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNormal
                 targetPP.Windows(1).ViewType = PowerPoint.PpViewType.ppViewNormal
-                mainShIdx = CInt(targetPP.Slides(slIdx).Shapes.Count)
+                mainShIdx = targetPP.Slides(slIdx).Shapes.Count
             Else
                 slIdx = slIdx - 1
                 ' There is no slide 0; the loop ends once slIdx reaches 0.
-                If slIdx > 0 Then mainShIdx = CInt(targetPP.Slides(slIdx).Shapes.Count)
+                If slIdx > 0 Then mainShIdx = targetPP.Slides(slIdx).Shapes.Count
                 subShIdx = -1
             End If
         End While
@@ -754,9 +752,9 @@ findSegment:
         If isNotes Then
             ' Already in the notes with notes skipped, so nothing on this slide qualifies.
             If skipNotes Then GoTo returnGetShapeType
-            shpCount = CInt(targetPP.Slides(slIdx).NotesPage(1).Shapes.Count)
+            shpCount = targetPP.Slides(slIdx).NotesPage(1).Shapes.Count
         Else
-            shpCount = CInt(targetPP.Slides(slIdx).Shapes.Count)
+            shpCount = targetPP.Slides(slIdx).Shapes.Count
         End If
 
         ' A start index beyond the shape count means the slide's shapes are done; only the notes
@@ -863,7 +861,7 @@ findSegment:
 
         ' The slide's shapes are exhausted; its notes page is searched when notes are not skipped.
         If Not skipNotes And Not isNotes Then
-            shpCount = CInt(targetPP.Slides(slIdx).NotesPage(1).Shapes.Count)
+            shpCount = targetPP.Slides(slIdx).NotesPage(1).Shapes.Count
             For slCount = 1 To shpCount
                 curShapeRng = targetPP.Slides(slIdx).NotesPage(1).Shapes(slCount)
 
@@ -946,7 +944,6 @@ returnGetShapeType:
     Public Function GetPrevShapeOnSlide(ByRef slIdx As Integer, ByRef mainShIdx As Integer, ByRef subShIdx As Integer, Optional iRow As Integer = 1, Optional iCol As Integer = 1) As Boolean
         Dim isFound As Boolean
         Dim slCount As Integer
-        Dim lastSlide As Boolean
         Dim curShapeRng As PowerPoint.Shape
         Dim nbrSentences As Integer
         Dim hasOneSentence As Boolean
@@ -986,9 +983,9 @@ returnGetShapeType:
 
             If GetTablePrevValidShape(curTable, iRow, iCol) Then
                 Call SetNotes()
-                ' Table and group hits leave isFound False and exit through returnUnknown, which
+                ' Table and group hits leave isFound False and exit through returnFound, which
                 ' returns True. Only plain text frames and notes text set isFound.
-                GoTo returnUnknown
+                GoTo returnFound
             Else
                 isTable = False
             End If
@@ -1023,7 +1020,7 @@ returnGetShapeType:
                                 sentenceRng.Characters(1, 0).Select()
 
                                 Call SetNotes()
-                                GoTo returnUnknown
+                                GoTo returnFound
                             End If
                         End If
                     End If
@@ -1055,7 +1052,7 @@ returnGetShapeType:
                     Call SetNotes()
                     sourcePP.Windows(1).View.GotoSlide(slIdx)
                     targetPP.Windows(1).View.GotoSlide(slIdx)
-                    GoTo returnUnknown
+                    GoTo returnFound
                 Else
                     isTable = False
                 End If
@@ -1066,8 +1063,7 @@ returnGetShapeType:
 
         ' The notes of slide slIdx - 1 come right before this slide's shapes in reading order.
         If Not skipNotes And Not isNotes And slIdx > 1 Then
-            lastSlide = HasNotes(targetPP.Slides(slIdx - 1))
-            If lastSlide Then
+            If HasNotes(targetPP.Slides(slIdx - 1)) Then
                 For slCount = (targetPP.Slides(slIdx - 1).NotesPage(1).Shapes.Count) To (1) Step -1
                     curShapeRng = targetPP.Slides(slIdx - 1).NotesPage(1).Shapes(slCount)
 
@@ -1114,7 +1110,7 @@ returnGetShapeType:
                                             sentenceRng.Characters(1, 0).Select()
 
                                             Call SetNotes()
-                                            GoTo returnUnknown
+                                            GoTo returnFound
                                         End If
                                     End If
                                 End If
@@ -1131,7 +1127,7 @@ returnGetShapeType:
                                 sourcePP.Windows(1).View.GotoSlide(slIdx - 1)
                                 targetPP.Windows(1).View.GotoSlide(slIdx - 1)
                                 Call SetNotes()
-                                GoTo returnUnknown
+                                GoTo returnFound
                             Else
                                 isTable = False
                             End If
@@ -1143,7 +1139,7 @@ returnGetShapeType:
 exitNotesTest:
         Return (isFound)
 
-returnUnknown:
+returnFound:
         Return True
     End Function
 
@@ -1428,7 +1424,7 @@ exitGetShapeIndex:
 
                     ' Need to investigate why there is an issue with colspan, where one cell is wrongly used twice
                     If skipCell Then
-                        GoTo trythis
+                        GoTo nextCell
                     End If
 
                     If tTable.Cell(rowIdx, colIdx).Shape.TextFrame.HasText Then
@@ -1445,7 +1441,7 @@ exitGetShapeIndex:
                             GoTo returnTableValue
                         End If
                     End If
-trythis:
+nextCell:
                 Next colIdx
                 iCol = 1
             Next rowIdx
@@ -1513,7 +1509,7 @@ returnTableValue:
                     lastCol = colIdx
 
                     If skipCell Then
-                        GoTo trythis
+                        GoTo nextCell
                     End If
 
                     If tTable.Cell(rowIdx, colIdx).Shape.TextFrame.HasText Then
@@ -1532,7 +1528,7 @@ returnTableValue:
                             GoTo returnGetPrevValidTableShape
                         End If
                     End If
-trythis:
+nextCell:
                 Next colIdx
                 iCol = tTable.Columns.Count
             Next rowIdx
@@ -1985,15 +1981,15 @@ returnGetPrevValidTableShape:
     ''' as if the segment had not been translated.
     ''' </summary>
     Public Sub DoRestoreSource()
-        Dim targetTextRng As PowerPoint.TextRange = Nothing
-        Dim sourceTextRng As PowerPoint.TextRange = Nothing
-        Dim pastArea As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
         Dim curSlideIdx As Integer
         Dim curShapeID As String
         Dim curSenIdx As Integer
-        Dim lastSenSource As Integer
-        Dim textRng As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
+        Dim nbrSenSource As Integer
+        Dim targetTextRng As PowerPoint.TextRange = Nothing
+        Dim sourceTextRng As PowerPoint.TextRange = Nothing
         Dim curSlide As Microsoft.Office.Interop.PowerPoint.Slide
         Dim pastNbrSen As Boolean
         Dim curShapeRng As PowerPoint.Shape
@@ -2022,28 +2018,26 @@ returnGetPrevValidTableShape:
             curSlide = sourcePP.Slides(curSlideIdx)
         End If
 
-        ' By position these are the open marker, middle marker, close marker, source text and
-        ' target text; the local names here do not follow that order.
-        If Not GetSegmentRanges(pastArea, sourceTextRng, targetTextRng, translationAreaRng, textRng) Then Exit Sub
-        If StrComp(Trim(translationAreaRng.Text), "", CompareMethod.Text) = 0 Then GoTo exitSubBecauseOfEmptySentence
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, sourceTextRng, targetTextRng) Then Exit Sub
+        If StrComp(Trim(sourceTextRng.Text), "", CompareMethod.Text) = 0 Then GoTo exitSubBecauseOfEmptySentence
 
-        ' lastSenSource here is the number of source sentences. It goes to UpdateSourceIndexes
-        ' with 0 target sentences and score -1.
-        lastSenSource = NbrOfSentencesInRange(translationAreaRng, pastNbrSen)
-        If pastNbrSen Then lastSenSource = lastSenSource - 1
+        ' The number of source sentences goes to UpdateSourceIndexes with 0 target sentences and
+        ' score -1.
+        nbrSenSource = NbrOfSentencesInRange(sourceTextRng, pastNbrSen)
+        If pastNbrSen Then nbrSenSource = nbrSenSource - 1
 
         ' Update the source indexes to account for removal of translations
-        Call UpdateSourceIndexes(curSenIdx, lastSenSource, 0, -1, True)
+        Call UpdateSourceIndexes(curSenIdx, nbrSenSource, 0, -1, True)
 
         ' Remove the translation text and the tag texts from the target text
-        curShapeRng.TextFrame.TextRange.Characters(targetTextRng.Start + Len(closeBalise) + 1, 0).Select()
+        curShapeRng.TextFrame.TextRange.Characters(closeTagRng.Start + Len(closeBalise) + 1, 0).Select()
 
         ' Deletion runs from the end backwards: close marker, target text, middle marker, open
         ' marker. The source text stays.
-        targetTextRng.Delete()
-        If Not String.IsNullOrEmpty(textRng.Text) Then textRng.Delete()
-        sourceTextRng.Delete()
-        pastArea.Delete()
+        closeTagRng.Delete()
+        If Not String.IsNullOrEmpty(targetTextRng.Text) Then targetTextRng.Delete()
+        midTagRng.Delete()
+        openTagRng.Delete()
 
         Call ReplaceRefs()
 
@@ -2141,15 +2135,15 @@ exitSubBecauseOfEmptySentence:
     ''' </summary>
     Public Sub HighlightParagraph(ByVal sourceDocRng As PowerPoint.TextRange, ByVal targetDocRng As PowerPoint.TextRange, ByVal transText As String, ByVal transScore As Integer, ByVal hasTranslation As Boolean)
 
-        Dim lineCount As Integer
+        Dim prevLength As Integer
         Dim nFont As String
         Dim nSize As Integer
         Dim nBold As Boolean
         Dim nColor As Integer
-        Dim startTextRng As PowerPoint.TextRange
+        Dim openTagRng As PowerPoint.TextRange
         Dim translatedTextRng As PowerPoint.TextRange
-        Dim endTextRng As PowerPoint.TextRange
-        Dim targetTextRng As PowerPoint.TextRange
+        Dim closeTagRng As PowerPoint.TextRange
+        Dim midTagRng As PowerPoint.TextRange
         Dim copyTrans As Boolean = False
 
         ' Retrieving properties of the source paragraph
@@ -2178,9 +2172,9 @@ exitSubBecauseOfEmptySentence:
         If hasTranslation Then
             ' The translation exists
             ' Insert the Close Balise
-            startTextRng = targetDocRng.InsertAfter(closeBalise)
-            If Not isNotes Then startTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
-            With startTextRng.Font
+            closeTagRng = targetDocRng.InsertAfter(closeBalise)
+            If Not isNotes Then closeTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            With closeTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2188,15 +2182,15 @@ exitSubBecauseOfEmptySentence:
             End With
 
             ' Insert the Open Balise
-            endTextRng = targetDocRng.InsertBefore(openBalise)
-            With endTextRng.Font
+            openTagRng = targetDocRng.InsertBefore(openBalise)
+            With openTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
                 .Color.RGB = RGB(153, 0, 153)
             End With
             ' The caret goes right after the open marker, where the copy of the source is pasted.
-            endTextRng.Characters(endTextRng.Length + 1, 0).Select()
+            openTagRng.Characters(openTagRng.Length + 1, 0).Select()
 
             sourceDocRng.Copy()
             Call GetCurWindow()
@@ -2216,7 +2210,7 @@ exitSubBecauseOfEmptySentence:
                 Call ReleaseWindow()
             End Try
 
-            If Not isNotes Then endTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            If Not isNotes Then openTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
             ' The pasted range is cut to the source length plus 2, leaving room for one added
             ' space on each side. A 20-character source gives at most 22 characters.
@@ -2225,32 +2219,32 @@ exitSubBecauseOfEmptySentence:
             ' A single trailing space is removed, and if the range did not shrink with it, it is
             ' shortened by hand. The leading space below is handled the same way.
             If StrComp(translatedTextRng.Characters(translatedTextRng.Length, 1).Text, " ", CompareMethod.Text) = 0 Then
-                lineCount = translatedTextRng.Length
+                prevLength = translatedTextRng.Length
                 translatedTextRng.Characters(translatedTextRng.Length, 1).Delete()
-                If translatedTextRng.Length = lineCount Then translatedTextRng = translatedTextRng.Characters(1, lineCount - 1)
+                If translatedTextRng.Length = prevLength Then translatedTextRng = translatedTextRng.Characters(1, prevLength - 1)
             End If
 
             If StrComp(translatedTextRng.Characters(1, 1).Text, " ", CompareMethod.Text) = 0 Then
-                lineCount = translatedTextRng.Length
+                prevLength = translatedTextRng.Length
                 translatedTextRng.Characters(1, 1).Delete()
-                If translatedTextRng.Length = lineCount Then translatedTextRng = translatedTextRng.Characters(1, lineCount - 1)
+                If translatedTextRng.Length = prevLength Then translatedTextRng = translatedTextRng.Characters(1, prevLength - 1)
             End If
 
             ' Inserting the Score
-            targetTextRng = translatedTextRng.InsertAfter("<}" & CStr(transScore) & "{>")
-            If Not isNotes Then targetTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
-            With targetTextRng.Font
+            midTagRng = translatedTextRng.InsertAfter("<}" & CStr(transScore) & "{>")
+            If Not isNotes Then midTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            With midTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
                 .Color.RGB = RGB(153, 0, 153)
             End With
 
-            targetTextRng.Characters(targetTextRng.Length + 1, 0).Select()
+            midTagRng.Characters(midTagRng.Length + 1, 0).Select()
         Else
-            targetTextRng = targetDocRng.InsertAfter("<}" & CStr(transScore) & "{>")
-            If Not isNotes Then targetTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
-            With targetTextRng.Font
+            midTagRng = targetDocRng.InsertAfter("<}" & CStr(transScore) & "{>")
+            If Not isNotes Then midTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            With midTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2264,7 +2258,7 @@ exitSubBecauseOfEmptySentence:
                 copyTrans = True
             End If
 
-            translatedTextRng = targetTextRng.InsertAfter(transText)
+            translatedTextRng = midTagRng.InsertAfter(transText)
             If Not isNotes Then translatedTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
             With translatedTextRng.Font
@@ -2276,11 +2270,11 @@ exitSubBecauseOfEmptySentence:
 
             translatedTextRng.LanguageID = targetPP.Tags(tagTargetLang)
 
-            endTextRng = translatedTextRng.InsertAfter(closeBalise)
+            closeTagRng = translatedTextRng.InsertAfter(closeBalise)
 
-            If Not isNotes Then endTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            If Not isNotes Then closeTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
-            With endTextRng.Font
+            With closeTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2288,10 +2282,10 @@ exitSubBecauseOfEmptySentence:
             End With
 
             ' The open marker goes in last, in front of the original text.
-            startTextRng = targetDocRng.InsertBefore(openBalise)
-            If Not isNotes Then startTextRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
+            openTagRng = targetDocRng.InsertBefore(openBalise)
+            If Not isNotes Then openTagRng.ActionSettings(PowerPoint.PpMouseActivation.ppMouseClick).Hyperlink.Delete()
 
-            With startTextRng.Font
+            With openTagRng.Font
                 .Name = "Courier New"
                 .Size = sizeBalise
                 .Bold = True
@@ -2301,7 +2295,7 @@ exitSubBecauseOfEmptySentence:
             If copyTrans Then
                 If Val(curApp.Version) < 12 Then
                     ' Below version 12 the position is offset by the open marker's length.
-                    translatedTextRng.Characters(startTextRng.Length + 1, 1).Select()
+                    translatedTextRng.Characters(openTagRng.Length + 1, 1).Select()
                 Else
                     translatedTextRng.Characters(1, 1).Select()
                 End If
@@ -2309,7 +2303,7 @@ exitSubBecauseOfEmptySentence:
                 If Val(curApp.Version) < 12 Then
                     translatedTextRng.Characters(translatedTextRng.Length + 1, 0).Select()
                 Else
-                    translatedTextRng.Characters(translatedTextRng.Length - (endTextRng.Length) + 1, 0).Select()
+                    translatedTextRng.Characters(translatedTextRng.Length - (closeTagRng.Length) + 1, 0).Select()
                 End If
             End If
         End If
@@ -2382,8 +2376,8 @@ exitSubBecauseOfEmptySentence:
         Dim colCount As Integer
         Dim tgtSlideOrder As Integer
         Dim reply As Integer
+        Dim tgtShapeRng As PowerPoint.Shape = Nothing
         Dim srcShapeRng As PowerPoint.Shape = Nothing
-        Dim tmpShapeRng As PowerPoint.Shape = Nothing
         Dim selShapeName As String
         Dim ourShapeLst() As String = Nothing
         Dim idx As Integer
@@ -2410,9 +2404,9 @@ exitSubBecauseOfEmptySentence:
         curShapeID = sourcePP.Windows(1).Selection.ShapeRange(1).Tags(tagShapeID)
         tgtSlideOrder = sourcePP.Windows(1).Selection.ShapeRange(1).ZOrderPosition
 
-        tmpShapeRng = sourcePP.Windows(1).Selection.ShapeRange(1)
+        srcShapeRng = sourcePP.Windows(1).Selection.ShapeRange(1)
         Try
-            If tmpShapeRng.Type = MsoShapeType.msoGroup Then
+            If srcShapeRng.Type = MsoShapeType.msoGroup Then
                 reply = MsgBox(msgConfirmRestoreGroup, MsgBoxStyle.OkCancel, msgTitleConfirmation)
                 If reply = MsgBoxResult.Cancel Then Exit Sub
 
@@ -2428,12 +2422,12 @@ exitSubBecauseOfEmptySentence:
 
                 For cShapeCount = 1 To curSlide.Shapes.Count
                     ' The target shape is found by tagShapeID on the slide with the same index.
-                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = tmpShapeRng.Tags(tagShapeID) Then
-                        srcShapeRng = curSlide.Shapes(cShapeCount)
+                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = srcShapeRng.Tags(tagShapeID) Then
+                        tgtShapeRng = curSlide.Shapes(cShapeCount)
                         GoTo LoopOutside1
                     End If
                 Next cShapeCount
-            ElseIf (tmpShapeRng.Type = MsoShapeType.msoTable) Or tmpShapeRng.HasTable Then
+            ElseIf (srcShapeRng.Type = MsoShapeType.msoTable) Or srcShapeRng.HasTable Then
                 reply = MsgBox(msgConfirmRestoreTable, MsgBoxStyle.OkCancel, msgTitleConfirmation)
                 If reply = MsgBoxResult.Cancel Then Exit Sub
 
@@ -2448,43 +2442,43 @@ exitSubBecauseOfEmptySentence:
                 End Try
 
                 For cShapeCount = 1 To curSlide.Shapes.Count
-                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = tmpShapeRng.Tags(tagShapeID) Then
-                        srcShapeRng = curSlide.Shapes(cShapeCount)
+                    If curSlide.Shapes(cShapeCount).Tags(tagShapeID) = srcShapeRng.Tags(tagShapeID) Then
+                        tgtShapeRng = curSlide.Shapes(cShapeCount)
                         GoTo LoopOutside1
                     End If
                 Next cShapeCount
-            ElseIf tmpShapeRng.HasTextFrame Then
-                srcShapeRng = GetTargetShapeByID(curSlideIdx, curShapeID)
+            ElseIf srcShapeRng.HasTextFrame Then
+                tgtShapeRng = GetTargetShapeByID(curSlideIdx, curShapeID)
             End If
         Catch
         End Try
 
 LoopOutside1:
-        ' Any failure in the lookup above leaves srcShapeRng as Nothing and ends here.
-        If srcShapeRng Is Nothing Then
+        ' Any failure in the lookup above leaves tgtShapeRng as Nothing and ends here.
+        If tgtShapeRng Is Nothing Then
             MsgBox(msgErrorRestoreShapeNotFound, MsgBoxStyle.OkOnly, Nothing)
             Exit Sub
         End If
 
         targetPP.Windows(1).Activate()
 
-        If tmpShapeRng.Type = MsoShapeType.msoGroup Then
+        If srcShapeRng.Type = MsoShapeType.msoGroup Then
             ' Replace group items
-            For subShapeIdx = 1 To tmpShapeRng.GroupItems.Count
-                If tmpShapeRng.GroupItems(subShapeIdx).HasTextFrame Then
-                    tmpShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Copy()
-                    srcShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Paste()
+            For subShapeIdx = 1 To srcShapeRng.GroupItems.Count
+                If srcShapeRng.GroupItems(subShapeIdx).HasTextFrame Then
+                    srcShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Copy()
+                    tgtShapeRng.GroupItems(subShapeIdx).TextFrame.TextRange.Paste()
 
-                    selShapeName = tmpShapeRng.GroupItems(subShapeIdx).Tags(tagShapeID)
+                    selShapeName = srcShapeRng.GroupItems(subShapeIdx).Tags(tagShapeID)
                     Call SetDefaultShapeMapping(curSlideIdx, selShapeName, selShapeName, rowIdx, colIdx)
                 End If
             Next subShapeIdx
 
-        ElseIf (tmpShapeRng.Type = MsoShapeType.msoTable) Or tmpShapeRng.HasTable Then
-            For rowCount = 1 To tmpShapeRng.Table.Rows.Count
-                For colCount = 1 To tmpShapeRng.Table.Columns.Count
-                    tmpShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Copy()
-                    srcShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Paste()
+        ElseIf (srcShapeRng.Type = MsoShapeType.msoTable) Or srcShapeRng.HasTable Then
+            For rowCount = 1 To srcShapeRng.Table.Rows.Count
+                For colCount = 1 To srcShapeRng.Table.Columns.Count
+                    srcShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Copy()
+                    tgtShapeRng.Table.Cell(rowCount, colCount).Shape.TextFrame.TextRange.Paste()
 
                     If Val(curApp.Version) >= 12 Then
                         ' From version 12 the mapping name is the table's tag, "_r", the row number,
@@ -2501,33 +2495,33 @@ LoopOutside1:
                         targetPP.Tags.Add(tagCurCol, colCount)
                         isTable = True
                     Else
-                        selShapeName = tmpShapeRng.Table.Cell(rowCount, colCount).Shape.Tags(tagShapeID)
+                        selShapeName = srcShapeRng.Table.Cell(rowCount, colCount).Shape.Tags(tagShapeID)
                     End If
 
                     Call SetDefaultShapeMapping(curSlideIdx, curShapeID, selShapeName, rowIdx, colIdx)
                 Next colCount
             Next rowCount
         Else
-            tmpShapeRng.TextFrame.TextRange.Copy()
-            srcShapeRng.TextFrame.TextRange.Paste()
+            srcShapeRng.TextFrame.TextRange.Copy()
+            tgtShapeRng.TextFrame.TextRange.Paste()
 
             selShapeName = curShapeID
 
             Call SetDefaultShapeMapping(curSlideIdx, curShapeID, selShapeName, rowIdx, colIdx)
         End If
 
-        srcShapeRng.Top = tmpShapeRng.Top
-        srcShapeRng.Left = tmpShapeRng.Left
-        srcShapeRng.Height = tmpShapeRng.Height
-        srcShapeRng.Width = tmpShapeRng.Width
+        tgtShapeRng.Top = srcShapeRng.Top
+        tgtShapeRng.Left = srcShapeRng.Left
+        tgtShapeRng.Height = srcShapeRng.Height
+        tgtShapeRng.Width = srcShapeRng.Width
         idx = 0
         ' The shape is sent backwards until it is no higher than the source shape's z-order
         ' position, in at most 100 steps.
-        While (srcShapeRng.ZOrderPosition > tgtSlideOrder) And idx < 100
-            srcShapeRng.ZOrder(MsoZOrderCmd.msoSendBackward)
+        While (tgtShapeRng.ZOrderPosition > tgtSlideOrder) And idx < 100
+            tgtShapeRng.ZOrder(MsoZOrderCmd.msoSendBackward)
             idx = idx + 1
         End While
-        srcShapeRng.Select(MsoTriState.msoTrue)
+        tgtShapeRng.Select(MsoTriState.msoTrue)
 
         If targetPP.Tags(tagCurSlide) <> "" Then
             Try
@@ -2748,9 +2742,9 @@ LoopOutside1:
     End Sub
 
     Public Sub CopySourceToTarget()
-        Dim pastArea As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
-        Dim targetTextRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
         Dim parentRng As PowerPoint.TextRange = Nothing
         Dim newSelRng As PowerPoint.TextRange = Nothing
         Dim newSourceRng As PowerPoint.TextRange = Nothing
@@ -2769,15 +2763,14 @@ LoopOutside1:
 
         isNotes = CInt(targetPP.Tags(tagCurInNotes)) = isInNotes
 
-        ' By position: open marker, middle marker, close marker, source text, target text.
-        If Not GetSegmentRanges(pastArea, translationAreaRng, targetTextRng, newSourceRng, newSelRng) Then Exit Sub
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, newSourceRng, newSelRng) Then Exit Sub
 
         newSourceRng.Copy()
         newSelRng.Paste()
         parentRng = newSelRng.Parent.TextRange
         ' The search starts at the middle marker so it finds the pasted copy, not the source text
         ' before it.
-        newSelRng = parentRng.Find(Trim(newSourceRng.Text), translationAreaRng.Start)
+        newSelRng = parentRng.Find(Trim(newSourceRng.Text), midTagRng.Start)
 
         ' Remove the possibly problematic leading and trailing white spaces
         If isSpace(parentRng.Characters(newSelRng.Start + newSelRng.Length, 1).Text) Then
@@ -3184,9 +3177,9 @@ LoopOutside1:
     ''' Otherwise targetStr replaces the whole target and aScore the score.
     ''' </summary>
     Public Sub ReplaceFromCompanion(ByVal sourceStr As String, ByVal targetStr As String, ByVal isExpression As Boolean, ByVal aScore As Integer)
-        Dim pastArea As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
-        Dim targetTextRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
         Dim newTargetRng As PowerPoint.TextRange = Nothing
         Dim newSourceRng As PowerPoint.TextRange = Nothing
         Dim curStr As String
@@ -3200,7 +3193,7 @@ LoopOutside1:
             Exit Sub
         End If
 
-        If Not GetSegmentRanges(pastArea, translationAreaRng, targetTextRng, newSourceRng, newTargetRng) Then Exit Sub
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, newSourceRng, newTargetRng) Then Exit Sub
 
         If isExpression Then
             curStr = newTargetRng.Text
@@ -3234,7 +3227,7 @@ LoopOutside1:
         Else
             newTargetRng.Text = targetStr
             newTargetRng.LanguageID = targetLang
-            translationAreaRng.Text = "<}" + CStr(aScore) + "{>"
+            midTagRng.Text = "<}" + CStr(aScore) + "{>"
             targetPP.Tags.Add(tagTransScore, aScore)
         End If
 
@@ -3336,7 +3329,7 @@ LoopOutside1:
     Public Sub ProfileOptions()
         Try
             FusionServer = GetFusionServerNoCreate()
-            FusionServer.Preferences(2)
+            FusionServer.Preferences(FROM_POWERPOINT)
 
         Catch
             HandleError("")
@@ -3468,7 +3461,6 @@ LoopOutside1:
 
     Public Sub PreTranslate()
         Dim activeDoc As PowerPoint.Presentation = curApp.ActivePresentation
-        Dim tempBool As Boolean
 
         Try
             If activeDoc Is Nothing Then
@@ -3480,15 +3472,13 @@ LoopOutside1:
             If isSet Then
                 Try
                     ' If it is, we verify that it is not currently being translated: if it is not, we warn the user that the target Document might be overwritten/destroyed
-                    tempBool = (StrComp(activeDoc.Name, targetPP.Name, CompareMethod.Text) = 0) Or (StrComp(activeDoc.Name, sourcePP.Name, CompareMethod.Text) = 0)
-                    If tempBool Then
+                    If (StrComp(activeDoc.Name, targetPP.Name, CompareMethod.Text) = 0) Or (StrComp(activeDoc.Name, sourcePP.Name, CompareMethod.Text) = 0) Then
                         If IsSegmentOpen() Then
                             MsgBox(msgPreTranSegmentOpen, MsgBoxStyle.Exclamation, msgTitleError)
                             Exit Sub
                         Else
                             ' No segment is open, but the file already exists and we offer to overwrite it. Default selection not overwrite
-                            tempBool = Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes)
-                            If tempBool Then Exit Sub
+                            If Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes) Then Exit Sub
 
                             sourcePP.Windows(1).Activate()
                             targetPP.Close()
@@ -3499,17 +3489,14 @@ LoopOutside1:
                 End Try
             Else
                 ' Make sure file does not originate from Fusion
-                tempBool = IsFileFusion(activeDoc.Name)
-                If tempBool Then
+                If IsFileFusion(activeDoc.Name) Then
                     MsgBox(msgProcessFusionFile, MsgBoxStyle.OkOnly, msgTitleError)
                     Exit Sub
                 End If
 
                 ' Verify that the file is not already translated
-                tempBool = TranslatedFileExists(activeDoc.FullName)
-                If tempBool Then
-                    tempBool = Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes)
-                    If tempBool Then Exit Sub
+                If TranslatedFileExists(activeDoc.FullName) Then
+                    If Not (MsgBox(msgPreTranOverwrite, MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, msgTitleError) = MsgBoxResult.Yes) Then Exit Sub
                     DeleteTranslatedFile(activeDoc.FullName)
                 End If
             End If
@@ -3518,14 +3505,12 @@ LoopOutside1:
 
             FusionServer.PreTranslatePP(curApp.ActivePresentation.FullName, GetActiveWindow())
         Finally
-            tempBool = Not (activeDoc Is Nothing)
-            If tempBool Then ReleaseObject(activeDoc)
+            If Not (activeDoc Is Nothing) Then ReleaseObject(activeDoc)
         End Try
     End Sub
 
     Public Sub Cleanup()
         Dim activeDoc As PowerPoint.Presentation = curApp.ActivePresentation
-        Dim tempBool As Boolean
 
         Try
             If activeDoc Is Nothing Then
@@ -3538,8 +3523,7 @@ LoopOutside1:
                 If (Not (sourcePP Is Nothing)) And (Not (targetPP Is Nothing)) Then
                     ' If it is, we verify that it is not currently being translated
                     If (StrComp(activeDoc.Name, targetPP.Name, CompareMethod.Text) = 0) Or (StrComp(activeDoc.Name, sourcePP.Name, CompareMethod.Text) = 0) Then
-                        tempBool = IsSegmentOpen()
-                        If tempBool Then
+                        If IsSegmentOpen() Then
                             MsgBox(msgCleanupSegmentOpen, MsgBoxStyle.Exclamation, msgTitleError)
                             SetReady()
                             Exit Sub
@@ -3555,17 +3539,16 @@ LoopOutside1:
             ' The presentation object itself is passed here, not its path.
             FusionServer.CleanupPP(activeDoc, GetActiveWindow())
         Finally
-            tempBool = Not (activeDoc Is Nothing)
-            If tempBool Then ReleaseObject(activeDoc)
+            If Not (activeDoc Is Nothing) Then ReleaseObject(activeDoc)
         End Try
     End Sub
 
     Public Sub AddAsNewTranslation()
-        Dim pastArea As PowerPoint.TextRange = Nothing
-        Dim translationAreaRng As PowerPoint.TextRange = Nothing
+        Dim openTagRng As PowerPoint.TextRange = Nothing
+        Dim midTagRng As PowerPoint.TextRange = Nothing
+        Dim closeTagRng As PowerPoint.TextRange = Nothing
+        Dim sourceTextRng As PowerPoint.TextRange = Nothing
         Dim targetTextRng As PowerPoint.TextRange = Nothing
-        Dim pastTargetParRng As PowerPoint.TextRange = Nothing
-        Dim sourceParRng As PowerPoint.TextRange = Nothing
 
         If Not IsDocumentReady() Then Exit Sub
 
@@ -3580,23 +3563,21 @@ LoopOutside1:
 
         targetPP.Windows(1).Activate()
 
-        If Not GetSegmentRanges(pastArea, translationAreaRng, targetTextRng, pastTargetParRng, sourceParRng) Then
+        If Not GetSegmentRanges(openTagRng, midTagRng, closeTagRng, sourceTextRng, targetTextRng) Then
         Else
-            ' pastTargetParRng is the source text and sourceParRng the target text, by position in
-            ' GetSegmentRanges.
-            If StrComp(Trim(pastTargetParRng.Text), "", CompareMethod.Text) = 0 Then
+            If StrComp(Trim(sourceTextRng.Text), "", CompareMethod.Text) = 0 Then
                 MsgBox(msgCannotAddEmptySource, MsgBoxStyle.Exclamation, msgTitleInformation)
                 Exit Sub
             End If
 
-            If StrComp(Trim(sourceParRng.Text), "", CompareMethod.Text) = 0 Then
+            If StrComp(Trim(targetTextRng.Text), "", CompareMethod.Text) = 0 Then
                 MsgBox(msgCannotAddEmptyTarget, MsgBoxStyle.Exclamation, msgTitleInformation)
                 Exit Sub
             End If
 
-            FusionServer.CloseSegment(Trim(pastTargetParRng.Text), Trim(sourceParRng.Text), sourcePP.Name, True)
+            FusionServer.CloseSegment(Trim(sourceTextRng.Text), Trim(targetTextRng.Text), sourcePP.Name, True)
             ' The pair is reopened on the server with score 100.
-            FusionServer.OpenSegment(Trim(pastTargetParRng.Text), Trim(sourceParRng.Text), 100, FullCount, False, GetActiveWindow())
+            FusionServer.OpenSegment(Trim(sourceTextRng.Text), Trim(targetTextRng.Text), 100, FullCount, False, GetActiveWindow())
         End If
     End Sub
 

@@ -34,7 +34,7 @@ Module Tools
         Catch ex As Exception
             ' The first argument to ProcessComplete is the same process number passed to
             ' ProcessSegment: 2 for pre-translation, 1 for analysis, 3 for cleanup.
-            FusionServer.ProcessComplete(2, False, 123451, "Cannot retrieve Translation Options from Fusion Translate: " + ex.Message)
+            FusionServer.ProcessComplete(PreTrPP, False, 123451, "Cannot retrieve Translation Options from Fusion Translate: " + ex.Message)
             Exit Sub
         End Try
 
@@ -104,31 +104,31 @@ Module Tools
                             ' it covers. A position is skipped when its Shape is the one last
                             ' processed or the one directly above, so a merged cell is translated
                             ' once.
-                            Dim processCellicedMerged As Boolean
+                            Dim isMergedCell As Boolean
                             For column = 1 To t.Columns.Count
                                 If t.Cell(row, column).Shape.TextFrame.HasText Then
                                     If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                         ' The first cell with valid text in a table is never
                                         ' treated as merged.
                                         If rowBefore = 0 Or columnBefore = 0 Then
-                                            processCellicedMerged = False
+                                            isMergedCell = False
                                         Else
                                             Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                             'Check if cell is part of the same cell as the before cell
                                             If curCell.Shape Is prevCell.Shape Then
-                                                processCellicedMerged = True
+                                                isMergedCell = True
                                             Else
                                                 If row > 1 Then
                                                     'Check if cell is part of the  the cell on the line above
                                                     prevCell = t.Cell(row - 1, column)
                                                     If curCell.Shape Is prevCell.Shape Then
-                                                        processCellicedMerged = True
+                                                        isMergedCell = True
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 Else
-                                                    processCellicedMerged = False
+                                                    isMergedCell = False
                                                 End If
                                             End If
                                         End If
@@ -137,7 +137,7 @@ Module Tools
                                         ' against the last processed cell.
                                         rowBefore = row
                                         columnBefore = column
-                                        If processCellicedMerged Then
+                                        If isMergedCell Then
                                             Continue For
                                         End If
                                         Dim mrng = sourcePP.Slides(si).Shapes(shprange).Table.Cell(row, column).Shape.TextFrame.TextRange
@@ -200,35 +200,35 @@ Module Tools
                             Dim rowBefore As Integer = 0
                             Dim columnBefore As Integer = 0
                             For row = 1 To t.Rows.Count
-                                Dim processCellicedMerged As Boolean
+                                Dim isMergedCell As Boolean
                                 For column = 1 To t.Columns.Count
                                     If t.Cell(row, column).Shape.TextFrame.HasText Then
                                         If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                             If rowBefore = 0 Or columnBefore = 0 Then
-                                                processCellicedMerged = False
+                                                isMergedCell = False
                                             Else
                                                 Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                                 Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                                 'Check if cell is part of the same cell as the before cell
                                                 If curCell.Shape Is prevCell.Shape Then
-                                                    processCellicedMerged = True
+                                                    isMergedCell = True
                                                 Else
                                                     If row > 1 Then
                                                         'Check if cell is part of the  the cell on the line above
                                                         prevCell = t.Cell(row - 1, column)
                                                         If curCell.Shape Is prevCell.Shape Then
-                                                            processCellicedMerged = True
+                                                            isMergedCell = True
                                                         Else
-                                                            processCellicedMerged = False
+                                                            isMergedCell = False
                                                         End If
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 End If
                                             End If
                                             rowBefore = row
                                             columnBefore = column
-                                            If processCellicedMerged Then
+                                            If isMergedCell Then
                                                 Continue For
                                             End If
                                             Dim mrng = sourcePP.Slides(si).NotesPage(1).Shapes(nshprange).Table.Cell(row, column).Shape.TextFrame.TextRange
@@ -255,7 +255,7 @@ Module Tools
             targetPP.Windows(1).View.GotoSlide(1)
             ' A failure to deliver the completion message must not stop the save that follows.
             Try
-                FusionServer.ProcessComplete(2, True, 0, "")
+                FusionServer.ProcessComplete(PreTrPP, True, 0, "")
             Catch 'we do not care if the message does not get delivered
             End Try
 
@@ -277,7 +277,7 @@ Module Tools
             End If
 
         Catch ex As Exception
-            FusionServer.ProcessComplete(2, False, 123452, ex.Message)
+            FusionServer.ProcessComplete(PreTrPP, False, 123452, ex.Message)
         Finally
             ' The running flag and ready state are reset on every exit path after the run begins.
             ' The early exit when options fail happens before the flag is set.
@@ -317,7 +317,7 @@ Module Tools
             'check if need to insert a replacement delimiter in target
             sourceSentRng = Segment.GetSentence(sourceRng, i)
             procTranslation = ""
-            FusionServer.ProcessSegment(2, procCurrent, procTotal, sourceSentRng.Text, procTranslation, score, LCID, isCancel, canClean)
+            FusionServer.ProcessSegment(PreTrPP, procCurrent, procTotal, sourceSentRng.Text, procTranslation, score, LCID, isCancel, canClean)
             If Not String.IsNullOrEmpty(procTranslation) Then
                 ' Find searches after the position it is given, so passing fromIndex - 1 lets a
                 ' match that starts exactly at fromIndex be found. On the first sentence that
@@ -440,7 +440,7 @@ Module Tools
             'Get analyse options
             GetAnalyseOptions()
         Catch ex As Exception
-            FusionServer.ProcessComplete(1, False, 123453, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) ' fusion process complete 
+            FusionServer.ProcessComplete(AnalyPP, False, 123453, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) ' fusion process complete 
             Exit Sub
         End Try
 
@@ -459,7 +459,7 @@ Module Tools
             ' presentation.
             targetPP = sourcePP
         Catch ex As Exception
-            FusionServer.ProcessComplete(1, False, 123454, ex.Message) ' fusion process complete 
+            FusionServer.ProcessComplete(AnalyPP, False, 123454, ex.Message) ' fusion process complete 
             Exit Sub
         End Try
 
@@ -487,7 +487,7 @@ Module Tools
                                 For i = 1 To segmentCount
                                     Dim sentenceRng = Segment.GetSentence(slide.Shapes(shprange).TextFrame.TextRange, i)
                                     procTranslation = ""
-                                    FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                    FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                     If procCancel Then
                                         GoTo AnalyseDone
                                     End If
@@ -509,7 +509,7 @@ Module Tools
                                         For i = 1 To segmentCount
                                             Dim sentenceRng = Segment.GetSentence(slide.Shapes(shprange).GroupItems(itemrange).TextFrame.TextRange, i)
                                             procTranslation = ""
-                                            FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                            FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                             If procCancel Then
                                                 GoTo AnalyseDone
                                             End If
@@ -523,35 +523,35 @@ Module Tools
                         Dim rowBefore As Integer = 0
                         Dim columnBefore As Integer = 0
                         For row = 1 To t.Rows.Count
-                            Dim processCellicedMerged As Boolean
+                            Dim isMergedCell As Boolean
                             For column = 1 To t.Columns.Count
                                 If t.Cell(row, column).Shape.TextFrame.HasText Then
                                     If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                         If rowBefore = 0 Or columnBefore = 0 Then
-                                            processCellicedMerged = False
+                                            isMergedCell = False
                                         Else
                                             Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                             'Check if cell is part of the same cell as the before cell
                                             If curCell.Shape Is prevCell.Shape Then
-                                                processCellicedMerged = True
+                                                isMergedCell = True
                                             Else
                                                 If row > 1 Then
                                                     'Check if cell is part of the  the cell on the line above
                                                     prevCell = t.Cell(row - 1, column)
                                                     If curCell.Shape Is prevCell.Shape Then
-                                                        processCellicedMerged = True
+                                                        isMergedCell = True
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 Else
-                                                    processCellicedMerged = False
+                                                    isMergedCell = False
                                                 End If
                                             End If
                                         End If
                                         rowBefore = row
                                         columnBefore = column
-                                        If processCellicedMerged Then
+                                        If isMergedCell Then
                                             Continue For
                                         End If
                                         procCurrent += 1
@@ -564,7 +564,7 @@ Module Tools
                                         For i = 1 To segmentCount
                                             Dim sentenceRng = Segment.GetSentence(t.Cell(row, column).Shape.TextFrame.TextRange, i)
                                             procTranslation = ""
-                                            FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                            FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                             If procCancel Then
                                                 GoTo AnalyseDone
                                             End If
@@ -594,7 +594,7 @@ Module Tools
                                     For i = 1 To segmentCount
                                         Dim sentenceRng = Segment.GetSentence(noteShp.Shapes(shprange).TextFrame.TextRange, i)
                                         procTranslation = ""
-                                        FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                        FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                         If procCancel Then
                                             GoTo AnalyseDone
                                         End If
@@ -616,7 +616,7 @@ Module Tools
                                             For i = 1 To segmentCount
                                                 Dim sentenceRng = Segment.GetSentence(noteShp.Shapes(shprange).GroupItems(itemrange).TextFrame.TextRange, i)
                                                 procTranslation = ""
-                                                FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                                FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                                 If procCancel Then
                                                     GoTo AnalyseDone
                                                 End If
@@ -630,35 +630,35 @@ Module Tools
                             Dim rowBefore As Integer = 0
                             Dim columnBefore As Integer = 0
                             For row = 1 To t.Rows.Count
-                                Dim processCellicedMerged As Boolean
+                                Dim isMergedCell As Boolean
                                 For column = 1 To t.Columns.Count
                                     If t.Cell(row, column).Shape.TextFrame.HasText Then
                                         If IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                             If rowBefore = 0 Or columnBefore = 0 Then
-                                                processCellicedMerged = False
+                                                isMergedCell = False
                                             Else
                                                 Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                                 Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(rowBefore, columnBefore)
                                                 'Check if cell is part of the same cell as the before cell
                                                 If curCell.Shape Is prevCell.Shape Then
-                                                    processCellicedMerged = True
+                                                    isMergedCell = True
                                                 Else
                                                     If row > 1 Then
                                                         'Check if cell is part of the  the cell on the line above
                                                         prevCell = t.Cell(row - 1, column)
                                                         If curCell.Shape Is prevCell.Shape Then
-                                                            processCellicedMerged = True
+                                                            isMergedCell = True
                                                         Else
-                                                            processCellicedMerged = False
+                                                            isMergedCell = False
                                                         End If
                                                     Else
-                                                        processCellicedMerged = False
+                                                        isMergedCell = False
                                                     End If
                                                 End If
                                             End If
                                             rowBefore = row
                                             columnBefore = column
-                                            If processCellicedMerged Then
+                                            If isMergedCell Then
                                                 Continue For
                                             End If
                                             procCurrent += 1
@@ -671,7 +671,7 @@ Module Tools
                                             For i = 1 To segmentCount
                                                 Dim sentenceRng = Segment.GetSentence(t.Cell(row, column).Shape.TextFrame.TextRange, i)
                                                 procTranslation = ""
-                                                FusionServer.ProcessSegment(1, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
+                                                FusionServer.ProcessSegment(AnalyPP, procCurrent, procTotal, Segment.StripBreaksInRange(sentenceRng), procTranslation, score, LCID, procCancel, canClean)
                                                 If procCancel Then
                                                     GoTo AnalyseDone
                                                 End If
@@ -689,12 +689,12 @@ AnalyseDone:
             sourcePP.Windows(1).View.GotoSlide(1)
 
             Try
-                FusionServer.ProcessComplete(1, True, 0, "")
+                FusionServer.ProcessComplete(AnalyPP, True, 0, "")
             Catch 'we do not care if the message does not get delivered
             End Try
 
         Catch ex As Exception
-            FusionServer.ProcessComplete(1, False, 123455, ex.Message)
+            FusionServer.ProcessComplete(AnalyPP, False, 123455, ex.Message)
         End Try
 
         ' The presentation is only closed when this run opened it. This runs even after an error,
@@ -729,7 +729,7 @@ AnalyseDone:
             'get cleanup options
             GetCleanupOptions()
         Catch ex As Exception
-            FusionServer.ProcessComplete(3, False, 123456, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) 'fusion process complete
+            FusionServer.ProcessComplete(CleanPP, False, 123456, "Cannot retrieve Analyse Options from Fusion Translate: " + ex.Message) 'fusion process complete
             Exit Sub
         End Try
 
@@ -752,13 +752,13 @@ AnalyseDone:
         ' Both files must exist before anything is opened. These exits reset isSet without calling
         ' SetBusy or setting the running flag.
         If Not File.Exists(fileName) Then
-            FusionServer.ProcessComplete(3, False, 123456, "The source presentation could not be found!" & vbCrLf &
+            FusionServer.ProcessComplete(CleanPP, False, 123456, "The source presentation could not be found!" & vbCrLf &
                                              "The presentation was not cleaned.")
             isSet = False
             Exit Sub
         End If
         If Not File.Exists(savedTranslatedFileName) Then
-            FusionServer.ProcessComplete(3, False, 123457, "The translated presentation could not be found!" & vbCrLf &
+            FusionServer.ProcessComplete(CleanPP, False, 123457, "The translated presentation could not be found!" & vbCrLf &
                                              "The presentation was not cleaned.")
             isSet = False
             Exit Sub
@@ -900,12 +900,12 @@ CleanupDone:
                 sourcePP.Windows(1).View.GotoSlide(1)
 
                 Try
-                    FusionServer.ProcessComplete(3, True, 0, "")
+                    FusionServer.ProcessComplete(CleanPP, True, 0, "")
                 Catch 'we do not care if the message does not get delivered
                 End Try
 
             Catch ex As Exception
-                FusionServer.ProcessComplete(3, False, 123457, ex.Message)
+                FusionServer.ProcessComplete(CleanPP, False, 123457, ex.Message)
                 errorReading = True
             End Try
             ' The target's name is captured so it can be looked up again after the source is
@@ -962,7 +962,7 @@ CleanupDone:
     ''' <remarks></remarks>
     Private Sub CleanupShape(ByVal slIdx As Integer, ByVal mainShIdx As String, ByRef tagStr As String, ByRef uCancel As Boolean)
         Dim shapeTag, shapeMap, mapSearch As String
-        Dim ipStartSource, ipStopSource, ipStartTarget, ipStopTarget, groupsCount, startGroup, stopGroup, srcCount As Integer
+        Dim ipStartSource, ipStopSource, ipStartTarget, ipStopTarget, groupsCount, startGroup, stopGroup, grTranslated As Integer
         Dim vSourceRng, vTargetRng As Microsoft.Office.Interop.PowerPoint.TextRange
         Dim removeTag As Boolean
         ' This must build the same key that TranslateShape wrote: "_r" and "_c" are appended only
@@ -982,14 +982,14 @@ CleanupDone:
             ipStartSource = 2
             removeTag = True
             For gg = 1 To groupsCount
-                Segment.GetGroupsFromMap(mapSearch, ipStartSource, startGroup, stopGroup, ipStartTarget, ipStopTarget, srcCount)
+                Segment.GetGroupsFromMap(mapSearch, ipStartSource, startGroup, stopGroup, ipStartTarget, ipStopTarget, grTranslated)
                 ' The source and target ranges are fetched with the untrimmed mainShIdx, not the
                 ' per-cell key.
                 vSourceRng = Segment.GetSourceRange(slIdx, mainShIdx, startGroup, stopGroup)
                 vTargetRng = Segment.GetTargetRange(slIdx, mainShIdx, ipStartTarget, ipStopTarget)
-                ' Groups whose count reads -1 are not sent to the server.
-                If srcCount <> -1 Then
-                    FusionServer.ProcessSegment(3, procCurrent, procTotal, Segment.StripBreaksInRange(vSourceRng), Segment.StripBreaksInRange(vTargetRng), score, LCID, procCancel, canClean)
+                ' Groups marked untranslated are not sent to the server.
+                If grTranslated <> grNotTranslated Then
+                    FusionServer.ProcessSegment(CleanPP, procCurrent, procTotal, Segment.StripBreaksInRange(vSourceRng), Segment.StripBreaksInRange(vTargetRng), score, LCID, procCancel, canClean)
                 End If
                 ' A single group the server will not clean keeps the whole entry for this range.
                 If Not canClean Then
@@ -1055,17 +1055,17 @@ CleanupDone:
                         For row = 1 To t.Rows.Count
                             For column = 1 To t.Columns.Count
                                 If t.Cell(row, column).Shape.TextFrame.HasText Then
-                                    Dim processCellicedMerged As Boolean = False
+                                    Dim isMergedCell As Boolean = False
                                     Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                     If row > 1 Then
                                         Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row - 1, column)
-                                        If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                        If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                     End If
                                     If column > 1 Then
                                         Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column - 1)
-                                        If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                        If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                     End If
-                                    If Not processCellicedMerged And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
+                                    If Not isMergedCell And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                         ctShapes += 1
                                     End If
                                 End If
@@ -1097,17 +1097,17 @@ CleanupDone:
                             For row = 1 To t.Rows.Count
                                 For column = 1 To t.Columns.Count
                                     If t.Cell(row, column).Shape.TextFrame.HasText Then
-                                        Dim processCellicedMerged As Boolean = False
+                                        Dim isMergedCell As Boolean = False
                                         Dim curCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column)
                                         If row > 1 Then
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row - 1, column)
-                                            If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                            If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                         End If
                                         If column > 1 Then
                                             Dim prevCell As Microsoft.Office.Interop.PowerPoint.Cell = t.Cell(row, column - 1)
-                                            If curCell.Shape Is prevCell.Shape Then processCellicedMerged = True
+                                            If curCell.Shape Is prevCell.Shape Then isMergedCell = True
                                         End If
-                                        If Not processCellicedMerged And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
+                                        If Not isMergedCell And IsSegmentValid(t.Cell(row, column).Shape.TextFrame.TextRange.Text) Then
                                             ctShapes += 1
                                         End If
                                     End If

@@ -117,11 +117,9 @@ Module Utils
     ''' </summary>
     ''' <returns>True if the document is ready. Otherwise False</returns>
     Function IsDocumentReady() As Boolean
-        Dim Ret As Boolean = True
-
         ' Not ready when Fusion is not running or is busy.
         If Not IsFusionRunning(False) Or IsBusy() Then Return False
-        Return Ret
+        Return True
 
     End Function
 #End Region
@@ -265,8 +263,7 @@ Module Utils
 #End Region
 
     Function IsSegmentValid(ByVal segStr As String) As Boolean
-        Dim myStr As String = Segment.StripAllReturns(segStr)
-        Return FusionServer.IsSegmentValid(myStr)
+        Return FusionServer.IsSegmentValid(Segment.StripAllReturns(segStr))
     End Function
 
     ''' <summary>
@@ -335,16 +332,15 @@ Module Utils
     ''' non-empty. Any error, for example targetPP being Nothing, also yields False.
     ''' </summary>
     Function IsSegmentOpen() As Boolean
-        Dim res As Boolean = True
-        On Error GoTo L0
+        On Error GoTo errHandler
 
         If StrComp(targetPP.Tags("{FusionTagCurrentSentence}"), "", vbTextCompare) = 0 Or
         StrComp(targetPP.Tags("{FusionTagCurrentSlide}"), "", vbTextCompare) = 0 Or
         StrComp(targetPP.Tags("{FusionTagCurrentShape}"), "", vbTextCompare) = 0 Then
             Return False
         End If
-        Return res
-L0:
+        Return True
+errHandler:
         Return False
     End Function
 #End Region
@@ -437,19 +433,19 @@ L0:
         fSIdx = targetPP.Tags("{FusionTagCurrentSentence}")
 
         'Check source slide
-        On Error GoTo L1
+        On Error GoTo sourceSlideNotFound
         oSl = sourcePP.Slides(iSlId)
 
         'Check target slide
-        On Error GoTo L0
+        On Error GoTo targetSlideNotFound
         oSl = targetPP.Slides(iSlId)
-        On Error GoTo L3
+        On Error GoTo sourceShapeNotFound
         oSh = GetSourceShapeByID(iSlId, fSID)
-        If oSh Is Nothing Then GoTo L3
+        If oSh Is Nothing Then GoTo sourceShapeNotFound
 
-        On Error GoTo L5
+        On Error GoTo targetShapeNotFound
         oSh = GetTargetShapeByID(iSlId, fSID)
-        If oSh Is Nothing Then GoTo L5
+        If oSh Is Nothing Then GoTo targetShapeNotFound
 
         ' If the segment ranges can still be resolved, there is nothing to repair and the text is
         ' left unchanged.
@@ -491,16 +487,16 @@ L0:
         End If
 
         Exit Sub
-L0:
+targetSlideNotFound:
         MsgBox(msgFixSlideTarget, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Exit Sub
-L1:
+sourceSlideNotFound:
         MsgBox(msgFixSlideSource, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Exit Sub
-L3:
+sourceShapeNotFound:
         MsgBox(msgFixShapeSource, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
         Exit Sub
-L5:
+targetShapeNotFound:
         MsgBox(msgFixShapeTarget, MsgBoxStyle.Information + MsgBoxStyle.OkCancel, "Fusion Information Message")
     End Sub
 
@@ -512,10 +508,10 @@ L5:
     ''' 0, Mid raises an error, and the result is "".
     ''' </summary>
     Function GetFileExtension(ByVal fileName As String) As String
-        On Error GoTo L0
+        On Error GoTo errHandler
         GetFileExtension = Mid(fileName, InStrRev(fileName, "."))
         Exit Function
-L0:
+errHandler:
         GetFileExtension = ""
         On Error GoTo 0
         Exit Function
