@@ -60,14 +60,14 @@ Public Module FixDocument
     Dim closeToken As Boolean
     Dim middleToken As Boolean
     Dim openToken As Boolean
-    Dim aStartRange As Word.Range = Nothing
-    Dim aTargetRange As Word.Range = Nothing
+    Dim aOpenRange As Word.Range = Nothing
     Dim aCloseRange As Word.Range = Nothing
+    Dim aMiddleRange As Word.Range = Nothing
     Dim aFullRange As Word.Range = Nothing
-    Dim FileStartAndEnd As Boolean
+    Dim allTagsFound As Boolean
     Dim workRange As Word.Range
     Dim aSourceRange As Word.Range = Nothing
-    Dim aTargetRange1 As Word.Range = Nothing
+    Dim aTargetRange As Word.Range = Nothing
     GetCurSelection()
     Try
       ' Extend to the paragraph or cell end first, since each tag search below anchors on a
@@ -78,7 +78,7 @@ Public Module FixDocument
         If FindWildCard("\{[0-9]{1,3}\>*(^13)") Then
           If Not FindWildCard(fixMiddleTag) Then
             openToken = FindWildCard("(\{[0-9]{1,3}\>)(*)(^13)", "\1\3")
-            aStartRange = CurSelection.Range.Duplicate
+            aOpenRange = CurSelection.Range.Duplicate
           End If
         End If
         ' Each search restarts from the same extended selection rather than from the previous
@@ -88,7 +88,7 @@ Public Module FixDocument
         If FindWildCard("\<\}[0-9]{1,3}\{\>*(^13)") Then
           If Not FindWildCard(fixCloseTag) Then
             middleToken = FindWildCard("(\<\}[0-9]{1,3}\{\>)(*)(^13)", "\1\3")
-            aCloseRange = CurSelection.Range.Duplicate
+            aMiddleRange = CurSelection.Range.Duplicate
           End If
         End If
         ReleaseSelection()
@@ -97,42 +97,42 @@ Public Module FixDocument
         If FindWildCard("\<[0-9]{1,3}\}*(^13)") Then
           If Not FindWildCard(fixMiddleTag) Then
             closeToken = FindWildCard("(\<[0-9]{1,3}\})(*)(^13)", "\1\3")
-            aTargetRange = CurSelection.Range.Duplicate
+            aCloseRange = CurSelection.Range.Duplicate
           End If
         End If
         ReleaseSelection()
         ' All three tags are required; if any is missing, no bookmarks are made and False is
         ' returned.
-        FileStartAndEnd = openToken And middleToken And closeToken
+        allTagsFound = openToken And middleToken And closeToken
         GetCurSelection()
         Try
-          If FileStartAndEnd Then
-            CurSelection.Start = aStartRange.Start
-            CurSelection.End = aTargetRange.End
+          If allTagsFound Then
+            CurSelection.Start = aOpenRange.Start
+            CurSelection.End = aCloseRange.End
             aFullRange = CurSelection.Range.Duplicate
-            aSourceRange = aStartRange.Duplicate
-            aTargetRange1 = aCloseRange.Duplicate
-            aSourceRange.Start = aStartRange.End
-            aSourceRange.End = aCloseRange.Start
-            aTargetRange1.Start = aCloseRange.End
-            aTargetRange1.End = aTargetRange.Start
+            aSourceRange = aOpenRange.Duplicate
+            aTargetRange = aMiddleRange.Duplicate
+            aSourceRange.Start = aOpenRange.End
+            aSourceRange.End = aMiddleRange.Start
+            aTargetRange.Start = aMiddleRange.End
+            aTargetRange.End = aCloseRange.Start
             CurDocument.Bookmarks.Add("otTU", aFullRange)
             CurDocument.Bookmarks.Add("otSource", aSourceRange)
-            CurDocument.Bookmarks.Add("otTarget", aTargetRange1)
+            CurDocument.Bookmarks.Add("otTarget", aTargetRange)
           End If
         Finally
           ReleaseSelection()
         End Try
       Finally
         ReleaseObject(workRange)
-        ReleaseObject(aStartRange)
+        ReleaseObject(aOpenRange)
+        ReleaseObject(aMiddleRange)
         ReleaseObject(aCloseRange)
-        ReleaseObject(aTargetRange)
         ReleaseObject(aFullRange)
         ReleaseObject(aSourceRange)
-        ReleaseObject(aTargetRange1)
+        ReleaseObject(aTargetRange)
       End Try
-      Return FileStartAndEnd
+      Return allTagsFound
     Finally
       ReleaseSelection()
     End Try
@@ -151,7 +151,7 @@ Public Module FixDocument
           Do While aStoryRange IsNot Nothing
             aStoryRange.Select()
             CurSelection.Collapse(Word.WdCollapseDirection.wdCollapseStart)
-            Dim foundFuzzy As Boolean
+            Dim foundSegment As Boolean
             Dim anEndSegment As Word.Range
             Dim startPosition As Integer
             Do
@@ -159,7 +159,7 @@ Public Module FixDocument
               ' ending "<12}" is never picked up here.
               If FindWildCard(fixOpenTag & "*" & fixMiddleTag & "*" & "\<0\}") Then
                 anEndSegment = CurSelection.Range.Duplicate
-                foundFuzzy = True
+                foundSegment = True
                 If SelectionIsOpenedSegment() Then
                   result = result + 1
                   Main.DoCloseSegmentAndCollapse(True, False)
@@ -172,11 +172,11 @@ Public Module FixDocument
                 ' instead of finding the same match forever.
                 CurSelection.Start = CurSelection.Start + 1
                 CurSelection.Collapse(Word.WdCollapseDirection.wdCollapseStart)
-                If startPosition = CurSelection.Start Then foundFuzzy = False
+                If startPosition = CurSelection.Start Then foundSegment = False
               Else
-                foundFuzzy = False
+                foundSegment = False
               End If
-            Loop While foundFuzzy
+            Loop While foundSegment
             ' NextStoryRange reaches linked stories of the same type, such as further headers or
             ' text boxes, which the For Each alone does not visit.
             aStoryRange = aStoryRange.NextStoryRange

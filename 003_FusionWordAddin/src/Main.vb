@@ -294,60 +294,60 @@ Partial Public Module Main
     End Function
 
     Public Sub OpenBox(ByVal BoxRange As Word.Range, ByVal FirstPara As Boolean)
-        Dim target As Word.Range = Nothing
+        Dim openRange As Word.Range = Nothing
         Dim middle As Word.Range = Nothing
-        Dim source As Word.Range = Nothing
-        Dim targetRange As Word.Range = Nothing
+        Dim closeRange As Word.Range = Nothing
+        Dim sourceRange As Word.Range = Nothing
         Dim sourceColor As Integer
         Dim targetColor As Integer
         Dim TranslatorCompany As String = ""
-        Dim sourceRange As Word.Range
+        Dim tuRange As Word.Range
         Dim translationRange As Word.Range = Nothing
-        sourceRange = BoxRange.Duplicate
+        tuRange = BoxRange.Duplicate
 
         CurApp.ScreenUpdating = False
         Util.GetCurDocument()
         'do the formatting of the box
         Try
-            target = FindRange("\{0\>", "", sourceRange)
-            middle = FindRange("\<\}*\{\>", "", sourceRange)
-            source = FindRange("\<0\}", "", sourceRange)
+            openRange = FindRange("\{0\>", "", tuRange)
+            middle = FindRange("\<\}*\{\>", "", tuRange)
+            closeRange = FindRange("\<0\}", "", tuRange)
 
             middle.Start = middle.Start + 2
             middle.End = middle.End - 2
             Score = Val(middle.Text)
-            middle = FindRange("\<\}*\{\>", "", sourceRange)
+            middle = FindRange("\<\}*\{\>", "", tuRange)
 
-            If Not FirstPara Then target.InsertParagraphBefore()
-            target.InsertParagraphAfter()
+            If Not FirstPara Then openRange.InsertParagraphBefore()
+            openRange.InsertParagraphAfter()
             middle.InsertParagraphBefore()
             middle.InsertParagraphAfter()
-            source.InsertParagraphBefore()
-            source.InsertParagraphAfter()
+            closeRange.InsertParagraphBefore()
+            closeRange.InsertParagraphAfter()
 
-            If Not FirstPara Then target.Characters.First.Font.Reset()
-            target.Characters.Last.Font.Reset()
+            If Not FirstPara Then openRange.Characters.First.Font.Reset()
+            openRange.Characters.Last.Font.Reset()
             middle.Characters.First.Font.Reset()
             middle.Characters.Last.Font.Reset()
-            source.Characters.First.Font.Reset()
-            source.Characters.Last.Font.Reset()
+            closeRange.Characters.First.Font.Reset()
+            closeRange.Characters.Last.Font.Reset()
 
-            sourceRange.Start = target.Start
-            sourceRange.End = source.End
+            tuRange.Start = openRange.Start
+            tuRange.End = closeRange.End
 
-            target = FindRange("\{0\>", "", sourceRange)
-            middle = FindRange("\<\}*\{\>", "", sourceRange)
-            source = FindRange("\<0\}", "", sourceRange)
-            targetRange = target.Duplicate
-            targetRange.Start = targetRange.End + 1
-            targetRange.End = middle.Start
+            openRange = FindRange("\{0\>", "", tuRange)
+            middle = FindRange("\<\}*\{\>", "", tuRange)
+            closeRange = FindRange("\<0\}", "", tuRange)
+            sourceRange = openRange.Duplicate
+            sourceRange.Start = sourceRange.End + 1
+            sourceRange.End = middle.Start
             translationRange = middle.Duplicate
             translationRange.Start = translationRange.End + 1
-            translationRange.End = source.Start
-            bmTU = CurDocument.Bookmarks.Add("otTU", sourceRange)
-            bmSource = CurDocument.Bookmarks.Add("otSource", targetRange)
+            translationRange.End = closeRange.Start
+            bmTU = CurDocument.Bookmarks.Add("otTU", tuRange)
+            bmSource = CurDocument.Bookmarks.Add("otSource", sourceRange)
             bmTarget = CurDocument.Bookmarks.Add("otTarget", translationRange)
-            targetRange.Font.Hidden = 0
+            sourceRange.Font.Hidden = 0
             sourceColor = Server.FusionServer.GetColorOption("ttSourceSegment")
             If Score = 0 Then targetColor = Server.FusionServer.GetColorOption("ttTargetSegmentNoMatch")
             If Score = 100 Then targetColor = Server.FusionServer.GetColorOption("ttTargetSegment100Match")
@@ -361,17 +361,17 @@ Partial Public Module Main
             If Score = 100 Then targetColor = Server.FusionServer.GetColorOption("boxTargetSegment100Match")
             If Score > 0 And Score < 100 Then targetColor = Server.FusionServer.GetColorOption("boxTargetSegmentFuzzyMatch")
             Server.FusionServer.OpenSegment(Segment.RangeToFusion(bmSource.Range), TranslatorCompany, Score, FullCount, False, GetActiveWindow.ToInt32)
-            BoxParagraph(targetRange, sourceColor, FullCount)
+            BoxParagraph(sourceRange, sourceColor, FullCount)
             BoxParagraph(translationRange, targetColor, FullCount)
             If Server.FusionServer.GetBoolOption("ProtectTags") Then CurDocument.UndoClear()
         Finally
             CurApp.ScreenUpdating = True
+            Util.ReleaseObject(tuRange)
             Util.ReleaseObject(sourceRange)
-            Util.ReleaseObject(targetRange)
             Util.ReleaseObject(translationRange)
-            Util.ReleaseObject(target)
+            Util.ReleaseObject(openRange)
             Util.ReleaseObject(middle)
-            Util.ReleaseObject(source)
+            Util.ReleaseObject(closeRange)
             Util.ReleaseObject(bmSource)
             Util.ReleaseObject(bmTarget)
             Util.ReleaseObject(bmTU)
@@ -581,7 +581,7 @@ Partial Public Module Main
     End Sub
 
     Public Sub DoGetNextResult()
-        Dim Found As Integer = -1
+        Dim resultScore As Integer = -1
         Dim strResult As String = ""
 
         On Error GoTo ErrorHandler
@@ -593,9 +593,9 @@ Partial Public Module Main
 
         Server.FusionServer = Server.GetFusionServer
 
-        Server.FusionServer.GetNextResult(strResult, Found)
+        Server.FusionServer.GetNextResult(strResult, resultScore)
 
-        If Found <> -1 Then DoSetTarget(strResult, Found)
+        If resultScore <> -1 Then DoSetTarget(strResult, resultScore)
 ErrorHandler:
         Util.HandleError("")
     End Sub
@@ -1148,8 +1148,8 @@ ErrorHandler:
 
 
     Public Sub CountWords()
-        Dim SecNo As Integer
-        Dim cStart As Boolean
+        Dim PageCount As Integer
+        Dim OddStart As Boolean
 
         If Not Server.IsFusionRunning(False) Then Exit Sub
         Util.GetCurDocument()
@@ -1230,18 +1230,18 @@ ErrorHandler:
                     With oSect
                         offsetStart = oSect.Range
                         offsetStart.Collapse(Word.WdCollapseDirection.wdCollapseStart)
-                        SecNo = oSect.Range.Information(Word.WdInformation.wdActiveEndPageNumber) - offsetStart.Information(Word.WdInformation.wdActiveEndPageNumber) + 1
-                        cStart = ((offsetStart.Information(Word.WdInformation.wdActiveEndPageNumber) Mod 2) = 1)
+                        PageCount = oSect.Range.Information(Word.WdInformation.wdActiveEndPageNumber) - offsetStart.Information(Word.WdInformation.wdActiveEndPageNumber) + 1
+                        OddStart = ((offsetStart.Information(Word.WdInformation.wdActiveEndPageNumber) Mod 2) = 1)
                         '1) free footer on the opening page (or any other page depending on "DifferentFirstPageHeaderFooter" property)
-                        If ((.PageSetup.DifferentFirstPageHeaderFooter = True) And ((.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).LinkToPrevious = False) Or (.Index = 1)) And (SecNo > 0)) Then
+                        If ((.PageSetup.DifferentFirstPageHeaderFooter = True) And ((.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).LinkToPrevious = False) Or (.Index = 1)) And (PageCount > 0)) Then
                             word_docstats = word_docstats + .Footers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).Range.ComputeStatistics(Word.WdStatistic.wdStatisticWords)
                         End If
                         '2) all footer on the even pages (or any other page depending on "OddAndEvenPagesHeaderFooter" property)
-                        If ((.PageSetup.OddAndEvenPagesHeaderFooter = True) And ((.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False) Or (.Index = 1)) And ((cStart And SecNo > 1) Or (Not cStart And ((.PageSetup.DifferentFirstPageHeaderFooter = False) Or (SecNo > 2))))) Then
+                        If ((.PageSetup.OddAndEvenPagesHeaderFooter = True) And ((.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False) Or (.Index = 1)) And ((OddStart And PageCount > 1) Or (Not OddStart And ((.PageSetup.DifferentFirstPageHeaderFooter = False) Or (PageCount > 2))))) Then
                             word_docstats = word_docstats + .Footers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).Range.ComputeStatistics(Word.WdStatistic.wdStatisticWords)
                         End If
                         '3) some footer on the odd pages (or any other page depending on "DifferentFirstPageHeaderFooter" and  "OddAndEvenPagesHeaderFooter" properties)
-                        If ((.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).LinkToPrevious = False) Or (.Index = 1)) And (((cStart) And ((.PageSetup.DifferentFirstPageHeaderFooter = False) And SecNo > 0)) Or ((.PageSetup.OddAndEvenPagesHeaderFooter = False) And SecNo > 1) Or (SecNo > 2) Or ((Not cStart) And (SecNo > 1))) Then
+                        If ((.Footers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).LinkToPrevious = False) Or (.Index = 1)) And (((OddStart) And ((.PageSetup.DifferentFirstPageHeaderFooter = False) And PageCount > 0)) Or ((.PageSetup.OddAndEvenPagesHeaderFooter = False) And PageCount > 1) Or (PageCount > 2) Or ((Not OddStart) And (PageCount > 1))) Then
                             word_docstats = word_docstats + .Footers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).Range.ComputeStatistics(Word.WdStatistic.wdStatisticWords)
                         End If
                     End With
@@ -1257,17 +1257,17 @@ ErrorHandler:
                     With oSect
                         offsetStart = oSect.Range
                         offsetStart.Collapse(Word.WdCollapseDirection.wdCollapseStart)
-                        SecNo = oSect.Range.Information(Word.WdInformation.wdActiveEndPageNumber) - offsetStart.Information(Word.WdInformation.wdActiveEndPageNumber) + 1
+                        PageCount = oSect.Range.Information(Word.WdInformation.wdActiveEndPageNumber) - offsetStart.Information(Word.WdInformation.wdActiveEndPageNumber) + 1
                         '1) free header on the opening page (or any other page depending on "DifferentFirstPageHeaderFooter" property)
-                        If ((.PageSetup.DifferentFirstPageHeaderFooter = True) And ((.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).LinkToPrevious = False) Or (.Index = 1)) And (SecNo > 0)) Then
+                        If ((.PageSetup.DifferentFirstPageHeaderFooter = True) And ((.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).LinkToPrevious = False) Or (.Index = 1)) And (PageCount > 0)) Then
                             word_docstats = word_docstats + .Headers(Word.WdHeaderFooterIndex.wdHeaderFooterFirstPage).Range.ComputeStatistics(Word.WdStatistic.wdStatisticWords)
                         End If
                         '2) some header on the even pages (or any other page depending on "OddAndEvenPagesHeaderFooter" property)
-                        If ((.PageSetup.OddAndEvenPagesHeaderFooter = True) And ((.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False) Or (.Index = 1)) And (SecNo > 1)) Then
+                        If ((.PageSetup.OddAndEvenPagesHeaderFooter = True) And ((.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).LinkToPrevious = False) Or (.Index = 1)) And (PageCount > 1)) Then
                             word_docstats = word_docstats + .Headers(Word.WdHeaderFooterIndex.wdHeaderFooterEvenPages).Range.ComputeStatistics(Word.WdStatistic.wdStatisticWords)
                         End If
                         '3) all headers on the odd pages (or any other page depending on "DifferentFirstPageHeaderFooter" and  "OddAndEvenPagesHeaderFooter" properties)
-                        If ((.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).LinkToPrevious = False) Or (.Index = 1)) And ((.PageSetup.DifferentFirstPageHeaderFooter = False) And (SecNo > 0) Or ((.PageSetup.OddAndEvenPagesHeaderFooter = False) And (SecNo > 1)) Or (SecNo > 2)) Then
+                        If ((.Headers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).LinkToPrevious = False) Or (.Index = 1)) And ((.PageSetup.DifferentFirstPageHeaderFooter = False) And (PageCount > 0) Or ((.PageSetup.OddAndEvenPagesHeaderFooter = False) And (PageCount > 1)) Or (PageCount > 2)) Then
                             word_docstats = word_docstats + .Headers(Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).Range.ComputeStatistics(Word.WdStatistic.wdStatisticWords)
                         End If
                     End With
