@@ -560,8 +560,8 @@ FieldChecked:
     End Function
 
     Public Function Parse(ByRef ParseRange As Word.Range, ByRef inTags As Boolean, ByVal Forward As Boolean, Optional TrimSpaces As Boolean = True) As Boolean
-        Dim i As Integer, k As Integer
-        Dim StartPos As Integer, aStartPos As Integer, EndPos As Integer, aEndPos As Integer
+        Dim k As Integer
+        Dim maxPos As Integer, aStartPos As Integer, minPos As Integer, aEndPos As Integer
         Dim fieldStart As Integer, fieldEnd As Integer
         Dim isDelim As Boolean
         Dim sLeft As String = ""
@@ -580,25 +580,23 @@ FieldChecked:
                 End If
             End If
 
-            ' ParseTags's minPos lands in EndPos and its maxPos in StartPos. EndPos is the lowest
-            ' position the backward scan may reach, and StartPos is the highest the forward scan
-            ' may reach. The names are the reverse of their use.
-            If ParseTags(ParseRange, minPos:=EndPos, maxPos:=StartPos, Forward:=Forward) = True Then
+            ' minPos is the lowest position the backward scan may reach, and maxPos is the highest
+            ' the forward scan may reach.
+            If ParseTags(ParseRange, minPos:=minPos, maxPos:=maxPos, Forward:=Forward) = True Then
                 inTags = True
             Else
                 inTags = False
                 ' The rules follow the language of the first character and are reloaded from the
                 ' server on every call.
-                i = ParseRange.Characters.First.LanguageID
-                GetSegmentationOptions(i)
+                GetSegmentationOptions(ParseRange.Characters.First.LanguageID)
 
                 ParseRange.Collapse()
                 start = ParseRange.Start
-                EndPos = Max(ParseRange.Paragraphs.First.Range.Start, EndPos)
-                StartPos = Min(ParseRange.Paragraphs.First.Range.End, StartPos)
+                minPos = Max(ParseRange.Paragraphs.First.Range.Start, minPos)
+                maxPos = Min(ParseRange.Paragraphs.First.Range.End, maxPos)
 
                 'Move Back to find Start - aStartPos is the end of the Sentence in range (which is pre resized at the end of the para)
-                Do While Not ParseRange.Start <= EndPos
+                Do While Not ParseRange.Start <= minPos
                     If Not CanMove(ParseRange, wdCharacter, -1) Then
                         GoTo EndOfStartPosFiguring
                     End If
@@ -621,7 +619,7 @@ EndOfStartPosFiguring:
                 aStartPos = ParseRange.Start
                 ParseRange.Start = start
                 ParseRange.Collapse()
-                Do While Not (ParseRange.Start >= StartPos)
+                Do While Not (ParseRange.Start >= maxPos)
                     'Chage the First in Chr() to the CHR Code of delimiter
                     isDelim = EndOfSentence(ParseRange.Characters.First.Text, ParseRange, k)
                     If isDelim Then
