@@ -221,17 +221,17 @@ nextTemplate:
     End Function
     Public Sub GetTemplateList()
         ' read the list of troublesome templates into the array
-        Dim SectionName As String = ""
-        SectionName = GetIniFileName()
+        Dim IniFileName As String = ""
+        IniFileName = GetIniFileName()
 
         ' Val gives 0 for a missing or non-numeric Count. In that case the old array is kept, but
         ' FindTemplateList ignores it.
-        TemplateCount = CInt(Val(CurApp.System.PrivateProfileString(SectionName, "Conflict", "Count")))
+        TemplateCount = CInt(Val(CurApp.System.PrivateProfileString(IniFileName, "Conflict", "Count")))
         If TemplateCount > 0 Then
             ReDim TemplateList(TemplateCount - 1)
             For i = 0 To TemplateCount - 1
                 ' Keys are Template0, Template1 and so on, the same names SaveTemplateList writes.
-                TemplateList(i) = CurApp.System.PrivateProfileString(SectionName, "Conflict", "Template" & Format(i, ""))
+                TemplateList(i) = CurApp.System.PrivateProfileString(IniFileName, "Conflict", "Template" & Format(i, ""))
             Next
         End If
 
@@ -239,15 +239,15 @@ nextTemplate:
 
     Public Sub SaveTemplateList()
 
-        Dim SectionName As String = ""
+        Dim IniFileName As String = ""
         ' save every time a new template name is found
-        SectionName = GetIniFileName()
+        IniFileName = GetIniFileName()
         ' Only Count and Template0 through Count-1 are written. Entries left from a longer earlier
         ' list stay in the file but are never read.
-        CurApp.System.PrivateProfileString(SectionName, "Conflict", "Count") = Format(TemplateCount, "")
+        CurApp.System.PrivateProfileString(IniFileName, "Conflict", "Count") = Format(TemplateCount, "")
 
         For i = 0 To TemplateCount - 1
-            CurApp.System.PrivateProfileString(SectionName, "Conflict", "Template" & Format(i, "")) = TemplateList(i)
+            CurApp.System.PrivateProfileString(IniFileName, "Conflict", "Template" & Format(i, "")) = TemplateList(i)
         Next
 
     End Sub

@@ -48,7 +48,7 @@ Public Module Tools
     Private Current As Integer
     Private Total As Integer
     Private Percent As Integer
-    Private found As Integer
+    Private MatchScore As Integer
     Private ExpRange As Word.Range
     Private SaveSegmentRange As Word.Range
     Private openRange As Word.Range
@@ -276,8 +276,8 @@ Public Module Tools
                         Current = CurrentBefore + SegmentRange.End
                         If Not SegmentInTags Then
                             Translation = ""
-                            found = 0
-                            Server.FusionServer.ProcessSegment(Process, Current, Total, Segment.RangeToFusion(SegmentRange), Translation, found, LCID, Cancel, CanClean)
+                            MatchScore = 0
+                            Server.FusionServer.ProcessSegment(Process, Current, Total, Segment.RangeToFusion(SegmentRange), Translation, MatchScore, LCID, Cancel, CanClean)
                             If Process = ptTranslate And Translation <> "" Then TagSegment(SegmentRange)
                         End If
                         SegmentRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
@@ -299,7 +299,7 @@ Public Module Tools
     Private Sub TagSegment(ByVal aRange As Word.Range)
         Dim StartPos As Integer = aRange.Start
         Dim EndPos As Integer = aRange.End
-        Dim Middle As String = "<}" & CStr(found) & "{>"
+        Dim Middle As String = "<}" & CStr(MatchScore) & "{>"
         Dim aColor As Integer
 
         SourceRange = aRange.Duplicate
@@ -326,7 +326,7 @@ Public Module Tools
         TargetRange.Font.Hidden = False
         SourceRange.Font.Hidden = True
         If SourceColor <> -1 Then SourceRange.Font.Color = SourceColor
-        If found = 100 Then aColor = ExactColor Else aColor = Fuzzycolor
+        If MatchScore = 100 Then aColor = ExactColor Else aColor = Fuzzycolor
         If aColor <> -1 Then TargetRange.Font.Color = aColor
         aRange.SetRange(StartPos, CloseRange.End)
     End Sub
