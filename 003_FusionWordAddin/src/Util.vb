@@ -853,27 +853,14 @@ ErrorHandler:
     ''' notice and continuation separator of each.
     ''' </summary>
     Public Function IsRangeInFootNote(ByVal aRange As Word.Range) As Boolean
-        Const wdFootEndnoteRange = Word.WdStoryType.wdFootnotesStory
-
-        Const WwdFootNoteRange = Word.WdStoryType.wdFootnoteSeparatorStory
-        Const wdHeaderFooterRange = Word.WdStoryType.wdFootnoteContinuationNoticeStory
-        Const wdHeaderFooterSubRange = Word.WdStoryType.wdFootnoteContinuationSeparatorStory
-
-        Const wdTextFrameRange = Word.WdStoryType.wdEndnotesStory
-
-        Const wdAboveTableRange = Word.WdStoryType.wdEndnoteSeparatorStory
-        Const wdBelowTableRange = Word.WdStoryType.wdEndnoteContinuationNoticeStory
-
-        Const wdInternalRange = Word.WdStoryType.wdEndnoteContinuationSeparatorStory
-
-        If (aRange.StoryType = wdFootEndnoteRange) Or _
-            (aRange.StoryType = WwdFootNoteRange) Or _
-            (aRange.StoryType = wdHeaderFooterRange) Or _
-            (aRange.StoryType = wdHeaderFooterSubRange) Or _
-            (aRange.StoryType = wdTextFrameRange) Or _
-            (aRange.StoryType = wdAboveTableRange) Or _
-            (aRange.StoryType = wdBelowTableRange) Or _
-            (aRange.StoryType = wdInternalRange) Then
+        If (aRange.StoryType = Word.WdStoryType.wdFootnotesStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdFootnoteSeparatorStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdFootnoteContinuationNoticeStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdFootnoteContinuationSeparatorStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdEndnotesStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdEndnoteSeparatorStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdEndnoteContinuationNoticeStory) Or _
+            (aRange.StoryType = Word.WdStoryType.wdEndnoteContinuationSeparatorStory) Then
             Return True
         Else
             Return False
