@@ -50,7 +50,7 @@ Public Module Protection
         If ProtectOn Then
             CurApp.StatusBar = "Tag Delimiter Protection Activated! (Use Ctrl+Alt+F12 to toggle protection on/off)"
         Else
-            CType(CurApp.Application, Word._Application).StatusBar = "Tag Delimiter Protection Deactivated! (Use Ctrl+Alt+F12 to toggle protection on/off)"
+            CurApp.Application.StatusBar = "Tag Delimiter Protection Deactivated! (Use Ctrl+Alt+F12 to toggle protection on/off)"
         End If
     End Sub
 

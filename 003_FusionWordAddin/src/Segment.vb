@@ -880,9 +880,7 @@ EndOfEndPosFiguring:
                             If Not footNoteRange Is Nothing Then
                                 footNoteRange.Paste()
                             Else
-                                Dim i As Integer
-                                i = ObjectNo
-                                CurApp.Application.StatusBar = "Could not find the proper placement for footnote #" & i & ".  Footnote will be placed at the end of source segment."
+                                CurApp.Application.StatusBar = "Could not find the proper placement for footnote #" & ObjectNo & ".  Footnote will be placed at the end of source segment."
                                 tmpRange = SourceClone.Duplicate
                                 tmpRange.Collapse(wdCollapseEnd)
                                 tmpRange.Paste()

@@ -57,7 +57,7 @@ Public Module Server
         If FusionServer Is Nothing Then
             ' skip
         Else
-            lFusionRunning = True
+            lfusionrunning = True
             GoTo IsFusionRunningEnd
         End If
         If Not Silent Then
