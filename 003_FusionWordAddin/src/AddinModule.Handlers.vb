@@ -540,16 +540,16 @@ Partial Public Class AddinModule
       Dim ClassName As System.Text.StringBuilder
       Dim hWndFocus As IntPtr
       Select Case e.VirtualKey
-        Case 8, 46, Keys.V, Keys.X
+        Case Keys.Back, Keys.Delete, Keys.V, Keys.X
           ClassName = New System.Text.StringBuilder(255)
           hWndFocus = Main.GetFocus()
           Main.GetClassName(hWndFocus, ClassName, ClassName.Capacity)
           If StrComp(Microsoft.VisualBasic.Left(ClassName.ToString, 8), "RICHEDIT", vbTextCompare) <> 0 Then
             Select Case e.VirtualKey
-              Case 8 'Backspace keystroke
+              Case Keys.Back 'Backspace keystroke
                 e.Handled = True
                 Protection.ProtectBackSpace()
-              Case 46 'Delete keystroke
+              Case Keys.Delete 'Delete keystroke
                 If Protection.ProtectDelete() Then
                   e.Handled = True
                 End If

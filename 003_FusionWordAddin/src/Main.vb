@@ -190,7 +190,7 @@ Partial Public Module Main
                     strChars = strChars & ChrW(2)
                 End If
 
-                Util.MoveStartWhile(SegmentRange, strChars, 1073741823)
+                Util.MoveStartWhile(SegmentRange, strChars, Word.WdConstants.wdForward)
                 If SegmentRange.Start = SegmentRange.StoryLength - 1 Then Exit While
                 If SegmentRange.Start = wasStart Then Exit While
                 wasStart = SegmentRange.Start
@@ -1162,7 +1162,7 @@ ErrorHandler:
             Dim offsetStart
 
             total_docstats = 0
-            Server.FusionServer.CountWords(CurDocument.Name, 0)
+            Server.FusionServer.CountWords(CurDocument.Name, FROM_WORD)
             'MAIN
             Try
                 word_docstats = 0
@@ -1172,7 +1172,7 @@ ErrorHandler:
                     currentStoryRange = currentStoryRange.NextStoryRange
                 Loop
                 total_docstats = total_docstats + word_docstats
-                Server.FusionServer.SetCountWord("Main Text", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Main Text", word_docstats, FROM_WORD)
             Catch
             End Try
             'TEXTBOX
@@ -1184,7 +1184,7 @@ ErrorHandler:
                     currentStoryRange = currentStoryRange.NextStoryRange
                 Loop
                 total_docstats = total_docstats + word_docstats
-                Server.FusionServer.SetCountWord("Textboxes", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Textboxes", word_docstats, FROM_WORD)
             Catch
             End Try
             'COMMENTS
@@ -1196,7 +1196,7 @@ ErrorHandler:
                     currentStoryRange = currentStoryRange.NextStoryRange
                 Loop
                 total_docstats = total_docstats + word_docstats
-                Server.FusionServer.SetCountWord("Comments", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Comments", word_docstats, FROM_WORD)
             Catch
             End Try
             'FOOTNOTE
@@ -1208,7 +1208,7 @@ ErrorHandler:
                     currentStoryRange = currentStoryRange.NextStoryRange
                 Loop
                 total_docstats = total_docstats + word_docstats
-                Server.FusionServer.SetCountWord("Footnotes", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Footnotes", word_docstats, FROM_WORD)
             Catch
             End Try
             'ENDNOTES
@@ -1220,7 +1220,7 @@ ErrorHandler:
                     currentStoryRange = currentStoryRange.NextStoryRange
                 Loop
                 total_docstats = total_docstats + word_docstats
-                Server.FusionServer.SetCountWord("Endnotes", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Endnotes", word_docstats, FROM_WORD)
             Catch
             End Try
             'FOOTERS
@@ -1247,7 +1247,7 @@ ErrorHandler:
                     End With
                 Next
                 total_docstats = total_docstats + word_docstats
-                Server.FusionServer.SetCountWord("Footers", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Footers", word_docstats, FROM_WORD)
             Catch
             End Try
             'HEADERS
@@ -1272,11 +1272,11 @@ ErrorHandler:
                         End If
                     End With
                 Next
-                Server.FusionServer.SetCountWord("Headers", word_docstats, 0)
+                Server.FusionServer.SetCountWord("Headers", word_docstats, FROM_WORD)
             Catch
             End Try
             total_docstats = total_docstats + word_docstats
-            Server.FusionServer.SetCountWord("Total", total_docstats, 0)
+            Server.FusionServer.SetCountWord("Total", total_docstats, FROM_WORD)
         Finally
             Util.ReleaseDocument()
         End Try
@@ -1316,7 +1316,7 @@ ErrorHandler:
     Public Sub ProjectOptions()
         Try
             Server.FusionServer = Server.GetFusionServerNoCreate
-            Server.FusionServer.Preferences(0)
+            Server.FusionServer.Preferences(FROM_WORD)
         Catch
             Util.HandleError("")
         End Try

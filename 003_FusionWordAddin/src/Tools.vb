@@ -371,8 +371,8 @@ Public Module Tools
                     Segment.RemoveObjectTags(TargetRange)
                     MiddleStart = MiddleRange.Start : MiddleEnd = MiddleRange.End : EndPos = CloseRange.End
                     If Not UseColors Then
-                        TargetRange.Font.Color = &HFF000000
-                        SourceRange.Font.Color = &HFF000000
+                        TargetRange.Font.Color = Word.WdColor.wdColorAutomatic
+                        SourceRange.Font.Color = Word.WdColor.wdColorAutomatic
                     End If
                     If KeepSource Then SourceRange.Font.Hidden = False
                     If TargetBreak Then

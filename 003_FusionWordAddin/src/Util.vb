@@ -810,7 +810,7 @@ ohoh:
         ' Word reports 9999999 (wdUndefined) for Font.Hidden when the range mixes hidden and
         ' visible text. Only then is each opposite run searched for and flipped; a uniform range
         ' is set in one step.
-        If (aRange.Font.Hidden = &H98967F) Then
+        If (aRange.Font.Hidden = Word.WdConstants.wdUndefined) Then
             OldEnd = aRange.End
             Do
                 RunFind = aRange.Find
