@@ -1,10 +1,10 @@
-' W6, W9-W18: review, expand/shrink, restore, copy, move object, fuzzy, Companion, new translation.
+' Review, expand/shrink, restore, copy, move object, fuzzy, Companion, new translation.
 Imports Word = Microsoft.Office.Interop.Word
 
 Public Class EditTests
     Private app As Word.Application
 
-    <Fact> Public Sub W6_Review_MarksAndReopensForReview()
+    <Fact> Public Sub Review_MarksAndReopensForReview()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Le chat.")
@@ -25,7 +25,7 @@ Public Class EditTests
         Assert.Equal(FusionWordAddin.Main.msgNoSegmentForReview, Kit.Shown.Single())
     End Sub
 
-    <Fact> Public Sub W9_ExpandAndShrink_ResizeTheOpenSegment()
+    <Fact> Public Sub ExpandAndShrink_ResizeTheOpenSegment()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         Assert.True(m.PressShortcut("Alt+NumPad+"))
@@ -36,7 +36,7 @@ Public Class EditTests
         Assert.Equal(Cat & "|", Opened(app))
     End Sub
 
-    <Fact> Public Sub W10_RestoreSource_PutsTheTextBack()
+    <Fact> Public Sub RestoreSource_PutsTheTextBack()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Le chat.")
@@ -70,14 +70,14 @@ Public Class EditTests
         Assert.Equal(23, d.Footnotes(1).Reference.Start)
     End Sub
 
-    <Fact> Public Sub W11_CopySource_FillsTheTarget()
+    <Fact> Public Sub CopySource_FillsTheTarget()
         Dim m = StartWord(app, 0, P1)
         m.PressShortcut("Ctrl+Alt+Home")
         Assert.True(m.PressShortcut("Alt+Ins"))
         Assert.Equal(Cat & "|" & Cat, Opened(app))
     End Sub
 
-    <Fact> Public Sub W12_CopyFieldAndObject_FromTheSource()
+    <Fact> Public Sub CopyFieldAndObject_FromTheSource()
         Dim m = StartWord(app, 4, "See page now. Fine.")
         app.Selection.TypeText(ChrW(19) & "PAGE" & ChrW(20) & "7" & ChrW(21) & " ")
         app.ActiveDocument.InlineShapes.AddPicture("cat.png", Range:=app.ActiveDocument.Range(0, 0))
@@ -92,7 +92,7 @@ Public Class EditTests
         Assert.Equal("No more hyperlinks to copy in the source segment!", app.StatusBar)
     End Sub
 
-    <Fact> Public Sub W13_MoveObject_CopiesTheTaggedObject()
+    <Fact> Public Sub MoveObject_CopiesTheTaggedObject()
         Dim m = StartWord(app, 0, "Object {1>here<1} is tagged. The end.")
         m.PressShortcut("Ctrl+Alt+Home")
         Assert.True(m.PressShortcut("Alt+1"))
@@ -101,7 +101,7 @@ Public Class EditTests
         Assert.Equal("Cannot find object  2 in the source segment!", app.StatusBar)
     End Sub
 
-    <Fact> Public Sub W14_TranslateToFuzzy_StopsAtTheFirstFuzzyMatch()
+    <Fact> Public Sub TranslateToFuzzy_StopsAtTheFirstFuzzyMatch()
         Dim m = StartWord(app, 0, P1, P2)
         Fusion.Server.Store(Cat, "Le chat.")
         Fusion.Server.Store("It was a sunny day.", "Il faisait beau.")
@@ -111,19 +111,19 @@ Public Class EditTests
         Assert.StartsWith("{0>" & Cat & "<}100{>Le chat.<0} {0>It was a sunny day.<}100{>Il faisait beau.<0}", Text(app))
     End Sub
 
-    <Fact> Public Sub W15_SearchInCompanion_SendsTheWordAndShowsCompanion()
+    <Fact> Public Sub SearchInCompanion_SendsTheWordAndShowsCompanion()
         Dim m = StartWord(app, 5, P1)
         Assert.True(m.PressShortcut("Ctrl+Alt+H"))
         Assert.Equal({"SearchInCompanion(cat )", "Companion()"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub W17_Companion_IsShown()
+    <Fact> Public Sub Companion_IsShown()
         Dim m = StartWord(app, 0, P1)
         Assert.True(m.Click("Companion"))
         Assert.Equal({"Companion()"}, Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub W16_AddAsNewTranslation_StoresAndKeepsTheSegmentOpen()
+    <Fact> Public Sub AddAsNewTranslation_StoresAndKeepsTheSegmentOpen()
         Dim m = StartWord(app, 0, P1)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Le chat.")
@@ -133,7 +133,7 @@ Public Class EditTests
         Assert.Equal(Cat & "|Le chat.", Opened(app))
     End Sub
 
-    <Fact> Public Sub W18_ReplaceFromCompanion_PutsThePickedResult()
+    <Fact> Public Sub ReplaceFromCompanion_PutsThePickedResult()
         Dim m = StartWord(app, 0, P1)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Un chat.")

@@ -1,4 +1,4 @@
-' W27 guard / unguard / unguard all, and the guard rules the segment walk rests on.
+' Guard / unguard / unguard all, and the guard rules the segment walk rests on.
 Imports Word = Microsoft.Office.Interop.Word
 
 Public Class GuardTests
@@ -13,7 +13,7 @@ Public Class GuardTests
         Return m
     End Function
 
-    <Fact> Public Sub W27_GuardUnguardUnguardAll()
+    <Fact> Public Sub GuardUnguardUnguardAll()
         Dim m = StartGuarded()
         Assert.StartsWith("The cat sat on the mat. {0>" & Dog & "<0} Birds", Text(app))
         Assert.Equal("fusionSegmentGuarded", CType(app.ActiveDocument.Range(24, 27).Style, Word.Style).NameLocal)

@@ -1,4 +1,4 @@
-' W28 tag protection: keys on a tag are refused while protection is on, pass when it is off.
+' Tag protection: keys on a tag are refused while protection is on, pass when it is off.
 Imports Word = Microsoft.Office.Interop.Word
 Imports System.Windows.Forms
 
@@ -22,7 +22,7 @@ Public Class ProtectionTests
         Return m.KeyDown(vk, ctrl, False, False)
     End Function
 
-    <Fact> Public Sub W28_KeysOnTagsRefusedWhileOn_PassWhenOff()
+    <Fact> Public Sub KeysOnTagsRefusedWhileOn_PassWhenOff()
         Dim m = StartTagged()
         Dim closeEnd As Integer = 21 + Tagged.Length
         Assert.True(FusionWordAddin.Protection.ProtectionOn)

@@ -1,4 +1,4 @@
-' W1-W5, W7, W8 and the rules they rest on, through the add-in as OfficeHost loads it.
+' Opening, getting, closing and walking segments, and the rules they rest on, through the add-in as OfficeHost loads it.
 Imports Word = Microsoft.Office.Interop.Word
 Imports AddinExpress.MSO
 
@@ -34,7 +34,7 @@ End Module
 Public Class SegmentTests
     Private app As Word.Application
 
-    <Fact> Public Sub W1_OpenNoGet_PutsTagsAndBookmarks()
+    <Fact> Public Sub OpenNoGet_PutsTagsAndBookmarks()
         Dim m = StartWord(app, 0, P1, P2)
         Fusion.Server.Store(Cat, "Le chat.")
         Fusion.Server.Colors("ttSourceSegment") = &H123456
@@ -49,7 +49,7 @@ Public Class SegmentTests
         Assert.Equal(&H654321, app.ActiveDocument.Bookmarks.Item("otTarget").Range.Font.Color)
     End Sub
 
-    <Fact> Public Sub W2_OpenAndGet_WritesFusionsTranslation()
+    <Fact> Public Sub OpenAndGet_WritesFusionsTranslation()
         Dim m = StartWord(app, 0, P1, P2)
         Fusion.Server.Store(Cat, "Le chat.")
         Assert.True(m.Click("Open/Get Segment"))
@@ -57,14 +57,14 @@ Public Class SegmentTests
         Assert.Contains("<}100{>", Text(app))
     End Sub
 
-    <Fact> Public Sub W3_GetTranslation_FromFusionsCallback()
+    <Fact> Public Sub GetTranslation_FromFusionsCallback()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         Fusion.Server.EnterTranslation("Le chat était là.")
         Assert.Equal(Cat & "|Le chat était là.", Opened(app))
     End Sub
 
-    <Fact> Public Sub W4_CloseAndSave_ClosesAndStoresPair()
+    <Fact> Public Sub CloseAndSave_ClosesAndStoresPair()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Le chat.")
@@ -75,14 +75,14 @@ Public Class SegmentTests
         Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
     End Sub
 
-    <Fact> Public Sub W4_NoSegmentOpen_SaysSo()
+    <Fact> Public Sub NoSegmentOpen_SaysSo()
         Dim m = StartWord(app, 0, P1)
         m.PressShortcut("Alt+End")
         Assert.Equal("No segment currently opened!", app.StatusBar)
         Assert.Equal(P1 & vbCr, Text(app))
     End Sub
 
-    <Fact> Public Sub W5_CloseWithoutSaving_KeepsTranslationOutOfMemory()
+    <Fact> Public Sub CloseWithoutSaving_KeepsTranslationOutOfMemory()
         Dim m = StartWord(app, 0, P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Le chat.")
@@ -91,7 +91,7 @@ Public Class SegmentTests
         Assert.Empty(Fusion.Server.Memory)
     End Sub
 
-    <Fact> Public Sub W7_NextSegment_ClosesAndOpensTheNext()
+    <Fact> Public Sub NextSegment_ClosesAndOpensTheNext()
         Dim m = StartWord(app, 0, P1, P2)
         Fusion.Server.Store("It was a sunny day.", "Il faisait beau.")
         m.PressShortcut("Ctrl+Alt+Home")
@@ -102,7 +102,7 @@ Public Class SegmentTests
         Assert.Equal("Le chat.", Fusion.Server.Memory(Cat))
     End Sub
 
-    <Fact> Public Sub W8_PreviousSegment_ClosesAndOpensThePrevious()
+    <Fact> Public Sub PreviousSegment_ClosesAndOpensThePrevious()
         Dim m = StartWord(app, P1.IndexOf("It was"), P1, P2)
         m.PressShortcut("Ctrl+Alt+Home")
         app.Selection.TypeText("Il faisait beau.")

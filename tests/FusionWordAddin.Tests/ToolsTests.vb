@@ -1,4 +1,4 @@
-' W19-W26, W29: Fusion's windows, the batch jobs, word count, fix document, shutdown.
+' Fusion's windows, the batch jobs, word count, fix document, shutdown.
 Imports Word = Microsoft.Office.Interop.Word
 
 Public Class ToolsTests
@@ -12,24 +12,24 @@ Public Class ToolsTests
         Return m
     End Function
 
-    <Fact> Public Sub W19_ProfileOptions_OpensPreferences()
+    <Fact> Public Sub ProfileOptions_OpensPreferences()
         Assert.True(StartWord(app, 0, P1).Click("Profile Options"))
         Assert.Contains("Preferences(0)", Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub W20_ShowFusion_ActivatesFusion()
+    <Fact> Public Sub ShowFusion_ActivatesFusion()
         Assert.True(StartWord(app, 0, P1).Click("Show Fusion"))
         Assert.Contains("Activate()", Fusion.Server.Received)
     End Sub
 
-    <Fact> Public Sub W21_Analyse_SendsEverySegmentLeavesDocument()
+    <Fact> Public Sub Analyse_SendsEverySegmentLeavesDocument()
         StartSaved().Click("Analyse")
         Assert.Equal({Cat, "It was a sunny day.", "Birds sang.", "Mr. Smith came home.", "He was tired."}, Fusion.Server.Analysed)
         Assert.Equal({"1 done"}, Fusion.Server.Completed)
         Assert.Equal(P1 & vbCr & P2 & vbCr, Text(app))
     End Sub
 
-    <Fact> Public Sub W22_Pretranslate_TagsAndSavesUnderSaveAsName()
+    <Fact> Public Sub Pretranslate_TagsAndSavesUnderSaveAsName()
         Dim m = StartSaved()
         Dim d = app.ActiveDocument
         d.InlineShapes.AddPicture("cat.png", Range:=d.Range(4, 4))
@@ -51,7 +51,7 @@ Public Class ToolsTests
         Assert.Equal(1, app.ActiveDocument.Footnotes.Count)
     End Sub
 
-    <Fact> Public Sub W23_QuickPretranslate_TagsInPlace()
+    <Fact> Public Sub QuickPretranslate_TagsInPlace()
         Dim m = StartSaved()
         Fusion.Server.Store("He was tired.", "Il était fatigué.")
         Assert.True(m.PressShortcut("Alt+Q"))
@@ -60,7 +60,7 @@ Public Class ToolsTests
         Assert.Equal({"2 done"}, Fusion.Server.Completed)
     End Sub
 
-    <Fact> Public Sub W24_Cleanup_RemovesTagsKeepsTargetAndSaves()
+    <Fact> Public Sub Cleanup_RemovesTagsKeepsTargetAndSaves()
         Dim m = StartSaved("{0>" & Cat & "<}100{>Le chat{1><1}.<0} It was a sunny day.", P2)
         app.ActiveDocument.Footnotes.Add(app.ActiveDocument.Range(43, 43), Text:="A note.")
         app.ActiveDocument.Save()
@@ -84,20 +84,20 @@ Public Class ToolsTests
         Assert.Equal(0, app.ActiveDocument.Range(0, Cat.Length).Font.Hidden)
     End Sub
 
-    <Fact> Public Sub W25_WordCount_SendsCountPerStory()
+    <Fact> Public Sub WordCount_SendsCountPerStory()
         StartWord(app, 0, P1, P2).Click("Word Count")
         Assert.Equal(20, Fusion.Server.WordCounts("Main Text"))
         Assert.Equal(20, Fusion.Server.WordCounts("Total"))
     End Sub
 
-    <Fact> Public Sub W26_FixDocument_ClosesSegmentLeftOpen()
+    <Fact> Public Sub FixDocument_ClosesSegmentLeftOpen()
         Dim m = StartWord(app, 0, "{0>", Cat, "<}0{>", "Le chat.", "<0}", " It was a sunny day.", P2)
         Assert.True(m.Click("Fix Document"))
         Assert.StartsWith("{0>" & Cat & "<}0{>Le chat.<0} It was a sunny day." & vbCr, Text(app))
         Assert.Empty(Fusion.Server.Memory)
     End Sub
 
-    <Fact> Public Sub W29_Shutdown_ReleasesSegmentRange()
+    <Fact> Public Sub Shutdown_ReleasesSegmentRange()
         Dim m = StartWord(app, 0, P1)
         m.PressShortcut("Ctrl+Alt+Home")
         Assert.NotNull(FusionWordAddin.Main.SegmentRange)
