@@ -1,4 +1,4 @@
-Imports Excel = Microsoft.Office.Interop.Excel
+Imports GarvanorCOMAddIn = Microsoft.Office.Interop.Excel
 
 
 Partial Public Module Main
@@ -45,7 +45,7 @@ Partial Public Module Main
         GetCurSel()
         GetCurCell()
         Try
-            If TypeOf CurSheet Is Excel.Worksheet Then
+            If TypeOf CurSheet Is GarvanorCOMAddIn.Worksheet Then
                 sheetName = CurSheet.Name
                 ' TypeName tells a cell selection from a text box. Any other selection type leaves
                 ' the original's selection as it is.
@@ -62,7 +62,7 @@ Partial Public Module Main
                     CurSheet = oriBook.ActiveSheet
                     CurSheet.Shapes.Item(address).Select()
                 End If
-            ElseIf TypeOf CurSheet Is Excel.Chart Then
+            ElseIf TypeOf CurSheet Is GarvanorCOMAddIn.Chart Then
                 sheetName = CurSheet.Name
                 oriBook.Sheets(sheetName).Activate()
             End If
@@ -90,7 +90,7 @@ Partial Public Module Main
         HandleError("Fusion")
     End Sub
     Public Sub Analyse()
-        Dim refSheet As Excel.Worksheet
+        Dim refSheet As GarvanorCOMAddIn.Worksheet
         GetCurWorkbook()
         Try
             If CurBook Is Nothing Then
@@ -145,7 +145,7 @@ Partial Public Module Main
             If SetDocs(True) Then
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     fusBook.Activate()
-                    Dim refSheet As Excel.Worksheet = fusBook.Worksheets(FusionRefSheet)
+                    Dim refSheet As GarvanorCOMAddIn.Worksheet = fusBook.Worksheets(FusionRefSheet)
                     Try
                         If refSheet.Range("A1").Value <> "" Then
                             MsgBox(msgPreTranCellOpen, MsgBoxStyle.Exclamation, titleFusionExclamation)
@@ -194,7 +194,7 @@ Partial Public Module Main
             ElseIf isSet() And Not fusBook Is Nothing And Not oriBook Is Nothing Then
                 If StrComp(CurBook.Name, fusBook.Name, CompareMethod.Text) = 0 Or StrComp(CurBook.Name, oriBook.Name, CompareMethod.Text) = 0 Then
                     fusBook.Activate()
-                    Dim refSheet As Excel.Worksheet = fusBook.Worksheets(FusionRefSheet)
+                    Dim refSheet As GarvanorCOMAddIn.Worksheet = fusBook.Worksheets(FusionRefSheet)
                     Try
                         If refSheet.Range("A1").Value <> "" Then
                             MsgBox(msgCleanupCellOpen, MsgBoxStyle.Exclamation, titleFusionExclamation)
