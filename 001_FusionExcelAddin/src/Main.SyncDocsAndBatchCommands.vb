@@ -86,7 +86,7 @@ Partial Public Module Main
     End Sub
     Public Sub ProfileOptions()
         FusionServer = GetFusionServerNoCreate()
-        FusionServer.Preferences(1)
+        FusionServer.Preferences(FROM_EXCEL)
         HandleError("Fusion")
     End Sub
     Public Sub Analyse()

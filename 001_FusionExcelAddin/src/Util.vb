@@ -885,7 +885,7 @@ Failed:
         If Not IsFusionRunning(False) Then Exit Sub
         GetCurWorkbook()
         Try
-            FusionServer.CountWords(CurBook.Name, 1)
+            FusionServer.CountWords(CurBook.Name, FROM_EXCEL)
             GetSkipHidden()
             Dim sheet As Worksheet
             Dim Cht As Chart
@@ -1070,18 +1070,18 @@ LStr:
             cellTot = CHVisCtr + CHHidCtr + totCount + NmHidCtr + SVisCtr + SHidCtr + CTVisCtr + CTHidCtr + CmVisCtr + CmHidCtr
             ' Each category line is followed by its hidden share, which the category figure
             ' already includes. Example: 120 visible and 30 hidden cell words report 150, then 30.
-            FusionServer.SetCountWord(msgCellsWords, CHVisCtr + CHHidCtr, 1)
-            FusionServer.SetCountWord(msgInclHidden, CHHidCtr, 1)
-            FusionServer.SetCountWord(msgChartsWords, SVisCtr + SHidCtr, 1)
-            FusionServer.SetCountWord(msgInclHidden, SHidCtr, 1)
-            FusionServer.SetCountWord(msgTBoxesWords, CTVisCtr + CTHidCtr, 1)
-            FusionServer.SetCountWord(msgInclHidden, CTHidCtr, 1)
-            FusionServer.SetCountWord(msgCommentsWords, CmVisCtr + CmHidCtr, 1)
-            FusionServer.SetCountWord(msgInclHidden, CmHidCtr, 1)
-            FusionServer.SetCountWord(msgNamesWords, totCount + NmHidCtr, 1)
-            FusionServer.SetCountWord(msgInclHidden, NmHidCtr, 1)
+            FusionServer.SetCountWord(msgCellsWords, CHVisCtr + CHHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgInclHidden, CHHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgChartsWords, SVisCtr + SHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgInclHidden, SHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgTBoxesWords, CTVisCtr + CTHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgInclHidden, CTHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgCommentsWords, CmVisCtr + CmHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgInclHidden, CmHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgNamesWords, totCount + NmHidCtr, FROM_EXCEL)
+            FusionServer.SetCountWord(msgInclHidden, NmHidCtr, FROM_EXCEL)
 
-            FusionServer.SetCountWord(msgTotalCount, cellTot, 1)
+            FusionServer.SetCountWord(msgTotalCount, cellTot, FROM_EXCEL)
         Finally
             ReleaseWorkbook()
         End Try
